@@ -1,0 +1,15 @@
+Public Class Upgrader_5_2_02
+    Inherits UpgraderAbstract
+
+    Public Sub New()
+        MyBase.New
+    End Sub
+
+    Public Overrides Function Upgrade() As VersionObj
+        Dim returnVersionObj As New VersionObj("5.2.2")
+        ' Only the stored version changes; no data is altered.
+        SetEqualVersion(returnVersionObj.VerString)
+        Return returnVersionObj
+    End Function
+
+End Class

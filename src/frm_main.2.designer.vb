@@ -1,0 +1,52 @@
+Partial Class frm_main
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents bar_manager As DevExpress.XtraBars.BarManager
+    Friend WithEvents main_menu As DevExpress.XtraBars.Bar
+    Friend WithEvents status_bar As DevExpress.XtraBars.Bar
+    Friend WithEvents barDockControlTop As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlBottom As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlLeft As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlRight As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents menu_file As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents menu_file_create As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_file_open As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_file_close As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_file_exit As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_database As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents menu_database_import As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_params As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents progress_status As DevExpress.XtraBars.BarEditItem
+    Friend WithEvents progress_status_edit As DevExpress.XtraEditors.Repository.RepositoryItemProgressBar
+    Friend WithEvents label_status As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents progress_bar As DevExpress.XtraEditors.Repository.RepositoryItemProgressBar
+    Friend WithEvents progress_repository As DevExpress.XtraEditors.Repository.RepositoryItemProgressBar
+    Friend WithEvents menu_year As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents menu_year_add As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_year_remove As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_year_copy As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_year_select As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_vehicles_stock As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents btn_cancel As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_params_hot As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_about As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents menu_about_about As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_vehicles As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents menu_vehicles_activity As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_file_save As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_file_save_as As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_file_open_recent As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents menu_factors As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents menu_results As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents menu_params_cold As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_factors_hot As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_factors_cold As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_factors_evap As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_factors_lube As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents dock_status As CopertDock.dock_panel
+    Friend WithEvents dock_panel_container As DevExpress.XtraBars.Docking.ControlContainer
+    Friend WithEvents bar_dock_controller As DevExpress.XtraBars.BarAndDockingController
+    Friend WithEvents menu_year_close As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_file_open_recent_clear As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_vehicles_circulation As DevExpress.XtraBars.BarButtonItem
+End Class

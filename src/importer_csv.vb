@@ -1,0 +1,62 @@
+''' <summary>
+''' CSV has no sheets, so select_sheet ignores the name and exists is always True.
+''' </summary>
+Public Class importer_csv
+    Inherits importer_base
+    Private csv_file As Microsoft.VisualBasic.FileIO.TextFieldParser = Nothing
+    Private row_array() As String
+    Public Sub New(ByVal path As String, ByVal sheet_name As String)
+        MyBase.New(path, sheet_name)
+    End Sub
+    Public Overrides Sub init()
+        csv_file = New Microsoft.VisualBasic.FileIO.TextFieldParser(Me.path)
+        csv_file.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
+        csv_file.Delimiters = New String() {","}
+        csv_file.HasFieldsEnclosedInQuotes = True
+    End Sub
+    Public Overrides Sub select_sheet(ByVal sheet_name As String)
+        Exit Sub
+    End Sub
+    Public Overrides ReadOnly Property exists As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+    Public Overrides ReadOnly Property count_rows As Integer
+        Get
+            ' Counts physical lines in a separate pass over the file. A quoted field holding
+            ' line breaks therefore makes this larger than the number of records ReadFields
+            ' returns.
+            Return Linq.Enumerable.Count(System.IO.File.ReadLines(Me.path))
+        End Get
+    End Property
+    ''' <summary>
+    ''' index is ignored. Each call reads the next record, so rows must be requested in order
+    ''' and once each. Returns Nothing at end of file.
+    ''' </summary>
+    Public Overrides Function row(ByVal index As Integer) As Object
+        row_array = csv_file.ReadFields
+        If row_array IsNot Nothing AndAlso row_array.Length > 0 Then
+            Return row_array
+        Else
+            Return Nothing
+        End If
+    End Function
+    Public Overrides Function cell_obj(ByVal col As Integer) As Object
+        ' Empty fields become DBNull, the same as blank cells in the Excel importers.
+        If String.IsNullOrEmpty(row_array(col)) Then
+            Return DBNull.Value
+        Else
+            Return row_array(col)
+        End If
+    End Function
+    Public Overrides Function cell_str(ByVal col As Integer) As String
+        Return row_array(col)
+    End Function
+    Public Overrides Sub clear()
+        If csv_file IsNot Nothing Then
+            csv_file.Dispose()
+        End If
+        csv_file = Nothing
+    End Sub
+End Class
