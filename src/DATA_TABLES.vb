@@ -589,7 +589,7 @@ Public NotInheritable Class DATA_TABLES
     ''' columns, then IS_ORDER columns. Rows where all requested columns are null are removed. At
     ''' least one requested non-key column must exist, or the null filter is invalid.
     ''' </summary>
-    Public Shared Function get_columns_from_table(ByRef source_table As DataTable, table_name As String, columns() As String) As DataTable
+    Public Shared Function get_columns_from_table(ByRef source_table As DataTable, table_name As String, ParamArray columns() As String) As DataTable
         Dim new_datatable As DataTable = Nothing
         Dim dc_source_column As DataColumn
         Dim new_primary_key() As DataColumn = New DataColumn() {}

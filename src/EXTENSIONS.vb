@@ -34,4 +34,29 @@ Module EXTENSIONS
         original = newArray
     End Sub
 
+    ''' <summary>
+    ''' Copies every entry of the source; a key already in the destination keeps its value unless
+    ''' replace_existing_properties is True.
+    ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Sub CopyPropertiesFrom(ByVal dest_propertiesdictionary As System.Collections.IDictionary, ByVal source_propertiesdictionary As System.Collections.IDictionary, Optional ByVal replace_existing_properties As Boolean = False)
+        For Each kvp As System.Collections.DictionaryEntry In source_propertiesdictionary
+            If replace_existing_properties OrElse Not dest_propertiesdictionary.Contains(kvp.Key) Then
+                dest_propertiesdictionary(kvp.Key) = kvp.Value
+            End If
+        Next
+    End Sub
+
+    <System.Runtime.CompilerServices.Extension()>
+    Public Sub ForEach(Of T)(ByVal source As IEnumerable(Of T), ByVal action As Action(Of T))
+        For Each item In source
+            action(item)
+        Next
+    End Sub
+
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function get_columns_from_table(ByVal source_table As DataTable, table_name As String, ParamArray columns() As String) As DataTable
+        Return DATA_TABLES.get_columns_from_table(source_table, table_name, columns)
+    End Function
+
 End Module
