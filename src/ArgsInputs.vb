@@ -25,7 +25,7 @@ Public Class ArgsInputs
         Get
             ' The country table is re-read on every access. A duplicate CODE makes ToDictionary
             ' throw.
-            Dim countrycod As New SortedDictionary(Of String, Short)(DATA_BASE.get_datatable("SELECT * FROM A_COUNTRY", sqlce_con, "A_COUNTRY", Nothing, False).Rows.Cast(Of DataRow).ToDictionary(Function(x) CStr(x("CODE")), Function(y) CShort(y("COUNTRY_ID"))))
+            Dim countrycod As New SortedDictionary(Of String, Short)(DATA_BASE.get_datatable("SELECT * FROM A_COUNTRY", BASE.sqlce_con, "A_COUNTRY", Nothing, False).Rows.Cast(Of DataRow).ToDictionary(Function(x) CStr(x("CODE")), Function(y) CShort(y("COUNTRY_ID"))))
             Dim cnt As Short = 0
             ' The first argument that matches a code wins. Arguments are trimmed and upper-cased,
             ' so only upper-case codes can match. No match gives 0.

@@ -144,10 +144,10 @@ Public Class BatchRun
             PROGRESS.Reset()
 
             If Not BASE.tA_COUNTRY.Rows.Find(Me.argsInputs.CountryId) Is Nothing Then
-                PROJECT.create(Me.argsInputs.CountryId, RUN_MODE.Tier_Calc, TIER_TYPE.Tier_1, "Year")
+                PROJECT.create(Me.argsInputs.CountryId, RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year")
             Else
                 ' A country id not found in tA_COUNTRY falls back to the fixed id 117.
-                PROJECT.create(Convert.ToInt16(117), RUN_MODE.Tier_Calc, TIER_TYPE.Tier_1, "Year")
+                PROJECT.create(Convert.ToInt16(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year")
             End If
 
             ' All years are registered first. The loop then selects each one to set its flags and
@@ -192,7 +192,7 @@ Public Class BatchRun
                 selectedPollutants = BASE.tA_POLLUTANT.Select("POLLUTANT_ID <> 4", "NAME ASC").Cast(Of DataRow)().Select(Function(x) Convert.ToInt16(x("POLLUTANT_ID"))).ToArray()
 
                 factors = New worker_table_export_years(
-                                        EXPORT_TYPE.Average_Emission_Rate,
+                                        EXPORT_TYPE.EMISSIONS,
                                         Me.importer.Years.ToArray(),
                                         selectedPollutants)
 
@@ -219,11 +219,11 @@ Public Class BatchRun
                                                                                                                              End Function)) + ")", "NAME ASC").Cast(Of DataRow)().Select(Function(x) Convert.ToInt16(x("POLLUTANT_ID"))).ToArray()
 
                 breakdown = New worker_table_export_years(
-                    EXPORT_TYPE.CH4_Breakdown,
+                    EXPORT_TYPE.ENERGY_BREAKDOWN,
                     Me.importer.Years.ToArray(),
                     selectedPollutants,
-                    New Short() {EMISSION_FUEL_RATES.PROJECTNOTVALID},
-                    New Short() {EMISSION_FUEL_RATES.PROJECTNOTVALID})
+                    New Short() {&H7FFFS},
+                    New Short() {&H7FFFS})
                 breakdown.file_path = Me.exporterBreakdown.GetRealExportPath()
                 breakdown.file_type_table = EXPORT_TABLE_TYPE.EXCEL_2010
                 breakdown.Init()

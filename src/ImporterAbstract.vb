@@ -32,7 +32,7 @@ Public MustInherit Class ImporterAbstract
         For Each vehRow As DataRow In BASE.tB_VEHICLES.Rows
             ' Secondary bifuel rows are skipped so each label set maps to one vehicle. Adding the
             ' same four labels twice would break the primary key.
-            If bf.type(vehRow) = BIFUEL_TYPE.SECONDARY Then Continue For
+            If bf.get_type(vehRow) = BIFUEL_TYPE.SECONDARY Then Continue For
             drow = dtVehsLabels.NewRow
             drow("CATEGORY_ID") = BASE.tA_CATEGORY.Rows.Find(vehRow("CATEGORY_ID"))("NAME")
             drow("FUEL_LABEL_ID") = BASE.tA_FUEL_LABEL.Rows.Find(vehRow("FUEL_LABEL_ID"))("NAME")

@@ -274,7 +274,7 @@ Class calc_emissions_EC
             End If
             For Each mId As MODES In [Enum].GetValues(GetType(MODES)).Cast(Of MODES).Where(Function(z) Not z.Equals(MODES.NONE))
                 'get LUBE for the active vehicle, emission, mode, pollutant
-                baseVal = GetCalcEmissions(mEid, mId, POLLUTANTS.LUBE)
+                baseVal = GetCalcEmissions(mEid, mId, POLLUTANTS.LC)
                 If Not baseVal.HasValue Then
                     Continue For
                 End If

@@ -5,7 +5,7 @@
 Class calc_emissions_nonex_PM : Inherits calc_emissions_base
 
     Sub New(vehicle As vehicle)
-        MyBase.New(vehicle, EMISSIONS.NONEX_PM)
+        MyBase.New(vehicle, EMISSIONS.TYRE)
     End Sub
 
     Friend Overrides Sub calc()

@@ -84,7 +84,7 @@ Friend Class calc_factors_cold
                 ' data_row is still the row the matching loop stopped on with Exit For, so the
                 ' chosen range's coefficients are used.
                 result = equation_result(avg_speed, tmp_avg, data_row)
-                If result < 1 AndAlso vehicle.euro_number >= EURO_STANDARDS.I AndAlso p_cold <> POLLUTANTS_COLD.PM Then
+                If result < 1 AndAlso vehicle.euro_number >= VEH_EURO_NUMBER.EURO_1 AndAlso p_cold <> POLLUTANTS_COLD.PM Then
                     If Not vehicle.fuel.id = FUELS.DIESEL Then result = 1
                 End If
 

@@ -515,9 +515,9 @@ Class calc_factors_evap : Inherits kernel_base_veh
                 Select Case vehicle.segment_id
                     ' Relies on the SEGEMENTS order for the range. A Euro number outside the
                     ' listed cases leaves m_perm_fluor unchanged.
-                    Case SEGEMENTS.MOPEDS_2_STROKE To SEGEMENTS.MOTORCYCLES_2_STROKE
+                    Case SEGEMENTS.MOPEDS_2_STROKE_50 To SEGEMENTS.MOTORCYCLES_2_STROKE_50
                         Select Case vehicle.euro_number
-                            Case VEH_EURO_NUMBER.EURO_0 To VEH_EURO_NUMBER.EURO_4
+                            Case VEH_EURO_NUMBER.CONVENTIONAL To VEH_EURO_NUMBER.EURO_4
                                 m_perm_fluor = 0.075
                             Case VEH_EURO_NUMBER.EURO_5
                                 m_perm_fluor = 0.0218
@@ -530,7 +530,7 @@ Class calc_factors_evap : Inherits kernel_base_veh
                         m_perm_fluor = 0.0609
                     Case SEGEMENTS.ATV_QUAD
                         Select Case vehicle.euro_number
-                            Case VEH_EURO_NUMBER.EURO_0 To VEH_EURO_NUMBER.EURO_4
+                            Case VEH_EURO_NUMBER.CONVENTIONAL To VEH_EURO_NUMBER.EURO_4
                                 m_perm_fluor = 0.22
                             Case VEH_EURO_NUMBER.EURO_5
                                 m_perm_fluor = 0.0638

@@ -129,7 +129,7 @@ Class calc_fuel_effect
 
                 End Select
 
-            Case VEH_CATS.HDV, VEH_CATS.BUS
+            Case VEH_CATS.HD, VEH_CATS.BUS
                 Select Case POLLUTANT_ID
                     Case POLLUTANTS.CO
                         rvp = 2.24407 - 0.0011 * density + 0.00007 * DSL_PCA - 0.00768 * DSL_CN - 0.00087 * DSL_T95

@@ -628,13 +628,13 @@ Public Class copert_grid
         Me.grid_data.delete_values(grid_view.GetSelectedCells)
     End Sub
 
-    Public Sub hide_columns(ByVal col_names As String())
+    Public Sub hide_columns(ByVal ParamArray col_names As String())
         For Each col_name As String In col_names
             Me.grid_format_columns.hide_column(col_name)
         Next
     End Sub
 
-    Public Sub show_columns(ByVal col_names As String())
+    Public Sub show_columns(ByVal ParamArray col_names As String())
         For Each col_name As String In col_names
             Me.grid_format_columns.show_column(col_name)
         Next

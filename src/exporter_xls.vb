@@ -484,7 +484,7 @@ Public Class exporter_xls
         ' Orchid serves only as a palette slot. Its RGB value is replaced below with the box font
         ' colour.
         font.Color = HSSFColor.Orchid.Index
-        font.Boldweight = HSSFFont.BOLDWEIGHT_BOLD
+        font.IsBold = True
         font.FontName = file_fond
 
         'Set the fonts of runs in the instantiated HSSFRichTextString

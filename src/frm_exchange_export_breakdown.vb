@@ -106,7 +106,7 @@ Public Class frm_exchange_export_breakdown
 
         If xsf.ShowDialog() = DialogResult.Cancel Then Return
 
-        Dim btd_exp As New worker_table_export_years(EXPORT_TYPE.BREAKDOWN_YEARS, years, data, modes, emissions)
+        Dim btd_exp As New worker_table_export_years(EXPORT_TYPE.ENERGY_BREAKDOWN, years, data, modes, emissions)
         ' The path and file type must be set before Init is called.
         btd_exp.file_path = xsf.FileName
         btd_exp.file_type_table = type

@@ -88,7 +88,7 @@ Public Class frm_exchange_export_factors
         End With
 
         ' init exchange worker
-        Dim exchange_worker As New worker_table_export_years(EXPORT_TYPE.FACTORS_YEAR, chosen_years, chosen_pollutants)
+        Dim exchange_worker As New worker_table_export_years(EXPORT_TYPE.FACTORS, chosen_years, chosen_pollutants)
         exchange_worker.file_path = save_file.FileName   'get file name from dialog
         exchange_worker.file_type_table = export_file_type   'init export excel type
         exchange_worker.Init()

@@ -93,7 +93,7 @@ Public Class frm_exchange_export_input
             ' Cancelling leaves the form open with its selections unchanged.
             If .ShowDialog = DialogResult.Cancel Then Return
         End With
-        export = New worker_table_export_years(EXPORT_TYPE.input_data, years, data)
+        export = New worker_table_export_years(EXPORT_TYPE.INPUT, years, data)
         export.file_path = save.FileName
         export.file_type_table = exp_table_type
         export.Init()

@@ -94,7 +94,7 @@ Public Class frm_exchange_export_results
             .FileName = export_name & "." & ext
             ' The dialog stays open if the save box is cancelled, so the ticks are kept.
             If Not .ShowDialog() = Windows.Forms.DialogResult.Cancel Then
-                Dim worker As New worker_table_export_years(EXPORT_TYPE.BATCH, years, pollutants, modes, emissions)
+                Dim worker As New worker_table_export_years(EXPORT_TYPE.EMISSIONS, years, pollutants, modes, emissions)
                 worker.file_path = d_save.FileName
                 worker.file_type_table = con_type
                 worker.Init()

@@ -24,7 +24,7 @@ Public Class frm_exchange_import_input
 
             ' The item value is the column name, which is passed to the import worker; the caption
             ' with its unit is only for display.
-            Me.check_data.Items.Add(col.ColumnName, col.caption_one_row_unit(""), CheckState.Unchecked, True)
+            Me.check_data.Items.Add(col.ColumnName, col.get_caption_one_row_unit(""), CheckState.Unchecked, True)
         Next
 
         Call Me.ReCalc(True)

@@ -6,7 +6,7 @@ Partial Friend Class frm_fuel_balance_result
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        BASE_TABLE = PROJECT.tH_FUEL()
+        BASE_TABLE = PROJECT.tH_FUEL
     End Sub
     Private Sub frm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Only a base table is bound, and nothing on this form calls submit.

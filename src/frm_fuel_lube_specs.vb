@@ -9,8 +9,8 @@ Partial Friend Class frm_fuel_lube_specs
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        BASE_TABLE = BASE.tC_PARAMS_LUBE_SPECS()
-        PROJ_TABLE = PROJECT.tE_PARAMS_LUBE_SPECS()
+        BASE_TABLE = BASE.tC_PARAMS_LUBE_SPECS
+        PROJ_TABLE = PROJECT.tE_PARAMS_LUBE_SPECS
     End Sub
     Private Sub frm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         copert_grid.base_table() = BASE_TABLE

@@ -9,8 +9,8 @@ Partial Friend Class frm_params_beta_cor
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        BASE_TABLE = BASE.tC_PARAMS_BETA_COR()
-        PROJ_TABLE = PROJECT.tE_PARAMS_BETA_COR()
+        BASE_TABLE = BASE.tC_PARAMS_BETA_COR
+        PROJ_TABLE = PROJECT.tE_PARAMS_BETA_COR
     End Sub
     Private Sub frm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         copert_grid.base_table() = BASE_TABLE

@@ -7,7 +7,7 @@ Partial Friend Class frm_properties_trip
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        BASE_TABLE = BASE.tC_INPUT_TRIP()
+        BASE_TABLE = BASE.tC_INPUT_TRIP
         PROJ_TABLE = PROJECT.tE_INPUT_TRIP
     End Sub
     Private Sub frm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -121,7 +121,7 @@ Public Class vehicle
         ' The fuel-balance mileage replaces the project/base value only if the active year uses
         ' fuel balance, a balance row exists and MILEAGE_FB is not null. Mode shares are never
         ' overridden.
-        If COPERT.active_year.fuel_balance Then
+        If PROJECT.active_year.fuel_balance Then
             If data_row_fuel_balance IsNot Nothing Then
                 If Not data_row_fuel_balance("MILEAGE_FB") Is DBNull.Value Then
                     _mileageA = data_row_fuel_balance("MILEAGE_FB")
@@ -156,7 +156,7 @@ Public Class vehicle
             ' This uses the same fuel-balance override rule as mileageByMode, but with
             ' FLEET_MILEAGE_FB.
             Dim _mileageA As Double = row_funcs.get_proj_value(data_row_input_veh_BASE, data_row_input_veh_fleet_PROJ, "FLEET_MILEAGE", DataRowVersion.Original)
-            If COPERT.active_year.fuel_balance Then
+            If PROJECT.active_year.fuel_balance Then
                 If data_row_fuel_balance IsNot Nothing Then
                     If Not data_row_fuel_balance("FLEET_MILEAGE_FB") Is DBNull.Value Then
                         _mileageA = data_row_fuel_balance("FLEET_MILEAGE_FB")
@@ -350,7 +350,7 @@ Public Class vehicle
 
                 ' A non-null fuel-balance share takes precedence over the project/base share, but
                 ' the latter is still read first.
-                If COPERT.active_year.fuel_balance Then
+                If PROJECT.active_year.fuel_balance Then
                     If data_row_fuel_balance IsNot Nothing AndAlso Not data_row_fuel_balance("1_BIFUEL_PERC_FB") Is DBNull.Value Then
                         Return data_row_fuel_balance("1_BIFUEL_PERC_FB")
                     End If
@@ -360,7 +360,7 @@ Public Class vehicle
             ElseIf bifuel_type = BIFUEL_TYPE.SECONDARY Then
                 Dim val As Double = row_funcs.get_proj_value(data_row_input_veh_bifuels_BASE, data_row_input_veh_bifuels_PROJ, "2_BIFUEL_PERC", DataRowVersion.Original)
 
-                If COPERT.active_year.fuel_balance Then
+                If PROJECT.active_year.fuel_balance Then
                     If data_row_fuel_balance IsNot Nothing AndAlso Not data_row_fuel_balance("2_BIFUEL_PERC_FB") Is DBNull.Value Then
                         Return data_row_fuel_balance("2_BIFUEL_PERC_FB")
                     End If

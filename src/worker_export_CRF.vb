@@ -15,7 +15,7 @@ Public Class worker_export_CRF
 
 
     Public Sub New(exportYears As Short(), crfIds As Short(), filePath As String, clearAll As Boolean)
-        MyBase.New("Exporting", True, PROGRES_TYPE.MDI, "")
+        MyBase.New("Exporting", True, PROGRES_TYPE.EXPORT_CRF, "")
         Me.exportYears = exportYears
         Me.crfIds = crfIds
         Me.filePath = filePath

@@ -8,7 +8,7 @@ Public Class worker_pivot_export
     Public pivot_control As DevExpress.XtraPivotGrid.PivotGridControl
     Public IS_SINGLE_YEAR As Boolean
     Public Sub New()
-        MyBase.New("Exporting", True, PROGRES_TYPE.SINGLE_THREAD, "")
+        MyBase.New("Exporting", True, PROGRES_TYPE.EXPORT_PIVOT, "")
     End Sub
 
     Protected Overrides Sub BackworkerDoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)

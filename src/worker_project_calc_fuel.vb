@@ -16,7 +16,7 @@ Public Class worker_project_calc_fuel
     ''' first_run is passed to fuel_balance.step_2 after every vehicle has been processed.
     ''' </summary>
     Public Sub New(Optional first_run As Boolean = False)
-        MyBase.New("Fuel balance", True, PROGRES_TYPE.PROJECT_CALC_FUEL)
+        MyBase.New("Fuel balance", True, PROGRES_TYPE.PROJECT_CALC_FUEL_BALANCE)
         Me.first_run = first_run
     End Sub
 

@@ -26,7 +26,7 @@ Public Class worker_table_export_years
     ''' emission filter is set.
     ''' </summary>
     Public Sub New(exportType As EXPORT_TYPE, yearsUsed As Short(), exportCols As String())
-        MyBase.New("Exporting", True, PROGRES_TYPE.INPUT_EXPORT_IMPORT, "")
+        MyBase.New("Exporting", True, PROGRES_TYPE.EXPORT_TABLE_YEARS_INPUT, "")
         _yearsUsed = yearsUsed
         _exportCols = exportCols
         _modesUsed = Nothing
@@ -39,7 +39,7 @@ Public Class worker_table_export_years
     ''' through, totals included.
     ''' </summary>
     Public Sub New(exportType As EXPORT_TYPE, yearsUsed As Short(), exportPols As Short())
-        MyBase.New("Exporting", True, PROGRES_TYPE.EMISSIONS_CALC_EXPORT_IMPORT, "")
+        MyBase.New("Exporting", True, PROGRES_TYPE.EXPORT_TABLE_YEARS_RESUTLS, "")
         _yearsUsed = yearsUsed
         _exportPols = exportPols
         _exportType = exportType
@@ -54,7 +54,7 @@ Public Class worker_table_export_years
     ''' total needs &amp;H7FFF in the matching array.
     ''' </summary>
     Public Sub New(exportType As EXPORT_TYPE, yearsUsed As Short(), exportPols As Short(), modesUsed As Short(), emisionsUsed As Short())
-        MyBase.New("Exporting", True, PROGRES_TYPE.EMISSIONS_CALC_EXPORT_IMPORT, "")
+        MyBase.New("Exporting", True, PROGRES_TYPE.EXPORT_TABLE_YEARS_RESUTLS, "")
         _exportType = exportType
         _yearsUsed = yearsUsed
         _exportPols = exportPols

@@ -7,7 +7,7 @@ Public Class worker_table_import_years
     Private ReadOnly import_coder As export_import_coder = New export_import_coder
 
     Sub New(ByVal years_used() As Short, ByVal cols_used() As String)
-        MyBase.New("Importing", True, COPERT.PROGRES_TYPE.D)
+        MyBase.New("Importing", True, COPERT.PROGRES_TYPE.IMPORT_TABLE_YEARS)
         Me.years_used = years_used
         ' This sorts the caller's array in place, since the field refers to the same array. Years
         ' are then always handled in ascending order.
