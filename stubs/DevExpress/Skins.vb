@@ -1,5 +1,5 @@
-' Stand-in for the UI library's Skins namespace (DevExpress.Skins), which no registry serves.
-' Declarations only so far; members come with the jobs that need them.
+' Stand-in for the UI library's Skins namespace (DevExpress.Skins), which no registry serves: the
+' group caption painter that the program subclasses, with the layout helpers it calls.
 
 Namespace DevExpress.Skins
     Public Interface ISkinProvider

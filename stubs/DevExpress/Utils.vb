@@ -1,12 +1,47 @@
-' Stand-in for the UI library's Utils namespace (DevExpress.Utils), which no registry serves.
-' Declarations only so far; members come with the jobs that need them.
+' Stand-in for the UI library's Utils namespace (DevExpress.Utils), which no registry serves:
+' appearance objects (font, colours, text options) that the stand-in controls apply, and the
+' small option types and enums the program names.
 
 Namespace DevExpress.Utils
     Public Class AppearanceObject
-        Public Property Font As Font = Control.DefaultFont
-        Public Property ForeColor As Color = Color.Empty
-        Public Property BackColor As Color = Color.Empty
-        Public Property BackColor2 As Color = Color.Empty
+        Private _font As Font = Control.DefaultFont, _fontSet As Boolean, _fore, _back, _back2 As Color
+        ''' <summary>Raised when a font, colour or text option is set, so the owning control applies it.</summary>
+        Public Event Changed As EventHandler
+        Public Sub New()
+            AddHandler TextOptions.Changed, Sub() RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+        Public Property Font As Font
+            Get
+                Return _font
+            End Get
+            Set(value As Font)
+                _font = value : _fontSet = True : RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Public Property ForeColor As Color
+            Get
+                Return _fore
+            End Get
+            Set(value As Color)
+                _fore = value : RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Public Property BackColor As Color
+            Get
+                Return _back
+            End Get
+            Set(value As Color)
+                _back = value : RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Public Property BackColor2 As Color
+            Get
+                Return _back2
+            End Get
+            Set(value As Color)
+                _back2 = value : RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
         Public ReadOnly Property Options As New AppearanceOptions()
         Public ReadOnly Property TextOptions As New TextOptions()
         Public Function GetStringFormat(Optional options As TextOptions = Nothing) As StringFormat
@@ -25,6 +60,12 @@ Namespace DevExpress.Utils
                 cache.Graphics.FillRectangle(b, bounds)
             End Using
         End Sub
+        ''' <summary>Gives a control the font and colours that were set here; unset ones are left alone.</summary>
+        Friend Sub ApplyTo(c As Control)
+            If _fontSet AndAlso _font IsNot Nothing Then c.Font = _font
+            If Not _fore.IsEmpty Then c.ForeColor = _fore
+            If Not _back.IsEmpty Then c.BackColor = _back
+        End Sub
     End Class
     Public Class AppearanceOptions
         Public Property UseFont As Boolean
@@ -33,9 +74,32 @@ Namespace DevExpress.Utils
         Public Property UseTextOptions As Boolean
     End Class
     Public Class TextOptions
-        Public Property HAlignment As HorzAlignment = HorzAlignment.Default
-        Public Property VAlignment As VertAlignment = VertAlignment.Default
-        Public Property WordWrap As WordWrap = WordWrap.Default
+        Private _h As HorzAlignment, _v As VertAlignment, _wrap As WordWrap
+        Friend Event Changed As EventHandler
+        Public Property HAlignment As HorzAlignment
+            Get
+                Return _h
+            End Get
+            Set(value As HorzAlignment)
+                _h = value : RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Public Property VAlignment As VertAlignment
+            Get
+                Return _v
+            End Get
+            Set(value As VertAlignment)
+                _v = value : RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Public Property WordWrap As WordWrap
+            Get
+                Return _wrap
+            End Get
+            Set(value As WordWrap)
+                _wrap = value : RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
         Public Function GetStringFormat() As StringFormat
             Dim f As New StringFormat()
             f.Alignment = If(HAlignment = HorzAlignment.Center, StringAlignment.Center, If(HAlignment = HorzAlignment.Far, StringAlignment.Far, StringAlignment.Near))
@@ -43,12 +107,24 @@ Namespace DevExpress.Utils
             If WordWrap <> WordWrap.Wrap Then f.FormatFlags = StringFormatFlags.NoWrap
             Return f
         End Function
+        ''' <summary>The alignment as a WinForms ContentAlignment; default is top left as in a label.</summary>
+        Friend Function ContentAlignment() As ContentAlignment
+            Dim col = If(_h = HorzAlignment.Center, 1, If(_h = HorzAlignment.Far, 2, 0))
+            Dim row = If(_v = VertAlignment.Center, 1, If(_v = VertAlignment.Bottom, 2, 0))
+            Return CType(1 << (row * 4 + col), ContentAlignment)
+        End Function
     End Class
     Public Class DXMouseEventArgs
         Inherits Global.System.Windows.Forms.MouseEventArgs
         Public Sub New(e As MouseEventArgs)
             MyBase.New(e.Button, e.Clicks, e.X, e.Y, e.Delta)
         End Sub
+        ''' <summary>Set by a handler to stop the control's own handling of the mouse event.</summary>
+        Public Property Handled As Boolean
+        Public Shared Function GetMouseArgs(e As EventArgs) As DXMouseEventArgs
+            If TypeOf e Is DXMouseEventArgs Then Return DirectCast(e, DXMouseEventArgs)
+            Return New DXMouseEventArgs(If(TryCast(e, MouseEventArgs), New MouseEventArgs(Control.MouseButtons, 0, 0, 0, 0)))
+        End Function
     End Class
     Public Enum DefaultBoolean
         [Default]
@@ -69,6 +145,10 @@ Namespace DevExpress.Utils
         [Far]
     End Enum
     Public Class KeyShortcut
+        Public Sub New(key As Keys)
+            Me.Key = key
+        End Sub
+        Public ReadOnly Property Key As Keys
     End Class
     Public Class SerializableAppearanceObject
         Inherits Global.DevExpress.Utils.AppearanceObject

@@ -1,11 +1,19 @@
-' Stand-in for the UI library's XtraTab namespace (DevExpress.XtraTab), which no registry serves.
-' Declarations only so far; members come with the jobs that need them.
+' Stand-in for the UI library's tab control (DevExpress.XtraTab), which no registry serves:
+' XtraTabControl is a TabControl and XtraTabPage a TabPage.
 
 Namespace DevExpress.XtraTab
     Public Class XtraTabControl
-        Inherits Global.System.Windows.Forms.Control
+        Inherits TabControl
+        Public Property SelectedTabPage As XtraTabPage
+            Get
+                Return TryCast(SelectedTab, XtraTabPage)
+            End Get
+            Set(value As XtraTabPage)
+                SelectedTab = value
+            End Set
+        End Property
     End Class
     Public Class XtraTabPage
-        Inherits Global.System.Windows.Forms.Control
+        Inherits TabPage
     End Class
 End Namespace
