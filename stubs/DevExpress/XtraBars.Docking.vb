@@ -146,17 +146,6 @@ Namespace DevExpress.XtraBars.Docking
     End Class
 End Namespace
 
-Namespace DevExpress.XtraEditors.ButtonPanel
-    Partial Public Interface IBaseButton
-        ReadOnly Property Properties As IButtonProperties
-    End Interface
-    Public Interface IButtonProperties
-        Property Caption As String
-        Property Checked As Boolean
-        Property Enabled As Boolean
-    End Interface
-End Namespace
-
 Namespace DevExpress.XtraBars.Docking2010
     Public Enum ButtonStyle
         [CheckButton]
