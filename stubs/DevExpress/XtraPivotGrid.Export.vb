@@ -32,6 +32,7 @@ Namespace DevExpress.XtraPivotGrid
         End Function
 
         Public Sub ExportToXlsx(filePath As String, options As DevExpress.XtraPrinting.XlsxExportOptions)
+            IO.File.Delete(filePath)
             Using p As New OfficeOpenXml.ExcelPackage(New IO.FileInfo(filePath))
                 Dim ws = p.Workbook.Worksheets.Add(If(options.SheetName <> "", options.SheetName, "Sheet1"))
                 Dim t = ExportTable()

@@ -65,7 +65,7 @@ Namespace DevExpress.XtraPivotGrid
         Private rowF, colF, dataF As New List(Of PivotGridField)
         Friend RowItems As New List(Of Node), DataCols As New List(Of DataCol)
         Private cellMap As New Dictionary(Of Long, List(Of Rec))
-        Private vals As Object(,), texts As String(,), heads As String()()
+        Private vals As Object(,), texts As String(,), heads As String()() = {}
 
         Public Sub New()
             Fields = New PivotGridFieldCollection(Me)
@@ -74,11 +74,15 @@ Namespace DevExpress.XtraPivotGrid
                 .Dock = DockStyle.Fill : .VirtualMode = True : .ReadOnly = True : .AllowUserToAddRows = False
                 .AllowUserToDeleteRows = False : .AllowUserToResizeRows = False : .RowHeadersVisible = False
                 .SelectionMode = DataGridViewSelectionMode.CellSelect : .ClipboardCopyMode = DataGridViewClipboardCopyMode.Disable
-                .BackgroundColor = SystemColors.Window : .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize
+                .BackgroundColor = SystemColors.Window : .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
                 .ColumnHeadersDefaultCellStyle.WrapMode = DataGridViewTriState.True
                 .ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             End With
-            AddHandler Grid.CellValueNeeded, Sub(s, e) e.Value = If(e.ColumnIndex < HeadCols, heads(e.RowIndex)(e.ColumnIndex), texts(e.RowIndex, e.ColumnIndex - HeadCols))
+            AddHandler Grid.CellValueNeeded,
+                Sub(s, e)
+                    If e.RowIndex >= heads.Length Then Return
+                    If e.ColumnIndex < HeadCols Then e.Value = heads(e.RowIndex)(e.ColumnIndex) Else If e.ColumnIndex - HeadCols < texts.GetLength(1) Then e.Value = texts(e.RowIndex, e.ColumnIndex - HeadCols)
+                End Sub
             AddHandler Grid.CellFormatting, AddressOf GridCellFormatting
             AddHandler Grid.MouseClick, Sub(s, e) OnMouseClick(Relay(Grid, e))
             AddHandler Grid.KeyDown, Sub(s, e) OnKeyDown(e)
@@ -224,7 +228,7 @@ Namespace DevExpress.XtraPivotGrid
             texts = New String(RowItems.Count - 1, DataCols.Count - 1) {}
             For ri = 0 To RowItems.Count - 1
                 For ci = 0 To DataCols.Count - 1
-                    Dim f = DataCols(ci).Field, j = Fields.IndexOf(f), sum As Double?
+                    Dim f = DataCols(ci).Field, j = Fields.IndexOf(f), sum As Double? = Nothing
                     If RowItems(ri).Type <> PivotGridValueType.GrandTotal OrElse rowF.Count = 0 OrElse f.Options.ShowGrandTotal Then
                         For Each r In CellRecs(ri, ci)
                             If r.V(j) IsNot Nothing AndAlso Not TypeOf r.V(j) Is String Then sum = sum.GetValueOrDefault() + Convert.ToDouble(r.V(j))
@@ -357,6 +361,8 @@ Namespace DevExpress.XtraPivotGrid
                 Grid.Columns.Add(New DataGridViewTextBoxColumn With {.HeaderText = ColumnHeader(dc), .SortMode = DataGridViewColumnSortMode.NotSortable})
             Next
             Grid.RowCount = RowItems.Count
+            Grid.ColumnHeadersHeight = (colF.Count + 1) * (Grid.Font.Height + 2) + 8
+            BestFit()
             For Each z In zones
                 For Each b In z.Key.Controls.OfType(Of Button).ToList()
                     b.Dispose()
@@ -492,37 +498,36 @@ Namespace DevExpress.XtraPivotGrid
         End Sub
 
         ''' <summary>
-        ''' A list of the field's values to tick (one at a time in radio mode); FieldFilterChanging may refuse the
-        ''' new selection.
+        ''' A list of the field's values to tick (in radio mode a tick applies that one value at once, otherwise OK
+        ''' applies the ticked ones); FieldFilterChanging may refuse the new selection.
         ''' </summary>
         Friend Sub ShowFilterPopup(f As PivotGridField)
             If f.Options.AllowFilter = DevExpress.Utils.DefaultBoolean.False Then Return
             Dim values = f.AllValues()
             values.Sort(Function(a, b) CompareValues(f, a, b, -1, -1))
-            Dim radio = f.Options.IsFilterRadioMode = DevExpress.Utils.DefaultBoolean.True, closing = False
-            Dim menu As New ContextMenuStrip()
-            Dim items = values.Select(Function(v) New ToolStripMenuItem(FieldText(f, v, PivotGridValueType.Value)) With {.Tag = v, .Checked = f.FilterValues.Passes(v)}).ToList()
-            Dim apply = Sub()
-                            Dim e As New PivotFieldFilterChangingEventArgs With {.Field = f, .Values = items.Where(Function(i) i.Checked).Select(Function(i) i.Tag).ToList()}
+            Dim radio = f.Options.IsFilterRadioMode = DevExpress.Utils.DefaultBoolean.True
+            Dim list As New CheckedListBox With {.CheckOnClick = True, .Dock = DockStyle.Fill, .IntegralHeight = False}
+            values.ForEach(Sub(v) list.Items.Add(FieldText(f, v, PivotGridValueType.Value), f.FilterValues.Passes(v)))
+            Dim popup As New ToolStripDropDown()
+            Dim apply = Sub(sel As List(Of Object))
+                            popup.Close()
+                            Dim e As New PivotFieldFilterChangingEventArgs With {.Field = f, .Values = sel}
                             RaiseEvent FieldFilterChanging(Me, e)
-                            If Not e.Cancel Then f.FilterValues.ValuesIncluded = If(e.Values.Count = values.Count, Nothing, e.Values.ToArray())
-                            closing = True
-                            menu.Close()
+                            If Not e.Cancel Then f.FilterValues.ValuesIncluded = If(sel.Count = values.Count, Nothing, sel.ToArray())
                         End Sub
-            For Each it In items
-                AddHandler it.Click, Sub(s, ev)
-                                         Dim i = CType(s, ToolStripMenuItem)
-                                         If radio Then items.ForEach(Sub(o) o.Checked = o Is i) : apply() Else i.Checked = Not i.Checked
-                                     End Sub
-                menu.Items.Add(it)
-            Next
+            AddHandler list.ItemCheck, Sub(s, e) If radio AndAlso e.NewValue = CheckState.Checked Then apply(New List(Of Object) From {values(e.Index)})
+            Dim panel As New Panel With {.Size = New Size(240, Math.Min(320, values.Count * 18 + 8) + If(radio, 0, 32))}
+            panel.Controls.Add(list)
             If Not radio Then
-                menu.Items.Add(New ToolStripSeparator())
-                menu.Items.Add("(Show all)", Nothing, Sub() items.ForEach(Sub(o) o.Checked = True))
-                menu.Items.Add("OK", Nothing, Sub() apply())
-                AddHandler menu.Closing, Sub(s, e) e.Cancel = Not closing AndAlso e.CloseReason = ToolStripDropDownCloseReason.ItemClicked
+                Dim bar As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 32, .FlowDirection = FlowDirection.RightToLeft}
+                Dim ok As New Button With {.Text = "OK"}, all As New Button With {.Text = "Show all"}
+                AddHandler ok.Click, Sub() apply(values.Where(Function(v, i) list.GetItemChecked(i)).ToList())
+                AddHandler all.Click, Sub() Enumerable.Range(0, values.Count).ToList().ForEach(Sub(i) list.SetItemChecked(i, True))
+                bar.Controls.AddRange({ok, all})
+                panel.Controls.Add(bar)
             End If
-            menu.Show(Cursor.Position)
+            popup.Items.Add(New ToolStripControlHost(panel) With {.AutoSize = False, .Size = panel.Size})
+            popup.Show(Cursor.Position)
         End Sub
 
         Friend Sub OnFilterChanged(f As PivotGridField)
