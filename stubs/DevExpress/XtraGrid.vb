@@ -1,158 +1,352 @@
-' Stand-in for the UI library's XtraGrid namespace (DevExpress.XtraGrid), which no registry serves.
-' Declarations only so far; members come with the jobs that need them.
+' Stand-in for the UI library's data grid (DevExpress.XtraGrid), which no registry serves.
+' GridControl hosts a DataGridView that does the real work: it binds the data source, edits,
+' sorts, selects and paints the cells. The main view (XtraGrid.Views.vb: GridView, BandedGridView)
+' maps the columns, bands, row handles (the row's index in the bound list, which is already
+' filtered and sorted), selection, focus, editors and events of the program onto it.
 
 Namespace DevExpress.XtraGrid
     Public Class GridControl
         Inherits Global.System.Windows.Forms.Control
-        Public Event ProcessGridKey(sender As Object, e As System.Windows.Forms.KeyEventArgs)
+        Implements Global.System.ComponentModel.ISupportInitialize, Global.DevExpress.XtraGrid.Helpers.IViewController
+        Public Const InvalidRowHandle As Integer = Integer.MinValue
+        Friend ReadOnly Dgv As GridDataView
+        Private view As Views.Base.BaseView, source As Object
+        Public ReadOnly Property ViewCollection As New List(Of Views.Base.BaseView)()
+        Public ReadOnly Property RepositoryItems As New List(Of Global.DevExpress.XtraEditors.Repository.RepositoryItem)()
+        Public ReadOnly Property EditorHelper As New Helpers.GridEditorHelper() Implements Helpers.IViewController.EditorHelper
+        ''' <summary>Raised for each key the grid gets, before KeyDown.</summary>
+        Public Event ProcessGridKey(sender As Object, e As KeyEventArgs)
+
+        Public Sub New()
+            SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or ControlStyles.UserPaint, True)
+            Dgv = New GridDataView(Me)
+            Controls.Add(Dgv)
+        End Sub
+        Public Property MainView As Views.Base.BaseView
+            Get
+                Return view
+            End Get
+            Set(value As Views.Base.BaseView)
+                If view Is value Then Return
+                view = value
+                If value IsNot Nothing Then value.GridControl = Me
+            End Set
+        End Property
+        ''' <summary>A DataTable, DataView or BindingSource; the view builds its columns from it when it has none.</summary>
+        Public Property DataSource As Object
+            Get
+                Return source
+            End Get
+            Set(value As Object)
+                source = value
+                If GView IsNot Nothing Then GView.OnDataSourceChanged()
+            End Set
+        End Property
+        Friend ReadOnly Property GView As Views.Grid.GridView
+            Get
+                Return TryCast(view, Views.Grid.GridView)
+            End Get
+        End Property
+        Protected Overrides Sub OnLayout(e As LayoutEventArgs)
+            MyBase.OnLayout(e)
+            Dim top = If(GView Is Nothing, 0, GView.GroupPanelHeight), bottom = If(GView Is Nothing, 0, GView.FooterHeight)
+            Dgv.SetBounds(0, top, Width, Math.Max(0, Height - top - bottom))
+        End Sub
+        Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            MyBase.OnPaint(e)
+            If GView IsNot Nothing Then GView.PaintPanels(e.Graphics)
+        End Sub
+        ''' <summary>The DataGridView takes the focus (Mono gives it to its parent when an edit is cancelled).</summary>
+        Protected Overrides Sub OnGotFocus(e As EventArgs)
+            MyBase.OnGotFocus(e)
+            Dgv.Focus()
+            If GView IsNot Nothing Then GView.EditEnded()
+        End Sub
+        Friend Sub GridKeyDown(e As KeyEventArgs)
+            OnKeyDown(e)
+        End Sub
+        Friend Function RaiseProcessGridKey(keyData As Keys) As Boolean
+            Dim e As New KeyEventArgs(keyData)
+            RaiseEvent ProcessGridKey(Me, e)
+            Return e.Handled
+        End Function
+        Public Sub BeginInit() Implements Global.System.ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements Global.System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
+    End Class
+
+    ''' <summary>The DataGridView inside a GridControl: passes mouse, key and paint events to the view first.</summary>
+    Friend Class GridDataView
+        Inherits DataGridView
+        Private ReadOnly grid As GridControl
+        Private keyRaised, charSuppressed As Boolean
+        Public Sub New(owner As GridControl)
+            grid = owner
+            DoubleBuffered = True
+            AutoGenerateColumns = False
+            AllowUserToAddRows = False
+            AllowUserToDeleteRows = False
+            AllowUserToOrderColumns = False
+            AllowUserToResizeRows = False
+            BorderStyle = BorderStyle.None
+            BackgroundColor = SystemColors.Window
+            ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing
+            RowHeadersWidth = 24
+            SelectionMode = DataGridViewSelectionMode.CellSelect
+            EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2
+        End Sub
+        ''' <summary>Raises the view's mouse event in grid control coordinates; True when the DataGridView must not handle it.</summary>
+        Private Function Mouse(kind As Integer, e As MouseEventArgs) As Boolean
+            Return grid.GView IsNot Nothing AndAlso grid.GView.RaiseMouse(kind, New MouseEventArgs(e.Button, e.Clicks, e.X + Left, e.Y + Top, e.Delta))
+        End Function
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            If Mouse(0, e) Then Return
+            Dim focused = CurrentCell
+            MyBase.OnMouseDown(e)
+            If grid.GView IsNot Nothing Then grid.GView.AfterMouseDown(New MouseEventArgs(e.Button, e.Clicks, e.X + Left, e.Y + Top, e.Delta), focused)
+        End Sub
+        Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
+            If Not Mouse(1, e) Then MyBase.OnMouseUp(e)
+        End Sub
+        Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
+            If Not Mouse(2, e) Then MyBase.OnMouseMove(e)
+        End Sub
+        Protected Overrides Sub OnMouseDoubleClick(e As MouseEventArgs)
+            If Not Mouse(3, e) Then MyBase.OnMouseDoubleClick(e)
+        End Sub
+        ''' <summary>Every key first raises ProcessGridKey, then (while no cell is edited) the control's KeyDown; either can
+        ''' handle it. This is done here because Mono's DataGridView consumes Delete and the arrows before OnKeyDown.</summary>
+        Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
+            If msg.Msg = &H100 OrElse msg.Msg = &H104 Then
+                If grid.RaiseProcessGridKey(keyData) Then Return True
+                ' Mono commits on Enter and Tab without validating first: the value is validated here.
+                If IsCurrentCellInEditMode AndAlso ((keyData And Keys.KeyCode) = Keys.Enter OrElse (keyData And Keys.KeyCode) = Keys.Tab) Then
+                    If grid.GView IsNot Nothing AndAlso Not grid.GView.ValidateEditor() Then Return True
+                End If
+                If Not IsCurrentCellInEditMode Then
+                    Dim e As New KeyEventArgs(keyData)
+                    grid.GridKeyDown(e)
+                    charSuppressed = e.Handled OrElse e.SuppressKeyPress
+                    If e.Handled Then Return True
+                    keyRaised = True
+                End If
+            End If
+            Return MyBase.ProcessCmdKey(msg, keyData)
+        End Function
+        ''' <summary>The character and key-up of a key a handler took do not reach the grid (Mono would start editing).</summary>
+        Protected Overrides Function ProcessKeyEventArgs(ByRef m As Message) As Boolean
+            If charSuppressed AndAlso (m.Msg = &H101 OrElse m.Msg = &H102) Then Return True
+            Return MyBase.ProcessKeyEventArgs(m)
+        End Function
+        Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
+            If Not keyRaised Then grid.GridKeyDown(e)
+            keyRaised = False
+            If Not e.Handled Then MyBase.OnKeyDown(e)
+        End Sub
+        Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            MyBase.OnPaint(e)
+            If grid.GView IsNot Nothing Then grid.GView.PaintOver(e.Graphics)
+        End Sub
+    End Class
+
+    ''' <summary>Cell of a lookup column: its editor is a drop-down list, whose picked item gives the value (Mono's
+    ''' combo box cell would parse the shown text as the value).</summary>
+    Friend Class LookupCell
+        Inherits DataGridViewComboBoxCell
+        Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+            Return PickedValue(DataGridView)
+        End Function
+        Friend Shared Function PickedValue(d As DataGridView) As Object
+            Dim cb = TryCast(If(d Is Nothing, Nothing, d.EditingControl), ComboBox)
+            Return If(If(cb Is Nothing, Nothing, cb.SelectedValue), DBNull.Value)
+        End Function
     End Class
 End Namespace
 
 Namespace DevExpress.XtraGrid.Columns
     Public Enum FixedStyle
-        [Left]
         [None]
+        [Left]
         [Right]
     End Enum
+    Public Class FormatInfo
+        Public Property FormatType As Global.DevExpress.Utils.FormatType
+        Public Property FormatString As String = ""
+        ''' <summary>Text of a value: numeric formats apply to numbers ("#,##0.##" or "{0:0.0%}" style).</summary>
+        Public Function GetDisplayText(value As Object) As String
+            If value Is Nothing OrElse value Is DBNull.Value Then Return ""
+            If FormatType <> Global.DevExpress.Utils.FormatType.None AndAlso FormatString <> "" AndAlso TypeOf value Is IFormattable AndAlso Not TypeOf value Is Boolean Then
+                If FormatString.Contains("{") Then Return String.Format(FormatString, value)
+                Return DirectCast(value, IFormattable).ToString(FormatString, Nothing)
+            End If
+            Return Convert.ToString(value)
+        End Function
+    End Class
+    Public Class OptionsColumn
+        Public Property AllowEdit As Boolean = True
+        Public Property [ReadOnly] As Boolean
+    End Class
+
     Public Class GridColumn
+        Friend View As Views.Grid.GridView
+        Friend DgvColumn As DataGridViewColumn, DgvKind As Integer = -1, BoundType As Type
+        Private fCaption As String = "", fVisible As Boolean, fWidth As Integer = 75, fEdit As Global.DevExpress.XtraEditors.Repository.RepositoryItem
+        Public Property FieldName As String = ""
+        Public Property Tag As Object
+        Public Property UnboundType As Global.DevExpress.Data.UnboundColumnType
+        Public Property Fixed As FixedStyle
+        Public ReadOnly Property DisplayFormat As New FormatInfo()
+        Public ReadOnly Property AppearanceCell As New Global.DevExpress.Utils.AppearanceObject()
+        Public ReadOnly Property OptionsColumn As New OptionsColumn()
+        Public Property Caption As String
+            Get
+                Return fCaption
+            End Get
+            Set(value As String)
+                fCaption = If(value, "")
+                If DgvColumn IsNot Nothing Then DgvColumn.HeaderText = HeaderText
+            End Set
+        End Property
+        Friend ReadOnly Property HeaderText As String
+            Get
+                Return If(fCaption = "", FieldName, fCaption)
+            End Get
+        End Property
+        Public Property Visible As Boolean
+            Get
+                Return fVisible
+            End Get
+            Set(value As Boolean)
+                If fVisible = value Then Return
+                fVisible = value
+                If View IsNot Nothing Then View.LayoutDirty()
+            End Set
+        End Property
+        Friend Sub SetVisibleQuiet(value As Boolean)
+            fVisible = value
+        End Sub
+        ''' <summary>Position among the visible columns, -1 when hidden; setting it moves or hides the column.</summary>
+        Public Property VisibleIndex As Integer
+            Get
+                Return If(View Is Nothing, -1, View.VisibleColumns.IndexOf(Me))
+            End Get
+            Set(value As Integer)
+                If View Is Nothing Then fVisible = value >= 0 Else View.SetVisibleIndex(Me, value)
+            End Set
+        End Property
+        Public Property Width As Integer
+            Get
+                Return If(DgvColumn Is Nothing, fWidth, DgvColumn.Width)
+            End Get
+            Set(value As Integer)
+                fWidth = Math.Max(2, value)
+                If DgvColumn IsNot Nothing Then DgvColumn.Width = fWidth
+            End Set
+        End Property
+        Public ReadOnly Property VisibleWidth As Integer
+            Get
+                Return If(VisibleIndex >= 0, Width, 0)
+            End Get
+        End Property
+        Public Property ColumnEdit As Global.DevExpress.XtraEditors.Repository.RepositoryItem
+            Get
+                Return fEdit
+            End Get
+            Set(value As Global.DevExpress.XtraEditors.Repository.RepositoryItem)
+                fEdit = value
+                If View IsNot Nothing Then View.SyncColumns()
+            End Set
+        End Property
+        Public ReadOnly Property [ReadOnly] As Boolean
+            Get
+                Return OptionsColumn.ReadOnly OrElse (View IsNot Nothing AndAlso View.OptionsBehavior.ReadOnly)
+            End Get
+        End Property
+        Public ReadOnly Property ColumnType As Type
+            Get
+                Select Case UnboundType
+                    Case Global.DevExpress.Data.UnboundColumnType.Bound : Return If(BoundType, GetType(Object))
+                    Case Global.DevExpress.Data.UnboundColumnType.Integer : Return GetType(Integer)
+                    Case Global.DevExpress.Data.UnboundColumnType.Decimal : Return GetType(Decimal)
+                    Case Global.DevExpress.Data.UnboundColumnType.String : Return GetType(String)
+                    Case Global.DevExpress.Data.UnboundColumnType.Boolean : Return GetType(Boolean)
+                End Select
+                Return GetType(Object)
+            End Get
+        End Property
+        Public Sub BestFit()
+            If View IsNot Nothing Then View.BestFit(Me)
+        End Sub
+        ''' <summary>Text shown for a value: a lookup column shows the display member of the matching list row.</summary>
+        Friend Function FormatValue(value As Object) As String
+            Dim ri = TryCast(fEdit, Global.DevExpress.XtraEditors.Repository.RepositoryItemGridLookUpEdit)
+            Return If(ri Is Nothing, DisplayFormat.GetDisplayText(value), LookupText(ri, value))
+        End Function
+        ''' <summary>The display member of the lookup list's item whose value member is the key ("" when there is none).</summary>
+        Private Shared Function LookupText(ri As Global.DevExpress.XtraEditors.Repository.RepositoryItemGridLookUpEdit, key As Object) As String
+            If ri.DataSource Is Nothing OrElse key Is Nothing OrElse key Is DBNull.Value Then Return ""
+            Dim props = ListBindingHelper.GetListItemProperties(ri.DataSource)
+            Dim vp = props.Find(If(ri.ValueMember, ""), True), dp = If(props.Find(If(ri.DisplayMember, ""), True), vp)
+            If vp Is Nothing Then Return ""
+            For Each item In DirectCast(ListBindingHelper.GetList(ri.DataSource), IEnumerable)
+                If Convert.ToString(vp.GetValue(item)) = Convert.ToString(key) Then Return Convert.ToString(dp.GetValue(item))
+            Next
+            Return ""
+        End Function
+    End Class
+
+    ''' <summary>The view's columns; Item(fieldName) gives Nothing for an unknown field.</summary>
+    Public Class GridColumnCollection
+        Inherits System.Collections.ObjectModel.Collection(Of GridColumn)
+        Private ReadOnly view As Views.Grid.GridView
+        Friend Sub New(owner As Views.Grid.GridView)
+            view = owner
+        End Sub
+        Default Public Overloads ReadOnly Property Item(fieldName As String) As GridColumn
+            Get
+                Return Me.FirstOrDefault(Function(c) String.Equals(c.FieldName, fieldName, StringComparison.OrdinalIgnoreCase))
+            End Get
+        End Property
+        ''' <summary>Adds a hidden column bound to the field (or unbound, once UnboundType is set).</summary>
+        Public Function AddField(fieldName As String) As GridColumn
+            Dim c = view.CreateColumn()
+            c.FieldName = fieldName
+            Add(c)
+            Return c
+        End Function
+        Protected Overrides Sub InsertItem(index As Integer, item As GridColumn)
+            MyBase.InsertItem(index, item)
+            item.View = view
+            view.order.Add(item)
+            view.LayoutDirty()
+        End Sub
+        Protected Overrides Sub RemoveItem(index As Integer)
+            Dim c = Me(index)
+            MyBase.RemoveItem(index)
+            view.order.Remove(c)
+            c.View = Nothing
+            view.LayoutDirty()
+        End Sub
+        Protected Overrides Sub ClearItems()
+            For Each c In Me
+                c.View = Nothing
+            Next
+            MyBase.ClearItems()
+            view.order.Clear()
+            view.LayoutDirty()
+        End Sub
     End Class
 End Namespace
 
 Namespace DevExpress.XtraGrid.Helpers
     Public Interface IViewController
+        ReadOnly Property EditorHelper As GridEditorHelper
     End Interface
-End Namespace
-
-Namespace DevExpress.XtraGrid.Views.BandedGrid
-    Public Class BandHeaderCustomDrawEventArgs
-        Inherits Global.DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs
-    End Class
-    Public Class BandedGridColumn
-        Inherits Global.DevExpress.XtraGrid.Columns.GridColumn
-    End Class
-    Public Class BandedGridView
-        Inherits Global.DevExpress.XtraGrid.Views.Grid.GridView
-        Public Event CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
-        Public Event CellValueChanging(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
-        Public Event ColumnWidthChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.ColumnEventArgs)
-        Public Event CustomColumnDisplayText(sender As Object, e As DevExpress.XtraGrid.Views.Base.CustomColumnDisplayTextEventArgs)
-        Public Event CustomDrawBandHeader(sender As Object, e As DevExpress.XtraGrid.Views.BandedGrid.BandHeaderCustomDrawEventArgs)
-        Public Event CustomDrawColumnHeader(sender As Object, e As DevExpress.XtraGrid.Views.Grid.ColumnHeaderCustomDrawEventArgs)
-        Public Event CustomDrawEmptyForeground(sender As Object, e As DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)
-        Public Event CustomDrawFooter(sender As Object, e As DevExpress.XtraGrid.Views.Base.RowObjectCustomDrawEventArgs)
-        Public Event CustomDrawGroupPanel(sender As Object, e As DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)
-        Public Event CustomUnboundColumnData(sender As Object, e As DevExpress.XtraGrid.Views.Base.CustomColumnDataEventArgs)
-        Public Event DoubleClick(sender As Object, e As System.EventArgs)
-        Public Event InvalidRowException(sender As Object, e As DevExpress.XtraGrid.Views.Base.InvalidRowExceptionEventArgs)
-        Public Event InvalidValueException(sender As Object, e As DevExpress.XtraEditors.Controls.InvalidValueExceptionEventArgs)
-        Public Event MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs)
-        Public Event MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs)
-        Public Event MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs)
-        Public Event RowCellStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs)
-        Public Event SelectionChanged(sender As Object, e As DevExpress.Data.SelectionChangedEventArgs)
-        Public Event ShowingEditor(sender As Object, e As System.ComponentModel.CancelEventArgs)
-        Public Event ValidateRow(sender As Object, e As DevExpress.XtraGrid.Views.Base.ValidateRowEventArgs)
-        Public Event ValidatingEditor(sender As Object, e As DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventArgs)
-    End Class
-    Public Class GridBand
-        Inherits Global.System.ComponentModel.Component
-    End Class
-End Namespace
-
-Namespace DevExpress.XtraGrid.Views.BandedGrid.ViewInfo
-    Public Class BandedGridHitInfo
-        Inherits Global.DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo
-    End Class
-    Public Enum BandedGridHitTest
-        [Band]
-        [BandButton]
-        [Column]
-        [ColumnButton]
-        [EmptyRow]
-        [RowCell]
-    End Enum
-End Namespace
-
-Namespace DevExpress.XtraGrid.Views.Base
-    Public Class BaseView
-        Inherits Global.System.ComponentModel.Component
-    End Class
-    Public Class CellValueChangedEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-    Public Class ColumnEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-    Public Class ColumnView
-        Inherits Global.DevExpress.XtraGrid.Views.Base.BaseView
-    End Class
-    Public Class CustomColumnDataEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-    Public Class CustomColumnDisplayTextEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-    Public Class CustomDrawEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-    Public Class FocusedRowChangedEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-    Public Class GridCell
-    End Class
-    Public Class InvalidRowExceptionEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-    Public Class RowCellCustomDrawEventArgs
-        Inherits Global.DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs
-    End Class
-    Public Class RowObjectCustomDrawEventArgs
-        Inherits Global.DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs
-    End Class
-    Public Enum ScrollVisibility
-        [Always]
-        [Auto]
-        [Never]
-    End Enum
-    Public Enum ShowFilterPanelMode
-        [Never]
-    End Enum
-    Public Class ValidateRowEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-End Namespace
-
-Namespace DevExpress.XtraGrid.Views.Grid
-    Public Class ColumnHeaderCustomDrawEventArgs
-        Inherits Global.DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs
-    End Class
-    Public Enum GridMultiSelectMode
-        [CellSelect]
-    End Enum
-    Public Class GridView
-        Inherits Global.DevExpress.XtraGrid.Views.Base.ColumnView
-    End Class
-    Public Class RowCellStyleEventArgs
-        Inherits Global.System.EventArgs
-    End Class
-End Namespace
-
-Namespace DevExpress.XtraGrid.Views.Grid.Drawing
-    Public Class GridViewDrawArgs
-    End Class
-End Namespace
-
-Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
-    Public Class GridCellInfo
-    End Class
-    Public Class GridHitInfo
-    End Class
-    Public Enum GridHitTest
-        [Column]
-        [ColumnEdge]
-    End Enum
-    Public Class GridRowInfo
-    End Class
-    Public Class GridViewInfo
+    Public Class GridEditorHelper
+        ''' <summary>Draws a cell's text (viewInfo) at location within the cell bounds.</summary>
+        Public Sub DrawCellEdit(args As Global.DevExpress.XtraGrid.Views.Grid.Drawing.GridViewDrawArgs, editor As Object, viewInfo As Object, appearance As Global.DevExpress.Utils.AppearanceObject, location As Point)
+            appearance.DrawString(args.Cache, Convert.ToString(viewInfo), New Rectangle(location, args.Bounds.Size), appearance.Font, appearance.GetStringFormat())
+        End Sub
     End Class
 End Namespace
