@@ -168,7 +168,13 @@ Partial Friend Class frm_splash
     ''' the screen on each call.
     ''' </summary>
     Friend Sub UpdateFormDisplay(ByVal backgroundImage As Image)
-        Dim screenDc As System.IntPtr = frm_api.GetDC(IntPtr.Zero)
+        Dim screenDc As System.IntPtr
+        Try
+            screenDc = frm_api.GetDC(IntPtr.Zero)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' Without layered windows the labels show over the ordinary background.
+            Exit Sub
+        End Try
         Dim memDc As System.IntPtr = frm_api.CreateCompatibleDC(screenDc)
 
         Try

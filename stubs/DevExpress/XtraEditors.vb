@@ -54,6 +54,11 @@ Namespace DevExpress.XtraEditors
 
     Public Class PanelControl
         Inherits Panel
+        Implements ComponentModel.ISupportInitialize
+        Public Sub BeginInit() Implements ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ComponentModel.ISupportInitialize.EndInit
+        End Sub
         Public ReadOnly Property Appearance As New Utils.AppearanceObject()
         Public ReadOnly Property LookAndFeel As New LookAndFeel.UserLookAndFeel()
         Public Sub New()
@@ -74,6 +79,11 @@ Namespace DevExpress.XtraEditors
     Public Class GroupControl
         Inherits GroupBox
         Implements Utils.Drawing.IPanelControlOwner
+        Implements ComponentModel.ISupportInitialize
+        Public Sub BeginInit() Implements ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ComponentModel.ISupportInitialize.EndInit
+        End Sub
         Public ReadOnly Property AppearanceCaption As New Utils.AppearanceObject()
         Public ReadOnly Property LookAndFeel As New LookAndFeel.UserLookAndFeel()
         Public Sub New()
@@ -501,6 +511,11 @@ Namespace DevExpress.XtraEditors
     ''' <summary>A checked list of CheckedListBoxItems; disabled items keep their state when clicked.</summary>
     Public Class CheckedListBoxControl
         Inherits CheckedListBox
+        Implements ComponentModel.ISupportInitialize
+        Public Sub BeginInit() Implements ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ComponentModel.ISupportInitialize.EndInit
+        End Sub
         Private programmatic As Boolean
         Public Shadows ReadOnly Property Items As Controls.CheckedListBoxItemCollection
         Public Sub New()

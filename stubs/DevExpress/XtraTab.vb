@@ -4,6 +4,11 @@
 Namespace DevExpress.XtraTab
     Public Class XtraTabControl
         Inherits TabControl
+        Implements ComponentModel.ISupportInitialize
+        Public Sub BeginInit() Implements ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ComponentModel.ISupportInitialize.EndInit
+        End Sub
         Public Property SelectedTabPage As XtraTabPage
             Get
                 Return TryCast(SelectedTab, XtraTabPage)
