@@ -7,6 +7,7 @@ Public Class AppFixture
         VARS.IsConsoleApp = True
         ' The test host is not beside the program's files, the test assembly is.
         VARS.STARTUP_PATH = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        Workers.Messages.Clear()
         Dim loader As New AppLoader()
     End Sub
 End Class

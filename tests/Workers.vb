@@ -1,0 +1,32 @@
+''' <summary>
+''' Waits for the program's background workers and answers its message boxes as a user would,
+''' from a thread of its own, so that a box shown on any thread is answered.
+''' </summary>
+Public Module Workers
+    ''' <summary>The texts of the message boxes answered since the last Wait.</summary>
+    Public ReadOnly Messages As New List(Of String)
+    ''' <summary>The button that answers the next message boxes.</summary>
+    Public Answer As Windows.Forms.DialogResult = Windows.Forms.DialogResult.OK
+    Private ReadOnly answering As New Threading.Timer(AddressOf AnswerBoxes, Nothing, 100, 100)
+    Private ReadOnly answered As New HashSet(Of Windows.Forms.Form)
+
+    Public Sub Wait(Optional seconds As Integer = 300)
+        Dim start = DateTime.Now
+        Do
+            Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(20)
+            If (DateTime.Now - start).TotalSeconds > seconds Then Throw New TimeoutException("The workers did not finish.")
+        Loop Until VARS.backworker Is Nothing AndAlso PROJECT.workerChain Is Nothing
+        Windows.Forms.Application.DoEvents()
+    End Sub
+
+    Private Sub AnswerBoxes(state As Object)
+        For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray()
+            If f.GetType().Name <> "MessageBoxForm" OrElse Not f.IsHandleCreated OrElse Not answered.Add(f) Then Continue For
+            SyncLock Messages
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f)))
+            End SyncLock
+            f.BeginInvoke(Sub() f.DialogResult = Answer)
+        Next
+    End Sub
+End Module
