@@ -27,6 +27,9 @@ Friend NotInheritable Class AppLoader
 
             splashHandler = New SplashHandler()
             If Not VARS.IsConsoleApp Then
+                ' Mono posts the workers' events of every thread through one control, made on the
+                ' thread that first needs it: made here, that is the UI thread, not the splash's.
+                Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
                 spashThread = New Threading.Thread(AddressOf SplashThreadFunc)
                 ' The splash runs WinForms UI on its own thread, which needs a single-threaded
                 ' apartment.

@@ -9,6 +9,8 @@ Friend Class frm_error_view
     Public Sub New(report As String)
         Me.Text = "Error report"
         Me.Size = New Size(600, 500)
+        ' Over the report form, which stays on top.
+        Me.TopMost = True
         rich_report.Dock = DockStyle.Fill
         rich_report.ReadOnly = True
         rich_report.HtmlText = report

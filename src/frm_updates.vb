@@ -146,7 +146,12 @@ Friend Class frm_updates
         If res = MsgBoxResult.Cancel Then Exit Sub
 
         Dim Info As New ProcessStartInfo(Me.msi_path_local)
-        Process.Start(Info)
+        Try
+            Process.Start(Info)
+        Catch ex As System.ComponentModel.Win32Exception
+            ' Mono's shell runs executables only: a document goes to the desktop's opener.
+            Process.Start("xdg-open", """" & Me.msi_path_local.Replace("\", "/") & """")
+        End Try
         Me.Close()
         Environment.Exit(1)
 

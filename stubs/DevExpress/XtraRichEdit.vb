@@ -46,9 +46,10 @@ Namespace DevExpress.XtraRichEdit
             If Not IsHandleCreated Then Return
             Dim pos = 0
             For Each r In runs
-                ' Only runs with visible text are formatted: Mono carries a line end's format onto the next line.
+                ' Only visible text is formatted: Mono carries a line end's format onto the next line.
                 If (r.Bold OrElse r.Grow > 0 OrElse Not r.Color.IsEmpty) AndAlso r.Text.Trim() <> "" AndAlso pos < TextLength Then
-                    [Select](pos, Math.Min(r.Text.Length, TextLength - pos))
+                    Dim lead = r.Text.Length - r.Text.TrimStart().Length
+                    [Select](pos + lead, Math.Min(r.Text.Trim().Length, TextLength - pos - lead))
                     SelectionFont = New Font(Font.FontFamily, Font.Size + r.Grow, If(r.Bold, FontStyle.Bold, FontStyle.Regular))
                     If Not r.Color.IsEmpty Then SelectionColor = r.Color
                 End If
@@ -68,7 +69,10 @@ Namespace DevExpress.XtraRichEdit
             Dim bold = 0, skip = 0, grow As Single = 0, colors As New Stack(Of Color)
             Dim add = Sub(s As String)
                           If s = "" Then Return
-                          runs.Add(New Run With {.Text = s, .Bold = bold > 0, .Grow = grow, .Color = If(colors.Count > 0, colors.Peek(), Color.Empty)})
+                          Dim r = New Run With {.Text = s, .Bold = bold > 0, .Grow = grow, .Color = If(colors.Count > 0, colors.Peek(), Color.Empty)}
+                          ' Text of one format is one run: each format set lays out the whole text again in Mono.
+                          Dim last = runs.LastOrDefault()
+                          If last IsNot Nothing AndAlso last.Bold = r.Bold AndAlso last.Grow = r.Grow AndAlso last.Color = r.Color Then last.Text &= s Else runs.Add(r)
                           sb.Append(s)
                       End Sub
             Dim atLineStart = Function() sb.Length = 0 OrElse sb(sb.Length - 1) = vbLf
