@@ -107,13 +107,13 @@ Friend NotInheritable Class FORMS
             DevExpress.XtraEditors.XtraMessageBox.Show("There was an error while loading form." + vbNewLine + vbNewLine +
                                                        "Error details : " + ex.Message, VARS.MSGBOX_TITLE,
                                                        MessageBoxButtons.OK, MessageBoxIcon.Error)
-            If new_form IsNot Nothing AndAlso new_form(0) IsNot Nothing Then
+            If new_form IsNot Nothing AndAlso new_form.Length > 0 AndAlso new_form(0) IsNot Nothing Then
                 new_form(0).Close()
             End If
             Return Nothing
         Finally
             ' if no copert grid exist on form we enable parent form (main or wizard form)
-            If new_form(0) Is Nothing OrElse get_copert_grid(new_form(0), New Hashtable) Is Nothing Then
+            If new_form Is Nothing OrElse new_form.Length = 0 OrElse new_form(0) Is Nothing OrElse get_copert_grid(new_form(0), New Hashtable) Is Nothing Then
                 MAIN_FORM.is_busy = False
             Else
                 If get_copert_grid(new_form(0), New Hashtable) IsNot Nothing Then

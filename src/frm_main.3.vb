@@ -524,7 +524,7 @@ Partial Public Class frm_main
 
     'PREFERENCES
     '****************************************************************************************************************
-    Private Sub menu_about_preferences_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs)
+    Private Sub menu_about_preferences_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles menu_about_preferences.ItemClick
         FORMS.load_form(GetType(frm_preferences), Me, Nothing, "", Nothing)
     End Sub
 
@@ -544,8 +544,8 @@ Partial Public Class frm_main
     Private Sub menu_about_help_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles menu_about_help.ItemClick
         Dim url As String = "http://copert.pelrebex.com/"
         ' Process.Start with an address goes through the shell, which opens it in the user's
-        ' default browser.
-        System.Diagnostics.Process.Start(url)
+        ' default browser. Mono's shell finds no opener for an address, so there xdg-open gets it.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", url) Else System.Diagnostics.Process.Start(url)
     End Sub
 
     'about

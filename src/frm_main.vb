@@ -39,5 +39,6 @@ Partial Public Class frm_main
     Friend WithEvents menu_params_eff As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents menu_timeseries_energy As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents menu_exchange_export_breakdown As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents menu_about_preferences As New DevExpress.XtraBars.BarButtonItem With {.Caption = "Preferences", .Name = "menu_about_preferences"}
 
 End Class
