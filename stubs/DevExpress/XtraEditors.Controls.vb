@@ -229,10 +229,8 @@ Namespace DevExpress.XtraEditors.DXErrorProvider
         Public Sub SetValidationRule(control As Control, rule As ValidationRule)
             rules(control) = rule
         End Sub
-        ''' <summary>The error icon sits inside the editor, left of a drop-down's button.</summary>
         Public Sub SetIconAlignment(control As Control, alignment As ErrorIconAlignment)
             errors.SetIconAlignment(control, alignment)
-            errors.SetIconPadding(control, -errors.Icon.Width - 4 - If(TypeOf control Is ComboBox, SystemInformation.VerticalScrollBarWidth, 0))
         End Sub
         ''' <summary>Validates every control with a rule; False when any is invalid.</summary>
         Public Function Validate() As Boolean

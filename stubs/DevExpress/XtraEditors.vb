@@ -108,6 +108,17 @@ Namespace DevExpress.XtraEditors
                 Return New Rectangle(2 + Padding.Left, h + Padding.Top, Math.Max(0, Width - 4 - Padding.Horizontal), Math.Max(0, Height - h - 2 - Padding.Vertical))
             End Get
         End Property
+        ''' <summary>Mono centres a child anchored to no side as if the display area began at 0,0, moving it
+        ''' up and left by half the offset each time it lays it out; the group puts it back.</summary>
+        Protected Overrides Sub OnLayout(e As LayoutEventArgs)
+            Dim r = DisplayRectangle
+            Dim free = Controls.Cast(Of Control)().Where(Function(c) c.Anchor = AnchorStyles.None AndAlso c.Dock = DockStyle.None).ToList()
+            Dim was = free.Select(Function(c) c.Location).ToList()
+            MyBase.OnLayout(e)
+            For i = 0 To free.Count - 1
+                If free(i).Location <> was(i) Then free(i).Location += New Size(r.X \ 2, r.Y \ 2)
+            Next
+        End Sub
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             Dim h = CaptionHeight, a = AppearanceCaption
             e.Graphics.FillRectangle(SystemBrushes.ControlLight, 0, 0, Width, h)
@@ -510,7 +521,7 @@ Namespace DevExpress.XtraEditors
         End Property
     End Class
 
-    ''' <summary>A checked list of CheckedListBoxItems; disabled items keep their state when clicked.</summary>
+    ''' <summary>A checked list of CheckedListBoxItems; disabled items show grey and keep their state when clicked.</summary>
     Public Class CheckedListBoxControl
         Inherits CheckedListBox
         Implements ComponentModel.ISupportInitialize
@@ -552,6 +563,11 @@ Namespace DevExpress.XtraEditors
             programmatic = True
             SetItemCheckState(i, state)
             programmatic = False
+        End Sub
+        Protected Overrides Sub OnDrawItem(e As DrawItemEventArgs)
+            Dim item = If(e.Index >= 0 AndAlso e.Index < MyBase.Items.Count, TryCast(MyBase.Items(e.Index), XtraEditors.Controls.CheckedListBoxItem), Nothing)
+            If item IsNot Nothing AndAlso Not item.Enabled Then e = New DrawItemEventArgs(e.Graphics, e.Font, e.Bounds, e.Index, e.State Or DrawItemState.Disabled, SystemColors.GrayText, e.BackColor)
+            MyBase.OnDrawItem(e)
         End Sub
         Protected Overrides Sub OnItemCheck(e As ItemCheckEventArgs)
             Dim item = TryCast(MyBase.Items(e.Index), XtraEditors.Controls.CheckedListBoxItem)
