@@ -28,6 +28,7 @@ Public Class UiTests
         For Each f In main.MdiChildren
             f.Close()
         Next
+        main.bar_manager.Dispose()
         main.Dispose()
         MAIN_FORM.frm_main_obj = Nothing
         PROGRESS.frm_main_obj = Nothing
