@@ -37,10 +37,6 @@ Friend NotInheritable Class SplashHandler
     Friend frm_splash As frm_splash
     Public Sub New()
         MyBase.New()
-        ' Mono posts every thread's background-worker callbacks to the thread that made the first
-        ' control, so one is made here, on the main thread, before the splash thread starts.
-        Using New Control()
-        End Using
     End Sub
     Friend Sub Load()
         frm_splash = New frm_splash

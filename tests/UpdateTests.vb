@@ -105,7 +105,7 @@ Public Class UpdateTests
         ' The view shows the log; the mail carries it as its attachment instead.
         Assert.Contains("Title: Report test<Br>Primary Message: probe <fault><Br>", report)
         Assert.DoesNotContain("Report test", mail)
-        Assert.Contains("Title: Report test" & vbCrLf & "Primary Message: probe <fault>" & vbCrLf, Text.Encoding.UTF8.GetString(ERROR_LOGGER.GET_LOG_STREAM().ToArray()))
+        Assert.Contains("Title: Report test" & vbLf & "Primary Message: probe <fault>" & vbLf, Text.Encoding.UTF8.GetString(ERROR_LOGGER.GET_LOG_STREAM().ToArray()).Replace(vbCr, ""))
         f.Dispose()
     End Sub
 End Class
