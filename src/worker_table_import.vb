@@ -398,7 +398,7 @@ Public Class worker_table_import
             If years_used IsNot Nothing Then
 
                 '# Year columns 
-                Me.importer.row(1)
+                Me.importer.row(If(TypeOf Me.importer Is importer_xls, 0, 1))
 
                 years = New Hashtable
                 For Each year In years_used

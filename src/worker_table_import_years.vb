@@ -257,7 +257,7 @@ Public Class worker_table_import_years
                         TABLE_DS.ExtendedProperties.Add("CHECK_IT", True)
                         TABLE_DS.Columns.Add("ROW_INDEX", GetType(Integer))
                     End If
-                    proj_table = import_dt_full.Tables(TABLE_DS.TableName.Replace("C_", "E_"))
+                    proj_table = import_dt_full.Tables("E_" & TABLE_DS.TableName.Substring(2))
                     For Each dr_import As DataRow In import_col.Rows
                         Dim Keys() As Object = TABLE_DS.PrimaryKey.Select(Function(c) dr_import(c.ColumnName)).ToArray
                         Dim dr_import_edit As DataRow = Nothing
@@ -275,7 +275,7 @@ Public Class worker_table_import_years
                             If (dr_import(str_yr).Equals(Short.MinValue)) Then Continue For
                             dr_import_edit(col.ColumnName) = dr_import(str_yr)
                             dr_import_edit("ROW_INDEX") = dr_import("ROW_INDEX")
-                            Dim dr_full_edit = proj_table.Rows.Find({yr}.Concat(Keys).ToArray)
+                            Dim dr_full_edit = proj_table.Rows.Find(New Object() {yr}.Concat(Keys).ToArray)
                             If (dr_full_edit Is Nothing) Then
                                 dr_full_edit = proj_table.NewRow
                                 dr_full_edit("YEAR") = yr
@@ -307,7 +307,7 @@ Public Class worker_table_import_years
                 Dim col_check As String = cols_used.Where(Function(x) TABLE_DS.Columns.Contains(x) AndAlso dataset_import.Tables.Contains(x)).First
                 Dim col As COLUMN = New COLUMN(col_check, True)
                 sheet_name = FUNCS.clear_sheet_name(col.get_caption_full)
-                proj_table = import_dt_full.Tables(TABLE_DS.TableName.Replace("C_", "E_"))
+                proj_table = import_dt_full.Tables("E_" & TABLE_DS.TableName.Substring(2))
                 If (proj_table.Rows.Count = 0) Then Continue For
                 For Each dr As DataRow In TABLE_DS.Rows
                     If Not validator.validate_row(dr) Then Throw New import_exception(dr.RowError, file_type_table, sheet_name, CInt(dr("ROW_INDEX")), -1)
@@ -318,7 +318,7 @@ Public Class worker_table_import_years
         For Each ed_table As DataTable In c_dataset.Tables.OfType(Of DataTable).Where(Function(x) x.ExtendedProperties.ContainsKey("CHECK_IT"))
             TABLE_DS = ed_table
             Dim t As TABLE = New TABLE(TABLE_DS)
-            proj_table = import_dt_full.Tables(TABLE_DS.TableName.Replace("C_", "E_"))
+            proj_table = import_dt_full.Tables("E_" & TABLE_DS.TableName.Substring(2))
             If (proj_table.Rows.Count = 0) Then Continue For
             If (t.show_bifuel_vehs = False) Then
                 PROJECT.bifuel_funcs.sync_bifuels_values(proj_table)
