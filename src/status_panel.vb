@@ -380,6 +380,17 @@ Partial Class status_panel
         ' DATE_EDITED.
         Dim edit_time As DateTime = DateTime.Now
 
+        ' A year that was never selected has no E_INPUT_YEARS row yet; it gets one so the updates
+        ' below reach every year.
+        Dim stored As DataTable = DATA_BASE.get_datatable("SELECT [YEAR] FROM E_INPUT_YEARS", PROJECT.sqlce_con, "E_INPUT_YEARS", Nothing, True)
+        For Each y As Short In PROJECT.years
+            If stored.Select("YEAR = " & y).Length > 0 Then Continue For
+            Using cmd As New SqlServerCe.SqlCeCommand("INSERT INTO E_INPUT_YEARS ([YEAR]) VALUES (@Year)", PROJECT.sqlce_con)
+                cmd.Parameters.Add("@Year", SqlDbType.SmallInt).Value = y
+                cmd.ExecuteNonQuery()
+            End Using
+        Next
+
         DATA_BASE.exec_sql("UPDATE E_INPUT_YEARS SET FUEL_BALANCE = " + If(PROJECT.active_year.fuel_balance, 1, 0).ToString, PROJECT.sqlce_con)
         DATA_BASE.exec_sql("UPDATE E_INPUT_YEARS SET LUBE_EFFECT = " + If(PROJECT.active_year.lube_effect, 1, 0).ToString, PROJECT.sqlce_con)
         DATA_BASE.exec_sql("UPDATE E_INPUT_YEARS SET AC_EFFECT = " + If(PROJECT.active_year.ac_effect, 1, 0).ToString, PROJECT.sqlce_con)
