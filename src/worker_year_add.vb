@@ -24,6 +24,7 @@ Public Class worker_year_add
     Protected Overrides Sub BackworkerDoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
 
         base_year_add = New year_add_base(years_labels_to_add, years_actual_to_add, is_copying)
+        years_ID_to_add = base_year_add.yearsAdded
 
         ' Adding requires every target year to be new. Copying writes over existing years, so
         ' every target year must already exist.
