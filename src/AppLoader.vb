@@ -27,10 +27,6 @@ Friend NotInheritable Class AppLoader
 
             splashHandler = New SplashHandler()
             If Not VARS.IsConsoleApp Then
-                ' Under Mono the first synchronization context made owns the control that workers
-                ' post their progress and completion to, so it is made here on the UI thread
-                ' before the splash thread runs its own message loop.
-                Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
                 spashThread = New Threading.Thread(AddressOf SplashThreadFunc)
                 ' The splash runs WinForms UI on its own thread, which needs a single-threaded
                 ' apartment.

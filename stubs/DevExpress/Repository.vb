@@ -22,9 +22,13 @@ Namespace DevExpress.XtraEditors.Repository
         Protected Friend Sub OnPropertiesChanged()
             RaiseEvent PropertiesChanged(Me, EventArgs.Empty)
         End Sub
+        ''' <summary>True between BeginInit and EndInit: the owning editor raises no value events then.</summary>
+        Friend Property IsLoading As Boolean
         Public Sub BeginInit() Implements ComponentModel.ISupportInitialize.BeginInit
+            IsLoading = True
         End Sub
         Public Sub EndInit() Implements ComponentModel.ISupportInitialize.EndInit
+            IsLoading = False
             OnPropertiesChanged()
         End Sub
     End Class

@@ -357,6 +357,7 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
         Protected Overrides Sub OnCheckedChanged(e As EventArgs)
+            If Properties.IsLoading Then Return
             MyBase.OnCheckedChanged(e)
             Properties.RaiseEditValueChanged(Me)
         End Sub
@@ -394,8 +395,9 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
         Protected Overrides Sub OnCheckedChanged(e As EventArgs)
-            MyBase.OnCheckedChanged(e)
             ApplyProperties()
+            If Properties.IsLoading Then Return
+            MyBase.OnCheckedChanged(e)
             RaiseEvent Toggled(Me, EventArgs.Empty)
         End Sub
     End Class
@@ -457,7 +459,7 @@ Namespace DevExpress.XtraEditors
                     buttons(j).Checked = j = i
                 Next
                 building = False
-                RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
+                If Not Properties.IsLoading Then RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
             End Set
         End Property
     End Class
@@ -582,7 +584,7 @@ Namespace DevExpress.XtraEditors
                 Dim changed = Not SameValue(value, _value)
                 _value = value
                 Sync()
-                If changed Then OnEditValueChanged()
+                If changed AndAlso Not Settings.IsLoading Then OnEditValueChanged()
             End Set
         End Property
         Protected Overridable Sub OnEditValueChanged()
