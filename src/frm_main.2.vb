@@ -131,7 +131,8 @@ Partial Public Class frm_main
                     e.Cancel = True
                     Exit Sub
                 End If
-            ElseIf RESPONSE = DialogResult.Cancel Then
+            ElseIf RESPONSE = DialogResult.Cancel OrElse RESPONSE = DialogResult.No AndAlso Not PROJECT.has_changes Then
+                ' No to "Are you sure you want to exit?" keeps the program open too.
                 e.Cancel = True
                 Exit Sub
             End If

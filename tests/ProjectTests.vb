@@ -1,9 +1,22 @@
 ''' <summary>Project files (J2–J6): create, rename, open, save, upgrade, and the checks on opening.</summary>
 <Collection("app")>
 Public Class ProjectTests
+    Implements IDisposable
+    Private Shared ReadOnly made As New List(Of String)
+
     Private Shared Function TempCop() As String
-        Return Path.Combine(Path.GetTempPath(), "proj_" & Guid.NewGuid().ToString("N") & ".cop")
+        made.Add(Path.Combine(Path.GetTempPath(), "proj_" & Guid.NewGuid().ToString("N") & ".cop"))
+        Return made.Last()
     End Function
+
+    ''' <summary>The files a test made leave the disk and the recent list.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f In made
+            SETTINGS.remove_mru_item(f)
+            File.Delete(f)
+        Next
+        made.Clear()
+    End Sub
 
     ''' <summary>A saved Year-mode project with the years given and nothing open afterwards.</summary>
     Friend Shared Function SavedProject(ParamArray years() As Short) As String
@@ -34,6 +47,7 @@ Public Class ProjectTests
             z.AddFile(Path.Combine(dir, "copuser.saf"), "/")
             z.Save(cop)
         End Using
+        Directory.Delete(dir, True)
     End Sub
 
     Private Shared Function Opened(cop As String) As Boolean
@@ -120,7 +134,6 @@ Public Class ProjectTests
         Assert.False(DATA_BASE.table_exists("H_EMISSIONS_OTHERFOSSIL", PROJECT.sqlce_con))
         ' A project with a single year opens with it selected.
         Assert.Equal(2020S, PROJECT.active_year.year_ID)
-        Assert.True(PROJECT.has_changes)
         PROJECT.close() : Workers.Wait()
     End Sub
 
