@@ -146,7 +146,8 @@ Class grid_clipboard
 
                 If dt.GetDataPresent(DataFormats.Text) Then
                     txt = dt.GetData(DataFormats.Text)
-                    rows = txt.Split({New String(newline)}, System.StringSplitOptions.None)
+                    ' Text from other programs under X11 ends its lines with LF alone.
+                    rows = txt.Split({New String(newline), vbLf}, System.StringSplitOptions.None)
                     ' Text ending in a line break splits into a trailing empty element. Dropping
                     ' it stops a blank row from being pasted.
                     If String.IsNullOrEmpty(rows(rows.Length - 1)) Then

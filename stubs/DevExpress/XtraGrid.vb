@@ -80,7 +80,7 @@ Namespace DevExpress.XtraGrid
     Friend Class GridDataView
         Inherits DataGridView
         Private ReadOnly grid As GridControl
-        Private keyRaised, charSuppressed As Boolean
+        Private keyRaised, charSuppressed, taken As Boolean
         Public Sub New(owner As GridControl)
             grid = owner
             DoubleBuffered = True
@@ -102,6 +102,7 @@ Namespace DevExpress.XtraGrid
         End Function
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             If Mouse(0, e) Then Return
+            If Not ContainsFocus Then Focus() ' a click takes the focus (Mono leaves it where it was)
             Dim focused = CurrentCell
             MyBase.OnMouseDown(e)
             If grid.GView IsNot Nothing Then grid.GView.AfterMouseDown(New MouseEventArgs(e.Button, e.Clicks, e.X + Left, e.Y + Top, e.Delta), focused)
@@ -119,20 +120,40 @@ Namespace DevExpress.XtraGrid
         ''' handle it. This is done here because Mono's DataGridView consumes Delete and the arrows before OnKeyDown.</summary>
         Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
             If msg.Msg = &H100 OrElse msg.Msg = &H104 Then
-                If grid.RaiseProcessGridKey(keyData) Then Return True
-                ' Mono commits on Enter and Tab without validating first: the value is validated here.
-                If IsCurrentCellInEditMode AndAlso ((keyData And Keys.KeyCode) = Keys.Enter OrElse (keyData And Keys.KeyCode) = Keys.Tab) Then
-                    If grid.GView IsNot Nothing AndAlso Not grid.GView.ValidateEditor() Then Return True
-                End If
-                If Not IsCurrentCellInEditMode Then
-                    Dim e As New KeyEventArgs(keyData)
-                    grid.GridKeyDown(e)
-                    charSuppressed = e.Handled OrElse e.SuppressKeyPress
-                    If e.Handled Then Return True
-                    keyRaised = True
-                End If
+                Dim done = taken
+                taken = False
+                If Not done AndAlso TakeKey(keyData) Then Return True
             End If
             Return MyBase.ProcessCmdKey(msg, keyData)
+        End Function
+        ''' <summary>The grid's own handling of a key going down; True when it took the key.</summary>
+        Private Function TakeKey(keyData As Keys) As Boolean
+            If grid.RaiseProcessGridKey(keyData) Then Return True
+            ' Escape closes an open editor and goes no further (the form would take it as its own Escape).
+            If IsCurrentCellInEditMode AndAlso keyData = Keys.Escape AndAlso grid.GView IsNot Nothing Then
+                grid.GView.HideEditor()
+                Focus()
+                Return True
+            End If
+            ' Mono commits on Enter and Tab without validating first: the value is validated here.
+            If IsCurrentCellInEditMode AndAlso ((keyData And Keys.KeyCode) = Keys.Enter OrElse (keyData And Keys.KeyCode) = Keys.Tab) Then
+                If grid.GView IsNot Nothing AndAlso Not grid.GView.ValidateEditor() Then Return True
+            End If
+            If IsCurrentCellInEditMode Then Return False
+            Dim e As New KeyEventArgs(keyData)
+            grid.GridKeyDown(e)
+            charSuppressed = e.Handled OrElse e.SuppressKeyPress
+            keyRaised = Not e.Handled
+            Return e.Handled
+        End Function
+        ''' <summary>A focused grid takes its keys before the shortcuts of the bar managers (their message filters ask
+        ''' here first); True when it took the key.</summary>
+        Friend Shared Function TakesKey(ByRef m As Message) As Boolean
+            Dim d = TryCast(Control.FromHandle(m.HWnd), GridDataView)
+            If d Is Nothing OrElse d.taken Then Return False
+            Dim r = d.TakeKey(CType(m.WParam.ToInt32(), Keys) Or Control.ModifierKeys)
+            d.taken = Not r
+            Return r
         End Function
         ''' <summary>The character and key-up of a key a handler took do not reach the grid (Mono would start editing).</summary>
         Protected Overrides Function ProcessKeyEventArgs(ByRef m As Message) As Boolean
