@@ -226,11 +226,12 @@ Namespace DevExpress.XtraEditors.DXErrorProvider
         Public Sub New(container As ComponentModel.IContainer)
             container.Add(Me)
         End Sub
+        ''' <summary>A control that is not made yet (Nothing) is passed over.</summary>
         Public Sub SetValidationRule(control As Control, rule As ValidationRule)
-            rules(control) = rule
+            If control IsNot Nothing Then rules(control) = rule
         End Sub
         Public Sub SetIconAlignment(control As Control, alignment As ErrorIconAlignment)
-            errors.SetIconAlignment(control, alignment)
+            If control IsNot Nothing Then errors.SetIconAlignment(control, alignment)
         End Sub
         ''' <summary>Validates every control with a rule; False when any is invalid.</summary>
         Public Function Validate() As Boolean

@@ -431,7 +431,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 dc = New DataGridViewComboBoxColumn() With {.CellTemplate = New Global.DevExpress.XtraGrid.LookupCell(), .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing,
                     .DataSource = lookup.DataSource, .ValueMember = If(lookup.ValueMember, ""), .DisplayMember = If(lookup.DisplayMember, "")}
             Else
-                dc = New DataGridViewColumn(If(kind = 1, CType(New DataGridViewCheckBoxCell(), DataGridViewCell), New DataGridViewTextBoxCell()))
+                dc = New DataGridViewColumn(If(kind = 1, CType(New DataGridViewCheckBoxCell(), DataGridViewCell), New Global.DevExpress.XtraGrid.TextCell()))
             End If
             dc.Tag = c
             dc.Name = c.FieldName
@@ -730,7 +730,17 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Function
         ''' <summary>The editor's value: for a lookup, the key of the item picked.</summary>
         Private Function EditorValue(formatted As Object) As Object
-            Return If(TypeOf Dgv.CurrentCell Is Global.DevExpress.XtraGrid.LookupCell, Global.DevExpress.XtraGrid.LookupCell.PickedValue(Dgv), formatted)
+            If TypeOf Dgv.CurrentCell Is Global.DevExpress.XtraGrid.LookupCell Then Return Global.DevExpress.XtraGrid.LookupCell.PickedValue(Dgv)
+            Return If(PercentMask(ColumnOf(Dgv.CurrentCell.ColumnIndex)) AndAlso PercentValue(formatted) IsNot Nothing, PercentValue(formatted), formatted)
+        End Function
+        ''' <summary>A numeric edit mask ending in % edits a share as percent: 0.65 is edited as "65%", and "50" or "50%" gives 0.5.</summary>
+        Friend Shared Function PercentMask(col As Global.DevExpress.XtraGrid.Columns.GridColumn) As Boolean
+            Dim ri = If(col Is Nothing, Nothing, TryCast(col.ColumnEdit, Global.DevExpress.XtraEditors.Repository.RepositoryItemTextEdit))
+            Return ri IsNot Nothing AndAlso ri.Mask.MaskType = Global.DevExpress.XtraEditors.Mask.MaskType.Numeric AndAlso ri.Mask.EditMask.EndsWith("%")
+        End Function
+        Friend Shared Function PercentValue(text As Object) As Object
+            Dim d As Double
+            Return If(Double.TryParse(Convert.ToString(text).Trim().TrimEnd("%"c), d), CObj(d / 100), Nothing)
         End Function
         ''' <summary>Raises ValidatingEditor, then InvalidValueException for a refused value, and acts on its ExceptionMode.</summary>
         Private Function ValidateValue(value As Object) As Boolean
@@ -941,7 +951,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If col.DgvKind = 1 Then
                 If col.UnboundType <> Global.DevExpress.Data.UnboundColumnType.Bound Then e.Value = v
             ElseIf col.DgvKind = 0 AndAlso Dgv.IsCurrentCellInEditMode AndAlso Dgv.CurrentCell.RowIndex = e.RowIndex AndAlso Dgv.CurrentCell.ColumnIndex = e.ColumnIndex Then
-                e.Value = If(v Is Nothing OrElse v Is DBNull.Value, "", Convert.ToString(v))
+                e.Value = If(v Is Nothing OrElse v Is DBNull.Value, "", If(PercentMask(col), Math.Round(CDbl(v) * 100, 10) & "%", Convert.ToString(v)))
                 e.FormattingApplied = True
             Else
                 e.Value = DisplayText(e.RowIndex, col, v)

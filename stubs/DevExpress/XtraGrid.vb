@@ -171,6 +171,16 @@ Namespace DevExpress.XtraGrid
         End Sub
     End Class
 
+    ''' <summary>Cell of a text column: a percent edit mask parses the typed percent (see GridView.PercentMask).</summary>
+    Friend Class TextCell
+        Inherits DataGridViewTextBoxCell
+        Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+            Dim col = TryCast(OwningColumn?.Tag, Columns.GridColumn)
+            If Views.Grid.GridView.PercentMask(col) AndAlso Views.Grid.GridView.PercentValue(formattedValue) IsNot Nothing Then Return Views.Grid.GridView.PercentValue(formattedValue)
+            Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        End Function
+    End Class
+
     ''' <summary>Cell of a lookup column: its editor is a drop-down list, whose picked item gives the value (Mono's
     ''' combo box cell would parse the shown text as the value).</summary>
     Friend Class LookupCell
