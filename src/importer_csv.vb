@@ -5,6 +5,7 @@ Public Class importer_csv
     Inherits importer_base
     Private csv_file As Microsoft.VisualBasic.FileIO.TextFieldParser = Nothing
     Private row_array() As String
+    Private rows_read As Integer
     Public Sub New(ByVal path As String, ByVal sheet_name As String)
         MyBase.New(path, sheet_name)
     End Sub
@@ -35,7 +36,11 @@ Public Class importer_csv
     ''' and once each. Returns Nothing at end of file.
     ''' </summary>
     Public Overrides Function row(ByVal index As Integer) As Object
-        row_array = csv_file.ReadFields
+        ' The parser reads forward only: rows the caller skipped are read past here.
+        Do
+            row_array = csv_file.ReadFields
+            rows_read += 1
+        Loop While rows_read < index AndAlso Not csv_file.EndOfData
         If row_array IsNot Nothing AndAlso row_array.Length > 0 Then
             Return row_array
         Else
@@ -44,8 +49,12 @@ Public Class importer_csv
     End Function
     Public Overrides Function cell_obj(ByVal col As Integer) As Object
         ' Empty fields become DBNull, the same as blank cells in the Excel importers.
+        Dim number As Double
         If String.IsNullOrEmpty(row_array(col)) Then
             Return DBNull.Value
+        ElseIf Double.TryParse(row_array(col), number) Then
+            ' A number comes as a number, as the Excel importers give it.
+            Return number
         Else
             Return row_array(col)
         End If

@@ -253,4 +253,30 @@ Public Class GridTests
         run(New worker_table_import With {.file_path = csv, .file_type_table = EXPORT_TABLE_TYPE.CSV})
         Assert.Contains(Workers.Messages, Function(m) m.StartsWith("Error while importing."))
     End Sub
+
+    <Fact>
+    Public Sub Every_data_form_shows_rows_and_takes_back_its_own_export()
+        For Each t In {GetType(frm_properties_env), GetType(frm_properties_trip), GetType(frm_fuel_specs), GetType(frm_fuel_specs_advanced), GetType(frm_fuel_lube_specs),
+                       GetType(frm_fuel_consum), GetType(frm_fuel_rvp), GetType(frm_fuel_share_etbe), GetType(frm_fuel_share_fame), GetType(frm_vehicles_activity),
+                       GetType(frm_vehicles_circulation), GetType(frm_vehicles_evaporation), GetType(frm_vehicles_driving), GetType(frm_vehicles_axles), GetType(frm_scr_usage),
+                       GetType(frm_vehicles_ac), GetType(frm_vehicles_tech_share), GetType(frm_vehicles_blend_share), GetType(frm_vehicles_bifuel_share),
+                       GetType(frm_vehicles_CO2_correction), GetType(frm_params_hot), GetType(frm_params_cold), GetType(frm_params_ac), GetType(frm_params_mildeg),
+                       GetType(frm_params_lube), GetType(frm_params_nmvoc), GetType(frm_params_CH4_cold), GetType(frm_params_n2onh3), GetType(frm_params_NO2_NOx),
+                       GetType(frm_params_EC_OM_PM), GetType(frm_params_beta_cor), GetType(frm_params_eff)}
+            Dim f = FORMS.load_form(t, host) : Workers.Wait()
+            Dim g = Grid(f)
+            ' The calculation's parameter tables get their rows with the calculation (C_PARAMS_*).
+            If g.grid_view.RowCount = 0 AndAlso g.baseline_table.TableName.StartsWith("C_PARAMS") Then f.Close() : Continue For
+            Assert.True(g.grid_view.RowCount > 0, t.Name & " shows no rows")
+            Dim file = Path.Combine(dir, t.Name & ".csv")
+            Dim export As New worker_table_export With {.file_path = file, .file_type_table = EXPORT_TABLE_TYPE.CSV, .base_table = g.baseline_table, .proj_table = g.project_table,
+                .form_name = f.Text, .initial_filter = "", .export_cols = g.grid_view.VisibleColumns.Select(Function(c) c.FieldName).ToArray()}
+            export.Init() : Workers.Wait()
+            Dim import As New worker_table_import With {.file_path = file, .file_type_table = EXPORT_TABLE_TYPE.CSV, .base_table = g.baseline_table, .proj_table = g.project_table}
+            import.Init() : Workers.Wait()
+            Assert.True(Workers.Messages.Count = 0, t.Name & ": " & String.Join(" ", Workers.Messages))
+            g.cancel_changes(False)
+            f.Close()
+        Next
+    End Sub
 End Class
