@@ -948,6 +948,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Dim col = ColumnOf(e.ColumnIndex)
             If col Is Nothing OrElse e.RowIndex < 0 OrElse e.RowIndex >= RowCount Then Return
             Dim v = If(col.UnboundType = Global.DevExpress.Data.UnboundColumnType.Bound, e.Value, GetRowCellValue(e.RowIndex, col))
+            ' A data row's error shows as the error icon in its indicator, its text as the tip.
+            Dim rowError = If(GetDataRow(e.RowIndex)?.RowError, "")
+            If Dgv.Rows(e.RowIndex).ErrorText <> rowError Then Dgv.Rows(e.RowIndex).ErrorText = rowError
             If col.DgvKind = 1 Then
                 If col.UnboundType <> Global.DevExpress.Data.UnboundColumnType.Bound Then e.Value = v
             ElseIf col.DgvKind = 0 AndAlso Dgv.IsCurrentCellInEditMode AndAlso Dgv.CurrentCell.RowIndex = e.RowIndex AndAlso Dgv.CurrentCell.ColumnIndex = e.ColumnIndex Then
