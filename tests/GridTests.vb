@@ -175,6 +175,7 @@ Public Class GridTests
         Dim blends = Open(Of frm_vehicles_blend_share)()
         blends.btn_set_main_fuels.PerformClick() : Workers.Wait()
         Dim main = host.MdiChildren.OfType(Of frm_vehicles_blend_share_default).Single()
+        Assert.Equal("E5", main.combo_fuelblends_petrol.Text)
         main.combo_fuelblends_petrol.EditValue = CShort(3)
         main.btn_ok.PerformClick()
         Assert.Equal(CShort(3), PROJECT.tE_PARAMS_DEFAULT_FUELBLENDS.Rows.Find({CShort(FUELS.PETROL), CShort(2)})("1_BLEND_ID"))

@@ -426,10 +426,11 @@ INSERT INTO [B_VEHICLES] VALUES
 (20009,1,8,3,13,NULL,NULL,NULL,2,4,9,20009,1,1,2010,NULL,NULL,0);   -- the same car on LPG
 
 -- Default blends per fuel and segment: BLEND_PERC is the share of 1_BLEND_ID, the rest is 2_BLEND_ID.
+-- Segment 1 holds the main blend of the fuel (Vehicles > Blend Share > Set main fuels).
 CREATE TABLE [B_PARAMS_DEFAULT_FUELBLENDS] ([FUEL_ID] smallint NOT NULL, [SEGMENT_ID] smallint NOT NULL,
   [1_BLEND_ID] smallint, [2_BLEND_ID] smallint, [BLEND_PERC] float);
 CREATE UNIQUE INDEX [PK_B_PARAMS_DEFAULT_FUELBLENDS] ON [B_PARAMS_DEFAULT_FUELBLENDS] ([FUEL_ID], [SEGMENT_ID]);
-INSERT INTO [B_PARAMS_DEFAULT_FUELBLENDS] VALUES (2,2,2,3,0.7), (2,3,2,3,0.7), (2,36,2,3,0.8),
+INSERT INTO [B_PARAMS_DEFAULT_FUELBLENDS] VALUES (2,1,2,3,0.7), (3,1,4,5,0.2), (2,2,2,3,0.7), (2,3,2,3,0.7), (2,36,2,3,0.8),
   (3,3,4,5,0.2), (3,4,4,5,0.2), (3,7,4,5,0.2), (3,10,4,5,0.1), (3,20,4,5,0.1);
 
 -- Parking: start hour, parking time (minutes) and share of parkings; trips: length (km) and share.
