@@ -266,7 +266,7 @@ Partial Class copert_grid
         'copert_grid
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Inherit
         Me.Controls.Add(Me.btn_redo)
         Me.Controls.Add(Me.btn_undo)
         Me.Controls.Add(Me.drop_import)
