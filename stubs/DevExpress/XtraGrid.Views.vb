@@ -505,7 +505,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End Get
         End Property
         Public Function GetViewInfo() As Global.DevExpress.XtraGrid.Views.Grid.ViewInfo.GridViewInfo
-            Return New Global.DevExpress.XtraGrid.Views.Grid.ViewInfo.GridViewInfo() With {.ColumnRowHeight = If(Dgv Is Nothing, 22, Dgv.RowTemplate.Height)}
+            Return New Global.DevExpress.XtraGrid.Views.Grid.ViewInfo.GridViewInfo() With {.ColumnRowHeight = If(ColumnPanelRowHeight > 0, ColumnPanelRowHeight, 24)}
         End Function
 #End Region
 
