@@ -32,15 +32,14 @@ Public Class importer_csv
         End Get
     End Property
     ''' <summary>
-    ''' index is ignored. Each call reads the next record, so rows must be requested in order
-    ''' and once each. Returns Nothing at end of file.
+    ''' index counts records from 1. The parser reads forward only, so rows the caller skipped
+    ''' are read past and rows must be requested in order. Returns Nothing at end of file.
     ''' </summary>
     Public Overrides Function row(ByVal index As Integer) As Object
-        ' The parser reads forward only: rows the caller skipped are read past here.
         Do
             row_array = csv_file.ReadFields
             rows_read += 1
-        Loop While rows_read < index AndAlso Not csv_file.EndOfData
+        Loop While rows_read < index AndAlso row_array IsNot Nothing
         If row_array IsNot Nothing AndAlso row_array.Length > 0 Then
             Return row_array
         Else
