@@ -142,11 +142,6 @@ Public Enum EVAPS As Short
     warm_running_losses_carb = 5
     hot_running_losses_carb = 6
     hot_running_losses_fi = 7
-    diurnal_Mopeds = EVAPS_2W.diurnal
-    hot_running_losses_carb_Mopeds = EVAPS_2W.hot_running_losses_carb
-    hot_running_losses_fi_Mopeds = EVAPS_2W.hot_running_losses_fi
-    hot_soak_carb_Mopeds = EVAPS_2W.hot_soak_carb
-    hot_soak_fi_Mopeds = EVAPS_2W.hot_soak_fi
 End Enum
 
 ''' <summary>

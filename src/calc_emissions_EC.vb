@@ -273,8 +273,8 @@ Class calc_emissions_EC
                 Continue For
             End If
             For Each mId As MODES In [Enum].GetValues(GetType(MODES)).Cast(Of MODES).Where(Function(z) Not z.Equals(MODES.NONE))
-                'get LUBE for the active vehicle, emission, mode, pollutant
-                baseVal = GetCalcEmissions(mEid, mId, POLLUTANTS.LC)
+                'get the LUBE or SCR CO2 for the active vehicle, emission, mode, pollutant
+                baseVal = GetCalcEmissions(mEid, mId, POLLUTANTS.CO2)
                 If Not baseVal.HasValue Then
                     Continue For
                 End If

@@ -159,7 +159,7 @@ Friend MustInherit Class calc_emissions_base
         ' Starting from Nothing separates "no data" from a real zero. For example, COLD 1.2 with
         ' HOT absent returns 1.2.
         GetCalcEmissions = Nothing
-        For Each emissionId In emissionIds
+        For Each emissionId As EMISSIONS In emissionIds
             r = PROJECT.tH_EMISSIONS.Rows.Find({emissionId, Me.vehicle.id, pollutantId})
             If Not r Is Nothing Then
                 If Not r(PROJECT.row_funcs.mode_str_by_id(modeId) & "_EMISSIONS") Is DBNull.Value Then

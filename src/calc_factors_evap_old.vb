@@ -44,8 +44,8 @@ Friend Class calc_factors_evap_old
         Dim df_evap_type_hot_running_losses_fi As EVAPS
 
         If ismoped Then
-            df_evap_type_diurnal = EVAPS.diurnal_Mopeds
-            df_evap_type_hot_running_losses_fi = EVAPS.hot_soak_fi_Mopeds
+            df_evap_type_diurnal = EVAPS_2W.diurnal
+            df_evap_type_hot_running_losses_fi = EVAPS_2W.hot_soak_fi
         Else
             df_evap_type_diurnal = EVAPS.diurnal
             df_evap_type_hot_running_losses_fi = EVAPS.hot_running_losses_fi
@@ -167,27 +167,27 @@ Friend Class calc_factors_evap_old
                         T_2 = T_1 + (T_S - T_1) * Math.Exp(-0.0247 * (t - 12) ^ 2)
                         '/* Equation 165, 169, 170 */
                         T_rl = T_2 + 4.5
-                    ElseIf x = EVAPS.diurnal_Mopeds Then
+                    ElseIf x = EVAPS_2W.diurnal Then
                         '/* Equation 164, 167, 168 */
                         T_2 = T_1 + (T_S - T_1) * Math.Exp(-0.0247 * (t - 12) ^ 2)
                         '/* Equation 165, 169, 170 */
                         T_rl = T_1 + (T_S - T_1) * Math.Exp(-0.0247 * (ti - 12) ^ 2)
-                    ElseIf x = EVAPS.hot_running_losses_carb_Mopeds Then
+                    ElseIf x = EVAPS_2W.hot_running_losses_carb Then
                         '/* Equation 164, 167, 168 */
                         T_2 = T_1 + (T_S - T_1) * Math.Exp(-0.0247 * (ti - 12) ^ 2)
                         '/* Equation 165, 169, 170 */
                         T_rl = T_2 + 2.5
-                    ElseIf x = EVAPS.hot_running_losses_fi_Mopeds Then
+                    ElseIf x = EVAPS_2W.hot_running_losses_fi Then
                         '/* Equation 164, 167, 168 */
                         T_2 = T_1 + (T_S - T_1) * Math.Exp(-0.0247 * (ti - 12) ^ 2)
                         '/* Equation 165, 169, 170 */
                         T_rl = T_2 + 1
-                    ElseIf x = EVAPS.hot_soak_carb_Mopeds Then
+                    ElseIf x = EVAPS_2W.hot_soak_carb Then
                         '/* Equation 164, 167, 168 */
                         T_2 = T_1 + (T_S - T_1) * Math.Exp(-0.0247 * (t - 12) ^ 2)
                         '/* Equation 165, 169, 170 */
                         T_rl = T_2 + 3.5
-                    ElseIf x = EVAPS.hot_soak_fi_Mopeds Then
+                    ElseIf x = EVAPS_2W.hot_soak_fi Then
                         '/* Equation 164, 167, 168 */
                         T_2 = T_1 + (T_S - T_1) * Math.Exp(-0.0247 * (t - 12) ^ 2)
                         '/* Equation 165, 169, 170 */
@@ -225,12 +225,12 @@ Friend Class calc_factors_evap_old
                     'Use Fuel Tank Size for E21 column 
                     'Equation 175
 
-                    If ed < 24 Or x = EVAPS.hot_running_losses_carb Or x = EVAPS.hot_soak_carb Or x = EVAPS.warm_running_losses_carb Or x = EVAPS.warm_soak_carb Or x = EVAPS.hot_running_losses_carb_Mopeds Or x = EVAPS.hot_running_losses_fi_Mopeds Or x = EVAPS.hot_soak_carb_Mopeds Or x = EVAPS.hot_soak_fi_Mopeds Then
+                    If ed < 24 Or x = EVAPS.hot_running_losses_carb Or x = EVAPS.hot_soak_carb Or x = EVAPS.warm_running_losses_carb Or x = EVAPS.warm_soak_carb Or x = EVAPS_2W.hot_running_losses_carb Or x = EVAPS_2W.hot_running_losses_fi Or x = EVAPS_2W.hot_soak_carb Or x = EVAPS_2W.hot_soak_fi Then
                         ' (1 - ncanister / 100) is 0.6, so a 50 l tank enters as 30 l of vapour
                         ' space before the 0.7 factor is applied.
                         g = 0.7 * (V_tank * (1 - ncanister / 100) * k * Math.Exp(B * M_v) * (Math.Exp(m * T_rl) - Math.Exp(m * T_2)))
                         'target is:            =0.7*($D$1*(1-F11/100)*D$13*EXP($D$14*$M$21)*(EXP(D$16*D64)-EXP(D$16*C64)))
-                    ElseIf x = EVAPS.diurnal Or x = EVAPS.hot_running_losses_fi Or x = EVAPS.hot_soak_fi Or x = EVAPS.diurnal_Mopeds Then
+                    ElseIf x = EVAPS.diurnal Or x = EVAPS.hot_running_losses_fi Or x = EVAPS.hot_soak_fi Or x = EVAPS_2W.diurnal Then
                         g = 0.7 * (Fix(ed / 24) * (V_tank * (1 - ncanister / 100)) * k * Math.Exp(B * M_v) * (Math.Exp(m * T_S) - Math.Exp(m * T_1)) + (V_tank * (1 - ncanister / 100) * k * Math.Exp(B * M_v) * (Math.Exp(m * T_rl) - Math.Exp(m * T_2))))
                     End If
                     Dim cf As Integer
@@ -287,8 +287,8 @@ Friend Class calc_factors_evap_old
                     '/* Admissible Values */
                     Dim ds As Double = 0
                     If Not CANISTER_SIZE = -1 Then
-                        If x = EVAPS.diurnal Or x = EVAPS.warm_soak_carb Or x = EVAPS.hot_soak_carb Or x = EVAPS.diurnal_Mopeds Or x = EVAPS.hot_running_losses_carb_Mopeds Or x = EVAPS.hot_running_losses_fi_Mopeds _
-                        Or x = EVAPS.hot_soak_carb_Mopeds Or x = EVAPS.hot_soak_fi_Mopeds Then
+                        If x = EVAPS.diurnal Or x = EVAPS.warm_soak_carb Or x = EVAPS.hot_soak_carb Or x = EVAPS_2W.diurnal Or x = EVAPS_2W.hot_running_losses_carb Or x = EVAPS_2W.hot_running_losses_fi _
+                        Or x = EVAPS_2W.hot_soak_carb Or x = EVAPS_2W.hot_soak_fi Then
 
                             Dim i As Integer = 0
                             For Each row As DataRow In BASE.tB_PARAMS_EVAP_TRIP.Rows
@@ -356,11 +356,11 @@ Friend Class calc_factors_evap_old
                                 If x = EVAPS.diurnal Then
                                     '*** TOTAL SMOKER CORRECTION (oldschool evap) and probably bug
                                     ds = ds + (PRLt / ed + T_a * Phi_r + ratio_uncontroled * Phi_s + ov_r) * trip_perc * 24
-                                ElseIf x = EVAPS.diurnal_Mopeds Then
+                                ElseIf x = EVAPS_2W.diurnal Then
                                     '*** TOTAL SMOKER CORRECTION (oldschool evap) and probably bug
                                     ds += (PRLt / ed + ov_r_mopeds) * trip_perc * 24
-                                ElseIf x = EVAPS.warm_soak_carb Or x = EVAPS.hot_soak_carb Or x = EVAPS.hot_running_losses_carb_Mopeds Or x = EVAPS.hot_running_losses_fi_Mopeds _
-                                    Or x = EVAPS.hot_soak_carb_Mopeds Or x = EVAPS.hot_soak_fi_Mopeds Then
+                                ElseIf x = EVAPS.warm_soak_carb Or x = EVAPS.hot_soak_carb Or x = EVAPS_2W.hot_running_losses_carb Or x = EVAPS_2W.hot_running_losses_fi _
+                                    Or x = EVAPS_2W.hot_soak_carb Or x = EVAPS_2W.hot_soak_fi Then
                                     ds += PRLt * trip_perc
                                 End If
 
@@ -403,19 +403,19 @@ Friend Class calc_factors_evap_old
                         factor_uncont = g + RL
 
 
-                    ElseIf x = EVAPS.diurnal_Mopeds Then
+                    ElseIf x = EVAPS_2W.diurnal Then
                         factor_cont = ds
                         factor_uncont = (g / ed + ov_r_mopeds) * 24
-                    ElseIf x = EVAPS.hot_running_losses_carb_Mopeds Then 'CARB mopeds only
+                    ElseIf x = EVAPS_2W.hot_running_losses_carb Then 'CARB mopeds only
                         factor_cont = ds
                         factor_uncont = g
-                    ElseIf x = EVAPS.hot_running_losses_fi_Mopeds Then 'FI mopeds only
+                    ElseIf x = EVAPS_2W.hot_running_losses_fi Then 'FI mopeds only
                         factor_cont = ds
                         factor_uncont = g
-                    ElseIf x = EVAPS.hot_soak_carb_Mopeds Then 'carb mopeds only
+                    ElseIf x = EVAPS_2W.hot_soak_carb Then 'carb mopeds only
                         factor_cont = ds
                         factor_uncont = g
-                    ElseIf x = EVAPS.hot_soak_fi_Mopeds Then 'FI mopeds only
+                    ElseIf x = EVAPS_2W.hot_soak_fi Then 'FI mopeds only
                         factor_cont = ds
                         factor_uncont = g
                     End If
@@ -429,15 +429,15 @@ Friend Class calc_factors_evap_old
                     '/* Factor during trip ends */
                     If ismoped Then
                         Select Case x
-                            Case EVAPS.diurnal_Mopeds
+                            Case EVAPS_2W.diurnal
                                 x_1 = EVAPS.diurnal
-                            Case EVAPS.hot_running_losses_carb_Mopeds
+                            Case EVAPS_2W.hot_running_losses_carb
                                 x_1 = EVAPS.hot_running_losses_carb
-                            Case EVAPS.hot_running_losses_fi_Mopeds
+                            Case EVAPS_2W.hot_running_losses_fi
                                 x_1 = EVAPS.hot_running_losses_fi
-                            Case EVAPS.hot_soak_carb_Mopeds
+                            Case EVAPS_2W.hot_soak_carb
                                 x_1 = EVAPS.hot_soak_carb
-                            Case EVAPS.hot_soak_fi_Mopeds
+                            Case EVAPS_2W.hot_soak_fi
                                 x_1 = EVAPS.hot_soak_fi
                         End Select
 

@@ -412,7 +412,7 @@ CREATE TABLE [B_VEHICLES] ([VEH_ID] smallint NOT NULL, [CATEGORY_ID] smallint NO
   [CO2_START] smallint, [CO2_END] smallint, [IS_COPERT4] bit);
 CREATE UNIQUE INDEX [PK_B_VEHICLES] ON [B_VEHICLES] ([VEH_ID]);
 INSERT INTO [B_VEHICLES] VALUES
-(1,1,1,2,12,NULL,NULL,NULL,2,NULL,NULL,NULL,1,1,2005,NULL,NULL,0),   -- petrol car, small, Euro 4
+(1,1,1,2,11,NULL,NULL,NULL,2,NULL,NULL,NULL,1,1,2001,NULL,NULL,0),   -- petrol car, small, Euro 3
 (2,1,1,3,14,2,3,NULL,2,NULL,NULL,NULL,1,1,2015,2015,2025,0),        -- petrol car, medium, Euro 6, GDI/PFI
 (3,1,3,3,13,9,14,NULL,3,NULL,NULL,NULL,1,1,2010,NULL,NULL,0),       -- diesel car, medium, Euro 5, DPF
 (4,1,3,4,14,11,NULL,NULL,3,NULL,NULL,NULL,1,1,2015,2015,2025,0),    -- diesel car, large, Euro 6, DPF+SCR
@@ -482,6 +482,9 @@ INSERT INTO [C_INPUT_VEHICLES] ([VEH_ID], [POPULATION], [MILEAGE], [FLEET_MILEAG
 UPDATE [C_INPUT_VEHICLES] SET [FUEL_TANK_SIZE] = 50, [CANISTER_SIZE] = 1.2, [FUEL_INJECTION] = 1, [EVAP_CONTROL] = 1,
   [OP_SHARE_EVAP] = 0.25, [PK_SHARE_EVAP] = 0.15, [R_SHARE_EVAP] = 0.4, [H_SHARE_EVAP] = 0.2,
   [AC_VEHICLES] = 0.85, [AC_VEHICLES_USAGE] = 0.5 WHERE [VEH_ID] IN (1, 2, 9);
+-- The motorcycle's tank has no canister.
+UPDATE [C_INPUT_VEHICLES] SET [FUEL_TANK_SIZE] = 12, [CANISTER_SIZE] = 0, [FUEL_INJECTION] = 1, [EVAP_CONTROL] = 0,
+  [OP_SHARE_EVAP] = 0.35, [PK_SHARE_EVAP] = 0.2, [R_SHARE_EVAP] = 0.35, [H_SHARE_EVAP] = 0.1 WHERE [VEH_ID] = 8;
 -- Road slope, load and axles for the truck and the bus.
 UPDATE [C_INPUT_VEHICLES] SET [OP_LOAD] = 0.5, [PK_LOAD] = 0.5, [R_LOAD] = 0.5, [H_LOAD] = 0.5,
   [OP_SLOPE_ID] = 4, [PK_SLOPE_ID] = 4, [R_SLOPE_ID] = 4, [H_SLOPE_ID] = 4, [AXLES_NO] = 2 WHERE [VEH_ID] IN (6, 7);
@@ -523,71 +526,124 @@ CREATE TABLE [C_PARAMS_HOT] ([VEH_ID] smallint NOT NULL, [TECH_ID] smallint NOT 
   [DELTA] float, [EPSILON] float, [ZITA] float, [HTA] float, [THITA] float,
   [RF] float, [RF_BIO] float, [HAS_RF] bit, [HAS_MIL_DEG] bit, [BASE_EQUATION_VEH_ID] smallint);
 CREATE UNIQUE INDEX [PK_C_PARAMS_HOT] ON [C_PARAMS_HOT] ([VEH_ID], [TECH_ID], [POLLUTANT_ID], [MODE_ID], [SLOPE_ID], [LOAD_ID]);
+-- Rows are made from a curve per fuel kind (P petrol, D diesel, L LPG, H heavy diesel) and
+-- pollutant, scaled per vehicle technology: SF scales the energy use (5, in MJ/km), SE the other
+-- pollutants (g/km; CH4, NH3 and N2O in mg/km). Equations: 1 linear, 2 quadratic, 3 rational,
+-- 4 power, 5 logarithmic, 6 exponential; ALPHA, GAMMA, EPSILON and, where it multiplies, BETA are scaled.
 INSERT INTO [C_PARAMS_HOT] ([VEH_ID], [TECH_ID], [POLLUTANT_ID], [MODE_ID], [SLOPE_ID], [LOAD_ID], [EQUATION_ID],
-  [MIN_SPEED], [MAX_SPEED], [ALPHA], [BETA], [GAMMA], [DELTA], [EPSILON], [HAS_RF], [HAS_MIL_DEG]) VALUES
-(1,-1,1,-1,-1,-1,2,10,130,2.0,-0.03,0.0002,NULL,NULL,0,0),
-(1,-1,2,-1,-1,-1,2,10,130,0.12,-0.002,0.00002,NULL,NULL,0,0),
-(1,-1,3,-1,-1,-1,4,10,130,0.5,-0.6,NULL,NULL,NULL,0,0),
-(1,-1,5,-1,-1,-1,2,10,130,90,-1.2,0.008,NULL,NULL,0,0),
-(2,2,2,-1,-1,-1,1,10,130,0.03,0.0001,NULL,NULL,NULL,0,0),
-(2,3,2,-1,-1,-1,1,10,130,0.02,0.0001,NULL,NULL,NULL,0,0),
-(2,2,5,-1,-1,-1,2,10,130,80,-1.1,0.0075,NULL,NULL,0,0),
-(2,3,5,-1,-1,-1,2,10,130,78,-1.1,0.0075,NULL,NULL,0,0),
-(3,9,2,-1,-1,-1,3,10,130,1.2,0.02,-0.005,0.0001,0.00004,0,0),
-(3,14,2,-1,-1,-1,1,10,130,0.5,0.001,NULL,NULL,NULL,0,0),
-(3,9,4,-1,-1,-1,5,10,130,0.01,-0.001,NULL,NULL,NULL,0,0),
-(3,9,5,-1,-1,-1,2,10,130,70,-1.0,0.0065,NULL,NULL,0,0),
-(3,14,5,-1,-1,-1,2,10,130,70,-1.0,0.0065,NULL,NULL,0,0),
-(4,11,5,-1,-1,-1,2,10,130,85,-1.1,0.008,NULL,NULL,0,0),
-(5,-1,2,1,-1,-1,1,10,130,1.1,-0.004,NULL,NULL,NULL,0,0),
-(5,-1,2,2,-1,-1,1,10,130,0.9,-0.003,NULL,NULL,NULL,0,0),
-(5,-1,2,3,-1,-1,1,10,130,0.7,-0.002,NULL,NULL,NULL,0,0),
-(5,-1,2,4,-1,-1,1,10,130,0.8,-0.001,NULL,NULL,NULL,0,0),
-(5,-1,5,-1,-1,-1,2,10,130,110,-1.5,0.011,NULL,NULL,0,0),
-(6,13,2,-1,-1,-1,4,10,90,40,-0.5,NULL,NULL,NULL,0,0),
-(6,10,2,-1,-1,-1,4,10,90,20,-0.5,NULL,NULL,NULL,0,0),
-(6,13,5,-1,-1,-1,2,10,90,500,-6.0,0.04,NULL,NULL,0,0),
-(6,10,5,-1,-1,-1,2,10,90,480,-6.0,0.04,NULL,NULL,0,0),
-(6,13,5,-1,4,2,2,10,90,520,-6.2,0.042,NULL,NULL,0,0),
-(7,11,2,-1,-1,-1,4,10,80,25,-0.45,NULL,NULL,NULL,0,0),
-(7,11,5,-1,-1,-1,2,10,80,600,-8.0,0.06,NULL,NULL,0,0),
-(8,-1,1,-1,-1,-1,2,10,110,8.0,-0.1,0.0006,NULL,NULL,0,0),
-(8,-1,5,-1,-1,-1,2,10,110,30,-0.3,0.002,NULL,NULL,0,0),
-(9,-1,5,-1,-1,-1,2,10,130,82,-1.1,0.0075,NULL,NULL,0,0),
-(20009,-1,1,-1,-1,-1,2,10,130,1.5,-0.02,0.00015,NULL,NULL,0,0),
-(20009,-1,5,-1,-1,-1,2,10,130,70,-0.95,0.0065,NULL,NULL,0,0);
+  [MIN_SPEED], [MAX_SPEED], [ALPHA], [BETA], [GAMMA], [DELTA], [EPSILON], [HAS_RF], [HAS_MIL_DEG])
+SELECT VEH, TECH, POL, -1, -1, -1, EQ, 10, MAXS, S * A, CASE WHEN EQ IN (1, 2, 5) THEN S * B ELSE B END,
+  S * G, D, S * EPS, 0, 0
+FROM (SELECT v.column1 AS VEH, v.column2 AS TECH, v.column6 AS MAXS, p.column2 AS POL, p.column3 AS EQ,
+  CASE WHEN p.column2 = 5 THEN v.column4 ELSE v.column5 END AS S, p.column4 AS A, p.column5 AS B,
+  p.column6 AS G, p.column7 AS D, p.column8 AS EPS
+FROM (VALUES (1,-1,'P',1.0,1.0,130), (2,2,'P',1.15,0.3,130), (2,3,'P',1.2,0.25,130), (3,9,'D',1.0,1.0,130),
+  (3,14,'D',1.0,1.0,130), (4,11,'D',1.3,0.3,130), (5,-1,'D',1.6,1.5,130), (6,13,'H',1.0,1.0,90),
+  (6,10,'H',1.0,0.5,90), (7,11,'H',1.2,0.3,80), (8,-1,'P',0.4,3.0,110), (9,-1,'P',1.1,0.8,130),
+  (20009,-1,'L',1.1,0.8,130)) v
+JOIN (VALUES ('P',5,2,3.6,-0.048,0.00032,NULL,NULL), ('P',1,2,2.0,-0.03,0.0002,NULL,NULL),
+  ('P',2,3,0.12,0.02,-0.0005,0.0001,0.000004), ('P',3,4,0.5,-0.6,NULL,NULL,NULL),
+  ('P',4,5,0.004,-0.0006,NULL,NULL,NULL), ('P',6,6,60,-0.02,NULL,NULL,NULL),
+  ('D',5,2,3.0,-0.042,0.00029,NULL,NULL), ('D',1,2,0.3,-0.004,0.00003,NULL,NULL),
+  ('D',2,3,1.2,0.02,-0.005,0.0001,0.00004), ('D',3,4,0.2,-0.7,NULL,NULL,NULL),
+  ('D',4,5,0.06,-0.01,NULL,NULL,NULL), ('D',6,6,5,-0.02,NULL,NULL,NULL),
+  ('L',5,2,3.4,-0.045,0.0003,NULL,NULL), ('L',1,2,1.5,-0.02,0.00015,NULL,NULL),
+  ('L',2,3,0.1,0.02,-0.0004,0.0001,0.000003), ('L',3,4,0.4,-0.6,NULL,NULL,NULL),
+  ('L',4,5,0.002,-0.0003,NULL,NULL,NULL), ('L',6,6,80,-0.02,NULL,NULL,NULL),
+  ('H',5,2,16,-0.24,0.0019,NULL,NULL), ('H',1,2,2.0,-0.03,0.0002,NULL,NULL), ('H',2,4,40,-0.5,NULL,NULL,NULL),
+  ('H',3,4,2.0,-0.6,NULL,NULL,NULL), ('H',4,5,0.4,-0.07,NULL,NULL,NULL), ('H',6,6,80,-0.01,NULL,NULL,NULL),
+  ('H',7,1,5,0,NULL,NULL,NULL), ('H',8,1,30,0,NULL,NULL,NULL)) p ON p.column1 = v.column3)
+WHERE NOT (VEH = 5 AND POL = 2);
+-- The van's NOx has a row per driving mode; heavy vehicles' energy and NOx have rows per road slope
+-- (4 = 0%, 5 = +2%) and load (2 = 50%, 3 = 100%), found before the rows for any slope and load.
+INSERT INTO [C_PARAMS_HOT] ([VEH_ID], [TECH_ID], [POLLUTANT_ID], [MODE_ID], [SLOPE_ID], [LOAD_ID], [EQUATION_ID],
+  [MIN_SPEED], [MAX_SPEED], [ALPHA], [BETA], [HAS_RF], [HAS_MIL_DEG]) VALUES
+(5,-1,2,1,-1,-1,1,10,130,1.1,-0.004,0,0), (5,-1,2,2,-1,-1,1,10,130,0.9,-0.003,0,0),
+(5,-1,2,3,-1,-1,1,10,130,0.7,-0.002,0,0), (5,-1,2,4,-1,-1,1,10,130,0.8,-0.001,0,0);
+INSERT INTO [C_PARAMS_HOT]
+SELECT h.[VEH_ID], h.[TECH_ID], h.[POLLUTANT_ID], -1, l.column1, l.column2, h.[EQUATION_ID], h.[MIN_SPEED],
+  h.[MAX_SPEED], l.column3 * h.[ALPHA], CASE WHEN h.[EQUATION_ID] = 2 THEN l.column3 * h.[BETA] ELSE h.[BETA] END,
+  l.column3 * h.[GAMMA], NULL, NULL, NULL, NULL, NULL, NULL, NULL, 0, 0, NULL
+FROM [C_PARAMS_HOT] h, (VALUES (4,2,1.1), (5,2,1.4), (4,3,1.25)) l
+WHERE h.[VEH_ID] IN (6, 7) AND h.[POLLUTANT_ID] IN (2, 5) AND h.[SLOPE_ID] = -1;
+-- A software update takes 40% off the NOx of the Euro 5 diesel car; biodiesel cuts PM by 20%; the small
+-- petrol cars degrade with mileage; the Euro 6 petrol car's uncorrected factors follow the Euro 3 car.
+UPDATE [C_PARAMS_HOT] SET [RF] = 0.4, [HAS_RF] = 1 WHERE [VEH_ID] = 3 AND [TECH_ID] = 14 AND [POLLUTANT_ID] = 2;
+UPDATE [C_PARAMS_HOT] SET [RF_BIO] = 0.2 WHERE [VEH_ID] IN (3, 4, 5) AND [POLLUTANT_ID] = 4;
+UPDATE [C_PARAMS_HOT] SET [HAS_MIL_DEG] = 1 WHERE [VEH_ID] IN (1, 9) AND [POLLUTANT_ID] IN (1, 2, 3);
+UPDATE [C_PARAMS_HOT] SET [BASE_EQUATION_VEH_ID] = 1 WHERE [VEH_ID] = 2;
 
 CREATE TABLE [C_PARAMS_COLD] ([VEH_ID] smallint NOT NULL, [POLLUTANT_ID] smallint NOT NULL,
   [RANGE_ID] smallint NOT NULL, [MONTH_ID] smallint NOT NULL, [MIN_SPEED] float, [MAX_SPEED] float, [MIN_TEMP] float,
   [MAX_TEMP] float, [ALPHA] float, [BETA] float, [GAMMA] float, [REDUC] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_COLD] ON [C_PARAMS_COLD] ([VEH_ID], [POLLUTANT_ID], [RANGE_ID], [MONTH_ID]);
+-- Cold over hot ratio (equation 24: ALPHA*SPEED + BETA*TEMP + GAMMA) for cars and vans, for every month,
+-- in a cold range (-20..15 °C) and a warm one (15..40 °C), mean urban speeds 5..45 km/h.
+INSERT INTO [C_PARAMS_COLD] SELECT v.[VEH_ID], p.column1, r.column1, m.[MONTH_ID], 5, 45, r.column2, r.column3,
+  p.column2, p.column3, r.column4 * p.column4, NULL
+FROM [B_VEHICLES] v, [A_MONTH] m, (VALUES (1,0.05,-0.12,3.5), (2,0.01,-0.02,1.4), (3,0.08,-0.2,5.0),
+  (4,0,-0.03,2.0), (5,0.002,-0.01,1.3)) p, (VALUES (1,-20,15,1.0), (2,15,40,0.8)) r
+WHERE v.[CATEGORY_ID] IN (1, 2);
 CREATE TABLE [C_PARAMS_BETA_COR] ([VEH_ID] smallint NOT NULL, [POLLUTANT_ID] smallint NOT NULL, [REDUC] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_BETA_COR] ON [C_PARAMS_BETA_COR] ([VEH_ID], [POLLUTANT_ID]);
+-- Share of the cold mileage left after the reduction of newer cars (Euro 5 and later: 0.8).
+INSERT INTO [C_PARAMS_BETA_COR] SELECT v.[VEH_ID], p.column1, CASE WHEN v.[EURO_ID] >= 13 THEN 0.8 ELSE 1 END
+FROM [B_VEHICLES] v, (VALUES (1), (2), (3), (4), (5)) p WHERE v.[CATEGORY_ID] IN (1, 2);
 CREATE TABLE [C_PARAMS_CH4_COLD] ([VEH_ID] smallint NOT NULL, [CH4_COLD] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_CH4_COLD] ON [C_PARAMS_CH4_COLD] ([VEH_ID]);
+INSERT INTO [C_PARAMS_CH4_COLD] SELECT [VEH_ID], CASE [1_FUEL_ID] WHEN 3 THEN 10 ELSE 100 END
+FROM [B_VEHICLES] WHERE [CATEGORY_ID] IN (1, 2);
 CREATE TABLE [C_PARAMS_N2ONH3] ([VEH_ID] smallint NOT NULL, [POLLUTANT_ID] smallint NOT NULL,
   [MODE_ID] smallint NOT NULL,
   [RANGE_ID] smallint NOT NULL, [N2ONH3_ID] smallint NOT NULL, [SULPHUR_MIN] float, [SULPHUR_MAX] float,
   [BASE_EF] float, [ALPHA] float, [BETA] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_N2ONH3] ON [C_PARAMS_N2ONH3] ([VEH_ID], [POLLUTANT_ID], [MODE_ID], [RANGE_ID], [N2ONH3_ID]);
+-- N2O and NH3 of cars and vans (mg/km), hot per mode and cold (peak row), in two fuel sulphur bands
+-- (ppm): (ALPHA * cumulative km + BETA) * BASE_EF.
+INSERT INTO [C_PARAMS_N2ONH3] SELECT v.[VEH_ID], p.column1, m.[MODE_ID], r.column1, n.[N2ONH3_ID], r.column2,
+  r.column3, r.column4 * n.[N2ONH3_ID] * CASE v.[1_FUEL_ID] WHEN 3 THEN p.column3 ELSE p.column2 END, 0.000001, 1
+FROM [B_VEHICLES] v, [A_MODE] m, [A_N2ONH3] n, (VALUES (7,20,1), (8,5,8)) p, (VALUES (1,0,30,1.0), (2,30,2000,1.5)) r
+WHERE v.[CATEGORY_ID] IN (1, 2) AND m.[MODE_ID] > 0 AND (n.[N2ONH3_ID] = 1 OR m.[MODE_ID] = 1);
 CREATE TABLE [C_PARAMS_MILDEG] ([VEH_ID] smallint NOT NULL, [POLLUTANT_ID] smallint NOT NULL, [KM19_AM] float,
   [KM19_BM] float, [KM63_AM] float, [KM63_BM] float, [MAX_MIL] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_MILDEG] ON [C_PARAMS_MILDEG] ([VEH_ID], [POLLUTANT_ID]);
+-- No degradation by default; B_PARAMS_MILDEG_VALUES holds the values without (2) and with (3)
+-- inspection and maintenance that the year's choice copies into the project.
+INSERT INTO [C_PARAMS_MILDEG] SELECT v.column1, p.column1, 0, 1, 0, 1, 160000
+FROM (VALUES (1), (2), (9)) v, (VALUES (1), (2), (3)) p;
+INSERT INTO [B_PARAMS_MILDEG_VALUES] SELECT d.column1, c.[VEH_ID], c.[POLLUTANT_ID], d.column2, d.column3,
+  d.column2 / 2, d.column3, c.[MAX_MIL]
+FROM [C_PARAMS_MILDEG] c, (VALUES (2,0.0000016,0.85), (3,0.0000008,0.92)) d;
 CREATE TABLE [C_PARAMS_EFFICIENCY] ([VEH_ID] smallint NOT NULL, [POLLUTANT_ID] smallint NOT NULL, [EFF_IMPROV] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_EFFICIENCY] ON [C_PARAMS_EFFICIENCY] ([VEH_ID], [POLLUTANT_ID]);
 CREATE TABLE [C_PARAMS_LUBE] ([VEH_ID] smallint NOT NULL, [LUBE_OLD] float, [LUBE_NEW] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_LUBE] ON [C_PARAMS_LUBE] ([VEH_ID]);
 CREATE TABLE [C_PARAMS_SCR] ([VEH_ID] smallint NOT NULL, [SER_UC_PERC] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_SCR] ON [C_PARAMS_SCR] ([VEH_ID]);
+-- Urea use as a share of the fuel volume.
+INSERT INTO [C_PARAMS_SCR] VALUES (4,0.02), (6,0.05), (7,0.05);
 CREATE TABLE [C_PARAMS_NMVOC] ([VEH_ID] smallint NOT NULL, [NMVOC_ID] smallint NOT NULL, [HOT_COLD] float,
   [EVAP_ETHANOL] float, [EVAP_ETHER] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_NMVOC] ON [C_PARAMS_NMVOC] ([VEH_ID], [NMVOC_ID]);
+-- Species shares of exhaust and evaporative NMVOC (alkines), PAH in ug/km, PCDD/F in pg/km.
+INSERT INTO [C_PARAMS_NMVOC] SELECT v.[VEH_ID], n.column1, CASE v.[1_FUEL_ID] WHEN 3 THEN n.column3 ELSE n.column2 END,
+  n.column4, n.column5
+FROM [B_VEHICLES] v, (VALUES (1,0.02,0.01,0.01,0.01), (2,0.01,0.005,0.02,0.02), (3,0.05,0.02,0.01,0.01),
+  (4,0.1,0.01,0.05,0.04), (5,600,2000,NULL,NULL), (6,1,5,NULL,NULL), (7,50,80,NULL,NULL)) n;
 CREATE TABLE [C_PARAMS_AC] ([FUEL_ID] smallint NOT NULL, [AC_ID] smallint NOT NULL, [MODE_ID] smallint NOT NULL,
   [A_PARAM] float, [B_PARAM] float, [C_PARAM] float, [D_PARAM] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_AC] ON [C_PARAMS_AC] ([FUEL_ID], [AC_ID], [MODE_ID]);
+-- A/C energy (as g CO2/km): the larger of C_PARAM and A_PARAM * temperature + B_PARAM, at most D_PARAM.
+INSERT INTO [C_PARAMS_AC] SELECT f.column1, a.[AC_ID], m.[MODE_ID], 0.5 + 0.25 * a.[AC_ID], -4, a.[AC_ID],
+  CASE WHEN m.[MODE_ID] <= 2 THEN 40 ELSE 25 END
+FROM (VALUES (2), (3), (4)) f, [A_AC] a, [A_MODE] m WHERE m.[MODE_ID] > 0;
 CREATE TABLE [C_PARAMS_FUEL_EFFECT] ([YEAR_ID] smallint NOT NULL, [GAS_E100] float, [GAS_150] float,
   [GAS_AROMATICS] float, [GAS_OLEFINS] float, [DSL_PCA] float, [DSL_CN] float, [DSL_T95] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_FUEL_EFFECT] ON [C_PARAMS_FUEL_EFFECT] ([YEAR_ID]);
+-- Market fuel of each fuel year: petrol evaporated at 100 and 150 °C, aromatics, olefins (shares);
+-- diesel polycyclic aromatics (share), cetane number, T95 (°C).
+INSERT INTO [C_PARAMS_FUEL_EFFECT] VALUES (1996,0.5,0.83,0.4,0.1,0.09,51,350), (2000,0.52,0.84,0.37,0.1,0.07,52,345),
+  (2005,0.54,0.85,0.34,0.09,0.05,53,340), (2009,0.55,0.86,0.32,0.08,0.04,54,335);
 
 -- Fuel properties per fuel component: MJ/kg, atomic H:C and O:C, kg/m3, contents in ppm by weight;
 -- FUEL_CONSUMPTION is the statistical energy use (TJ).
