@@ -59,7 +59,8 @@ Public Class fuel_balance
         ' calc energy consumption
         fuel_calculated.energy_consumption = calc_sum("VEH_ID = " & vehicle.id & " AND POLLUTANT_ID = " & 5)
         fuel_calculated.energy_consumption_rest = calc_sum("VEH_ID = " & vehicle.id & " AND POLLUTANT_ID = " & 5 & " AND EMISSION_ID = " & 3)
-        fuel_calculated.energy_consumption_diurnal = calc_sum("VEH_ID = " & vehicle.id & " AND POLLUTANT_ID = " & 3 & " AND EMISSION_ID = " & 3)
+        ' The diurnal energy is booked under VOC, which add_emission scales by 1e-3 instead of EC's 1e-6.
+        fuel_calculated.energy_consumption_diurnal = calc_sum("VEH_ID = " & vehicle.id & " AND POLLUTANT_ID = " & 3 & " AND EMISSION_ID = " & 3) * 0.001
 
         ' this is for vehicles that are potentially not blend based
         If PROJECT.blend_funcs.supports_blends(vehicle.fuel.id) Then

@@ -1,37 +1,165 @@
+''' <summary>
+''' The calculation jobs (energy balance, year and all-years runs, factor overrides) on a project made
+''' from the shipped baseline, then the rules they rest on.
+''' </summary>
 <Collection("app")>
 Public Class CalcTests
-    <Fact>
-    Public Sub Scratch()
+    Private Shared ReadOnly modes As String() = {"OP", "PK", "R", "H"}
+
+    ''' <summary>A new project with 2020 and 2021, the given vehicles (all when none) in both; 2020 active.</summary>
+    Private Shared Sub NewProject(ParamArray vehicles As Short())
         If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
         PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Workers.Wait()
         PROJECT.year_funcs.Add(New Short() {2020, 2021}) : Workers.Wait()
         PROJECT.year_funcs.Selects(2020) : Workers.Wait()
-        PROJECT.vehicle_funcs.select_vehicles(BASE.tB_VEHICLES.AsEnumerable().Select(Function(r) r.Field(Of Short)("VEH_ID")).ToArray(), False, True) : Workers.Wait()
+        If vehicles.Length = 0 Then vehicles = BASE.tB_VEHICLES.AsEnumerable().Select(Function(r) r.Field(Of Short)("VEH_ID")).ToArray()
+        PROJECT.vehicle_funcs.select_vehicles(vehicles, True, True) : Workers.Wait()
+        Workers.Messages.Clear()
+    End Sub
+
+    ''' <summary>Writes a value of the active year into a project table, as the input grids leave it.</summary>
+    Private Shared Sub SetValue(table As DataTable, key As Object(), column As String, value As Object)
+        Dim r = table.Rows.Find(key)
+        If r Is Nothing Then
+            r = table.NewRow()
+            r("YEAR") = PROJECT.active_year.year_ID
+            For i = 0 To key.Length - 1
+                r(table.PrimaryKey(i)) = key(i)
+            Next
+            table.Rows.Add(r)
+        End If
+        r(column) = value
+        r.AcceptChanges()
+    End Sub
+
+    ''' <summary>The LPG bifuel car runs 40% of its mileage on LPG.</summary>
+    Private Shared Sub SetBifuelShares()
+        For Each veh As Short In {9, 20009}
+            SetValue(PROJECT.tE_INPUT_VEHICLES_BIFUELS, {veh, CShort(2), CShort(4)}, "1_BIFUEL_PERC", 0.6)
+            SetValue(PROJECT.tE_INPUT_VEHICLES_BIFUELS, {veh, CShort(2), CShort(4)}, "2_BIFUEL_PERC", 0.4)
+        Next
+    End Sub
+
+    Private Shared Function Total(row As DataRow, Optional suffix As String = "_EMISSIONS") As Double
+        If row Is Nothing Then Return 0
+        Return modes.Sum(Function(m) If(IsDBNull(row(m & suffix)), 0.0, CDbl(row(m & suffix))))
+    End Function
+
+    Private Shared Function Total(emission As EMISSIONS, veh As Short, pollutant As POLLUTANTS) As Double
+        Return Total(PROJECT.tH_EMISSIONS.Rows.Find({emission, veh, pollutant}))
+    End Function
+
+    ''' <summary>Energy use (EC, TJ) of the active year's vehicles on one fuel.</summary>
+    Private Shared Function FuelUse(fuel As FUELS) As Double
+        Return PROJECT.tH_EMISSIONS.Select("POLLUTANT_ID = 5").Where(Function(r) New vehicle(r("VEH_ID")).fuel.id = fuel).Sum(Function(r) Total(r))
+    End Function
+
+    Private Shared Function Consumption(fuelPrimaryId As Short) As Double
+        Return BASE.tC_PARAMS_FUEL_SPECS.Rows.Find(fuelPrimaryId)("FUEL_CONSUMPTION")
+    End Function
+
+    <Fact>
+    Public Sub Calculate_emissions_gives_a_result_on_every_path()
+        NewProject()
+        SetBifuelShares()
         With PROJECT.active_year
-            .ac_effect = True : .lube_effect = True : .scr_co2_effect = True : .co2_effect = True
+            .ac_effect = True : .lube_effect = True : .scr_co2_effect = True
             .mil_deg_type = MILDEG_EFFECT.WITHOUT_IM_EEFECT : .fuel_year = FUEL_YEARS._2005
         End With
-        Dim b = PROJECT.tE_INPUT_VEHICLES_BIFUELS.NewRow
-        b("YEAR") = 2020 : b("VEH_ID") = 9 : b("1_FUEL_ID") = 2 : b("2_FUEL_ID") = 4 : b("1_BIFUEL_PERC") = 0.6 : b("2_BIFUEL_PERC") = 0.4
-        PROJECT.tE_INPUT_VEHICLES_BIFUELS.Rows.Add(b)
-        Dim b2 = PROJECT.tE_INPUT_VEHICLES_BIFUELS.NewRow
-        b2.ItemArray = b.ItemArray : b2("VEH_ID") = 20009
-        PROJECT.tE_INPUT_VEHICLES_BIFUELS.Rows.Add(b2)
-        PROJECT.tE_INPUT_VEHICLES_BIFUELS.AcceptChanges()
         PROJECT.calc_year() : Workers.Wait()
-        Dim s = String.Join(vbLf, Workers.Messages) & vbLf
-        For Each t As DataTable In PROJECT.tF_DATASET.Tables
-            s &= t.TableName & " " & t.Rows.Count & vbLf
+        Assert.Empty(Workers.Messages)
+
+        ' Hot (each equation, per-mode rows of the van, slopes and loads of the truck and bus, the
+        ' LPG part of the bifuel car), cold, evaporation (car and motorcycle), A/C, lubricant, SCR.
+        For Each k In {(EMISSIONS.HOT, 1, POLLUTANTS.CO), (EMISSIONS.HOT, 3, POLLUTANTS.NOx), (EMISSIONS.HOT, 5, POLLUTANTS.NOx),
+                       (EMISSIONS.HOT, 1, POLLUTANTS.VOC), (EMISSIONS.HOT, 3, POLLUTANTS.TSP), (EMISSIONS.HOT, 6, POLLUTANTS.EC),
+                       (EMISSIONS.HOT, 7, POLLUTANTS.EC), (EMISSIONS.HOT, 1, POLLUTANTS.CH4), (EMISSIONS.HOT, 20009, POLLUTANTS.CO),
+                       (EMISSIONS.HOT, 3, POLLUTANTS.N2O), (EMISSIONS.HOT, 1, POLLUTANTS.NH3), (EMISSIONS.HOT, 6, POLLUTANTS.N2O),
+                       (EMISSIONS.HOT, 3, POLLUTANTS.NO2), (EMISSIONS.HOT, 3, POLLUTANTS.BC), (EMISSIONS.HOT, 3, POLLUTANTS.OM),
+                       (EMISSIONS.HOT, 1, POLLUTANTS.NMVOC), (EMISSIONS.HOT, 3, POLLUTANTS.CO2), (EMISSIONS.HOT, 3, POLLUTANTS.SO2),
+                       (EMISSIONS.HOT, 1, POLLUTANTS.Pb), (EMISSIONS.COLD, 1, POLLUTANTS.CO), (EMISSIONS.COLD, 3, POLLUTANTS.PM25),
+                       (EMISSIONS.COLD, 1, POLLUTANTS.CH4), (EMISSIONS.COLD, 1, POLLUTANTS.N2O), (EMISSIONS.COLD, 5, POLLUTANTS.CO2),
+                       (EMISSIONS.EVAP, 1, POLLUTANTS.VOC), (EMISSIONS.EVAP, 8, POLLUTANTS.NMVOC), (EMISSIONS.AC, 2, POLLUTANTS.CO2),
+                       (EMISSIONS.LUBE, 6, POLLUTANTS.LC), (EMISSIONS.LUBE, 6, POLLUTANTS.CO2), (EMISSIONS.SCR, 7, POLLUTANTS.CO2),
+                       (EMISSIONS.TYRE, 7, POLLUTANTS.PM10), (EMISSIONS.BRAKE_WEAR, 8, POLLUTANTS.Copper),
+                       (EMISSIONS.ROAD_ABRASION, 5, POLLUTANTS.TSP)}
+            Assert.True(Total(k.Item1, CShort(k.Item2), k.Item3) > 0, $"{k.Item1} {k.Item2} {k.Item3}")
         Next
-        For Each r As DataRow In PROJECT.tH_EMISSIONS.Rows
-            Dim tt = 0.0
-            For Each m In {"OP", "PK", "R", "H"}
-                If Not IsDBNull(r(m & "_EMISSIONS")) Then tt += r(m & "_EMISSIONS")
-            Next
-            If tt <> 0 Then s &= $"{r("EMISSION_ID")} {r("VEH_ID")} {r("POLLUTANT_ID")} {tt}" & vbLf
+        ' Mileage degradation and fuel effect of the Euro 3 petrol car, NMVOC species, the ETBE and FAME
+        ' parts of CO2, the aggregated results.
+        Assert.True(PROJECT.tF_CF_MIL_DEG.Rows.Find({CShort(1), POLLUTANTS.CO})("OP_MIL_DEG_FACTOR") > 1.1)
+        Assert.NotEqual(1.0, CDbl(PROJECT.tF_CF_FUEL_EFFECTS.Rows.Find({CShort(1), POLLUTANTS.CO})("FUEL_EFFECTS_FACTOR")), 3)
+        Assert.True(PROJECT.tF_CF_BETA_VEH.Select("VEH_ID = 3 AND BETA_FACTOR_VEH > 0").Length = 60)
+        Assert.True(PROJECT.tH_NMVOC.Select("VEH_ID = 1 AND TL_NMVOC > 0").Length >= BASE.tA_NMVOC.Rows.Count)
+        For Each part In {FUELS_FOSSILBIO.ETBE, FUELS_FOSSILBIO.FAME, FUELS_FOSSILBIO.BIOETHANOL, FUELS_FOSSILBIO.LUBE, FUELS_FOSSILBIO.SCR}
+            Assert.True(PROJECT.tH_ENERGY_BREAKDOWN.Select("POLLUTANT_ID = 11 AND FUEL_FOSSILBIO_ID = " & part).Sum(Function(r) Total(r)) > 0, part.ToString)
         Next
-        s &= "NMVOC " & PROJECT.tH_NMVOC.Rows.Count & " EB " & PROJECT.tH_ENERGY_BREAKDOWN.Rows.Count & " I " & PROJECT.tI_EMISSIONS.Rows.Count & vbLf
-        File.WriteAllText("/tmp/calc/out.txt", s)
+        Assert.True(PROJECT.tI_EMISSIONS.Select("YEAR = 2020 AND EMISSION_ID = 1 AND POLLUTANT_ID = 1").Sum(Function(r) Total(r)) > 0)
+        PROJECT.close() : Workers.Wait()
+    End Sub
+
+    <Fact>
+    Public Sub Energy_balance_brings_the_fuel_use_to_the_statistical_consumption()
+        NewProject()
+        Dim mileage = PROJECT.tE_INPUT_VEHICLES_fleet.Copy()
+        PROJECT.active_year.fuel_balance = True
+        PROJECT.calc_fuel_balanced() : Workers.Wait()
+        Assert.Empty(Workers.Messages)
+        Assert.Equal(6, PROJECT.tH_FUEL.Rows.Count)
+        Assert.True(PROJECT.tH_FUEL_BALANCE.Rows.Find(CShort(3))("MILEAGE_FB") > 0)
+        ' The user's inputs are left as they were.
+        Assert.Equal(mileage.Rows.Count, PROJECT.tE_INPUT_VEHICLES_fleet.Rows.Count)
+
+        PROJECT.calc_year() : Workers.Wait()
+        Assert.Empty(Workers.Messages)
+        Assert.InRange(FuelUse(FUELS.PETROL) / (Consumption(1) + Consumption(5)), 0.999, 1.001)
+        Assert.InRange(FuelUse(FUELS.DIESEL) / (Consumption(2) + Consumption(6)), 0.999, 1.001)
+        PROJECT.close() : Workers.Wait()
+    End Sub
+
+    <Fact>
+    Public Sub Calculate_all_years_fills_every_year_and_cancel_restores_the_state_before()
+        NewProject(1, 3)
+        PROJECT.calc_all_years() : Workers.Wait()
+        Assert.Empty(Workers.Messages)
+        Assert.Equal(2020, PROJECT.active_year.year_ID)
+        Dim co = Function(y As Integer) PROJECT.tI_EMISSIONS.Select("EMISSION_ID = 1 AND POLLUTANT_ID = 1 AND YEAR = " & y).Sum(Function(r) Total(r))
+        Dim before = co(2020)
+        Assert.True(before > 0 AndAlso co(2021) > 0)
+
+        ' Twice the stock, then a run cancelled once it has reached 2021: 2020 keeps its results.
+        SetValue(PROJECT.tE_INPUT_VEHICLES_fleet, {CShort(1)}, "POPULATION", 2 * CDbl(BASE.tC_INPUT_VEHICLES.Rows.Find(CShort(1))("POPULATION")))
+        PROJECT.calc_all_years()
+        Do While PROJECT.workerChain IsNot Nothing
+            Dim w = VARS.backworker
+            If PROJECT.active_year?.year_ID = 2021 AndAlso w IsNot Nothing AndAlso w.IsBusy Then w.CancelAsync()
+            Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(5)
+        Loop
+        Workers.Wait()
+        Assert.Equal(2020, PROJECT.active_year.year_ID)
+        Assert.Equal(before, co(2020))
+        PROJECT.close() : Workers.Wait()
+    End Sub
+
+    <Fact>
+    Public Sub A_factor_override_is_used_by_the_next_run_and_kept_on_save()
+        NewProject(1)
+        PROJECT.calc_year() : Workers.Wait()
+        Dim hot = Total(EMISSIONS.HOT, 1, POLLUTANTS.CO)
+        Dim factor As DataRow = PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(1), POLLUTANTS.CO})
+        SetValue(PROJECT.tG_EF_HOT_FINAL, {CShort(1), CShort(POLLUTANTS.CO)}, "R_HOT_FACTOR", 3 * CDbl(factor("R_HOT_FACTOR")))
+        Dim rural = CDbl(PROJECT.tH_EMISSIONS.Rows.Find({EMISSIONS.HOT, CShort(1), POLLUTANTS.CO})("R_EMISSIONS"))
+        PROJECT.calc_year() : Workers.Wait()
+        Assert.Equal(hot + 2 * rural, Total(EMISSIONS.HOT, 1, POLLUTANTS.CO), 6)
+
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "calc_override.cop")
+        PROJECT.save_as(path) : Workers.Wait()
+        PROJECT.close() : Workers.Wait()
+        PROJECT.open(path) : Workers.Wait()
+        PROJECT.year_funcs.Selects(2020) : Workers.Wait()
+        PROJECT.calc_year() : Workers.Wait()
+        Assert.Equal(hot + 2 * rural, Total(EMISSIONS.HOT, 1, POLLUTANTS.CO), 6)
         PROJECT.close() : Workers.Wait()
     End Sub
 End Class
