@@ -162,4 +162,87 @@ Public Class CalcTests
         Assert.Equal(hot + 2 * rural, Total(EMISSIONS.HOT, 1, POLLUTANTS.CO), 6)
         PROJECT.close() : Workers.Wait()
     End Sub
+    <Fact>
+    Public Sub Hot_factors_follow_their_equation_within_the_speed_limits_and_emissions_the_mode_shares()
+        NewProject(1)
+        SetValue(PROJECT.tE_INPUT_VEHICLES_share, {CShort(1)}, "OP_SPEED", 5.0)
+        SetValue(PROJECT.tE_INPUT_VEHICLES_share, {CShort(1)}, "H_SPEED", 150.0)
+        PROJECT.calc_year() : Workers.Wait()
+        Dim curves As New Dictionary(Of POLLUTANTS, Func(Of Double, Double)) From {
+            {POLLUTANTS.CO, Function(v) 2 - 0.03 * v + 0.0002 * v * v},
+            {POLLUTANTS.NOx, Function(v) (0.12 - 0.0005 * v + 0.000004 * v * v) / (1 + 0.02 * v + 0.0001 * v * v)},
+            {POLLUTANTS.VOC, Function(v) 0.5 * v ^ -0.6}, {POLLUTANTS.PM, Function(v) 0.004 - 0.0006 * Math.Log(v)},
+            {POLLUTANTS.EC, Function(v) 3.6 - 0.048 * v + 0.00032 * v * v}, {POLLUTANTS.CH4, Function(v) 60 * Math.Exp(-0.02 * v)}}
+        ' Speeds below MIN_SPEED (10) and above MAX_SPEED (130) are brought into the range.
+        Dim speeds As New Dictionary(Of String, Double) From {{"OP", 10}, {"PK", 15}, {"R", 65}, {"H", 130}}
+        Dim input = BASE.tC_INPUT_VEHICLES.Rows.Find(CShort(1))
+        For Each c In curves
+            Dim factor = PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(1), c.Key})
+            For Each m In modes
+                Assert.Equal(c.Value(speeds(m)), CDbl(factor(m & "_HOT_FACTOR")), 9)
+            Next
+        Next
+        ' A mode's hot emission is its factor times stock, mileage and the mode's share (kg).
+        Dim co = PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(1), POLLUTANTS.CO})
+        Dim hot = PROJECT.tH_EMISSIONS.Rows.Find({EMISSIONS.HOT, CShort(1), POLLUTANTS.CO})
+        For Each m In modes
+            Assert.Equal(co(m & "_HOT_FACTOR") * input("POPULATION") * input("MILEAGE") * input(m & "_SHARE") / 1000, CDbl(hot(m & "_EMISSIONS")), 3)
+        Next
+
+        ' Twice the stock gives twice the hot, cold, evaporative and non-exhaust emissions.
+        Dim paths = {(EMISSIONS.HOT, POLLUTANTS.CO), (EMISSIONS.COLD, POLLUTANTS.CO), (EMISSIONS.EVAP, POLLUTANTS.VOC), (EMISSIONS.TYRE, POLLUTANTS.PM10)}
+        Dim before = paths.Select(Function(p) Total(p.Item1, 1, p.Item2)).ToArray()
+        SetValue(PROJECT.tE_INPUT_VEHICLES_fleet, {CShort(1)}, "POPULATION", 2 * CDbl(input("POPULATION")))
+        PROJECT.calc_year() : Workers.Wait()
+        For i = 0 To paths.Length - 1
+            Assert.Equal(2.0, Total(paths(i).Item1, 1, paths(i).Item2) / before(i), 9)
+        Next
+        PROJECT.close() : Workers.Wait()
+    End Sub
+
+    <Fact>
+    Public Sub The_year_switches_turn_their_paths_on_and_off()
+        NewProject(1, 6)
+        PROJECT.calc_year() : Workers.Wait()
+        Dim on_paths = {(EMISSIONS.AC, CShort(1), POLLUTANTS.EC), (EMISSIONS.LUBE, CShort(6), POLLUTANTS.CO2), (EMISSIONS.SCR, CShort(6), POLLUTANTS.CO2)}
+        Assert.All(on_paths, Sub(p) Assert.Equal(0.0, Total(p.Item1, p.Item2, p.Item3)))
+        Assert.True(Total(EMISSIONS.EVAP, 1, POLLUTANTS.VOC) > 0)
+        Assert.Equal(0, PROJECT.tF_CF_FUEL_EFFECTS.Rows.Count)
+
+        With PROJECT.active_year
+            .ac_effect = True : .lube_effect = True : .scr_co2_effect = True : .no_evap = True : .fuel_year = FUEL_YEARS._2009
+        End With
+        PROJECT.calc_year() : Workers.Wait()
+        Assert.All(on_paths, Sub(p) Assert.True(Total(p.Item1, p.Item2, p.Item3) > 0, p.ToString()))
+        Assert.Equal(0.0, Total(EMISSIONS.EVAP, 1, POLLUTANTS.VOC))
+        Assert.Equal(4, PROJECT.tF_CF_FUEL_EFFECTS.Select("VEH_ID = 1").Length)
+        PROJECT.close() : Workers.Wait()
+    End Sub
+
+    <Fact>
+    Public Sub Mileage_degradation_fuel_effect_slope_and_load_scale_the_hot_factor()
+        NewProject(1, 6)
+        PROJECT.calc_year() : Workers.Wait()
+        Dim co = PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(1), POLLUTANTS.CO}).ItemArray
+        Dim fc = PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(6), POLLUTANTS.EC}).ItemArray
+
+        ' The truck drives rural roads at +2% (row x1.4 against x1.1 on the level) and highways at
+        ' full load (x1.25).
+        PROJECT.active_year.mil_deg_type = MILDEG_EFFECT.WITHOUT_IM_EEFECT
+        PROJECT.active_year.fuel_year = FUEL_YEARS._2005
+        SetValue(PROJECT.tE_INPUT_VEHICLES_sloap_load, {CShort(6)}, "R_SLOPE_ID", CShort(5))
+        SetValue(PROJECT.tE_INPUT_VEHICLES_sloap_load, {CShort(6)}, "H_LOAD", 0.9)
+        PROJECT.calc_year() : Workers.Wait()
+        Dim degradation = PROJECT.tF_CF_MIL_DEG.Rows.Find({CShort(1), POLLUTANTS.CO})
+        Dim fuel_effect = CDbl(PROJECT.tF_CF_FUEL_EFFECTS.Rows.Find({CShort(1), POLLUTANTS.CO})("FUEL_EFFECTS_FACTOR"))
+        Dim co2 = PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(1), POLLUTANTS.CO})
+        Dim fc2 = PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(6), POLLUTANTS.EC})
+        For Each m In modes
+            Dim i = co2.Table.Columns(m & "_HOT_FACTOR").Ordinal
+            Assert.True(degradation(m & "_MIL_DEG_FACTOR") > 1)
+            Assert.Equal(co(i) * degradation(m & "_MIL_DEG_FACTOR") * fuel_effect, CDbl(co2(i)), 9)
+            Assert.Equal(fc(i) * If(m = "R", 1.4 / 1.1, If(m = "H", 1.25 / 1.1, 1)), CDbl(fc2(i)), 9)
+        Next
+        PROJECT.close() : Workers.Wait()
+    End Sub
 End Class
