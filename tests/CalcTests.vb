@@ -8,6 +8,9 @@ Public Class CalcTests
 
     ''' <summary>A new project with 2020 and 2021, the given vehicles (all when none) in both; 2020 active.</summary>
     Private Shared Sub NewProject(ParamArray vehicles As Short())
+        ' The workers' completions then run on this thread while Workers.Wait pumps its messages,
+        ' not on pool threads beside the test.
+        Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext())
         If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
         PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Workers.Wait()
         PROJECT.year_funcs.Add(New Short() {2020, 2021}) : Workers.Wait()
@@ -134,7 +137,7 @@ Public Class CalcTests
             Dim w = VARS.backworker
             If PROJECT.active_year?.year_ID = 2021 AndAlso w IsNot Nothing AndAlso w.IsBusy Then w.CancelAsync()
             Windows.Forms.Application.DoEvents()
-            Threading.Thread.Sleep(5)
+            Threading.Thread.Sleep(1)
         Loop
         Workers.Wait()
         Assert.Equal(2020, PROJECT.active_year.year_ID)
