@@ -69,8 +69,11 @@ Public Class CalcTests
             .ac_effect = True : .lube_effect = True : .scr_co2_effect = True
             .mil_deg_type = MILDEG_EFFECT.WITHOUT_IM_EEFECT : .fuel_year = FUEL_YEARS._2005
         End With
+        Assert.False(PROJECT.active_year.has_ran)
         PROJECT.calc_year() : Workers.Wait()
         Assert.Empty(Workers.Messages)
+        ' The Factors and Results menus follow this.
+        Assert.True(PROJECT.active_year.has_ran)
 
         ' Hot (each equation, per-mode rows of the van, slopes and loads of the truck and bus, the
         ' LPG part of the bifuel car), cold, evaporation (car and motorcycle), A/C, lubricant, SCR.
@@ -214,8 +217,15 @@ Public Class CalcTests
 
     <Fact>
     Public Sub The_year_switches_turn_their_paths_on_and_off()
-        NewProject(1, 6)
+        NewProject(1, 2, 6)
+        ' Type-approval data of the Euro 6 petrol car's registrations 2015-2020 for the CO2 correction.
+        For y As Short = 2015 To 2020
+            For Each c In {("SHARE_REG", 1 / 6), ("CAPACITY", 1400.0), ("MASS", 1250.0), ("CO2_TA", 120.0)}
+                SetValue(PROJECT.tE_INPUT_CO2_CORRECTION, {CShort(2), y}, c.Item1, c.Item2)
+            Next
+        Next
         PROJECT.calc_year() : Workers.Wait()
+        Dim fc = CDbl(PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(2), POLLUTANTS.EC})("R_HOT_FACTOR"))
         Dim on_paths = {(EMISSIONS.AC, CShort(1), POLLUTANTS.EC), (EMISSIONS.LUBE, CShort(6), POLLUTANTS.CO2), (EMISSIONS.SCR, CShort(6), POLLUTANTS.CO2)}
         Assert.All(on_paths, Sub(p) Assert.Equal(0.0, Total(p.Item1, p.Item2, p.Item3)))
         Assert.True(Total(EMISSIONS.EVAP, 1, POLLUTANTS.VOC) > 0)
@@ -223,8 +233,10 @@ Public Class CalcTests
 
         With PROJECT.active_year
             .ac_effect = True : .lube_effect = True : .scr_co2_effect = True : .no_evap = True : .fuel_year = FUEL_YEARS._2009
+            .co2_effect = True
         End With
         PROJECT.calc_year() : Workers.Wait()
+        Assert.InRange(CDbl(PROJECT.tF_EF_HOT_FINAL.Rows.Find({CShort(2), POLLUTANTS.EC})("R_HOT_FACTOR")) / fc, 0.5, 0.9)
         Assert.All(on_paths, Sub(p) Assert.True(Total(p.Item1, p.Item2, p.Item3) > 0, p.ToString()))
         Assert.Equal(0.0, Total(EMISSIONS.EVAP, 1, POLLUTANTS.VOC))
         Assert.Equal(4, PROJECT.tF_CF_FUEL_EFFECTS.Select("VEH_ID = 1").Length)
