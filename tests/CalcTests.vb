@@ -43,9 +43,10 @@ Public Class CalcTests
         Next
     End Sub
 
-    Private Shared Function Total(row As DataRow, Optional suffix As String = "_EMISSIONS") As Double
+    ''' <summary>The sum over the driving modes of a results row (0 without a row).</summary>
+    Private Shared Function Total(row As DataRow) As Double
         If row Is Nothing Then Return 0
-        Return modes.Sum(Function(m) If(IsDBNull(row(m & suffix)), 0.0, CDbl(row(m & suffix))))
+        Return modes.Sum(Function(m) If(IsDBNull(row(m & "_EMISSIONS")), 0.0, CDbl(row(m & "_EMISSIONS"))))
     End Function
 
     Private Shared Function Total(emission As EMISSIONS, veh As Short, pollutant As POLLUTANTS) As Double
