@@ -9,6 +9,7 @@ Public Class ExchangeTests
     Implements IDisposable
     Private ReadOnly main As frm_main
     Private Shared ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "exchange_tests")
+    Private Shared ReadOnly years As Short() = {2020, 2021}
 
     Public Sub New()
         ' Worker completions run on this thread while Workers.Wait pumps, so chained workers start.
@@ -18,7 +19,7 @@ Public Class ExchangeTests
         Directory.CreateDirectory(dir)
         If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
         PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Workers.Wait()
-        PROJECT.year_funcs.Add(New Short() {2020, 2021}) : Workers.Wait()
+        PROJECT.year_funcs.Add(years) : Workers.Wait()
         PROJECT.year_funcs.Selects(2020) : Workers.Wait()
         PROJECT.vehicle_funcs.select_vehicles(New Short() {1, 3, 5, 9, 20009}, True, True) : Workers.Wait()
         Workers.Messages.Clear()
@@ -33,54 +34,80 @@ Public Class ExchangeTests
         Directory.Delete(dir, True)
     End Sub
 
-    Private Shared Function InputColumns(Optional filter As String = "") As String()
-        Return BASE._1_COLUMNS.Select("[TYPE] = 'INPUT'" & filter, "ORDERBY ASC").Select(Function(r) CStr(r("COLUMN_NAME"))).ToArray()
-    End Function
-
-    ''' <summary>Every cell of every sheet, as text, from an .xlsx or .xls workbook.</summary>
-    Private Shared Function Cells(f As String) As String
-        Dim sb As New Text.StringBuilder
+    ''' <summary>The rows of every sheet of an .xlsx or .xls workbook: numbers as Double, the rest as text.</summary>
+    Private Shared Function Book(f As String) As Dictionary(Of String, List(Of Object()))
+        Dim b As New Dictionary(Of String, List(Of Object()))
         If f.EndsWith(".xlsx") Then
             Using p As New ExcelPackage(New FileInfo(f))
                 For Each s In p.Workbook.Worksheets
+                    Dim rows = New List(Of Object())
+                    b.Add(s.Name, rows)
                     If s.Dimension Is Nothing Then Continue For
-                    For Each c In s.Cells(s.Dimension.Address)
-                        sb.AppendLine(s.Name & "!" & c.Address & "=" & Convert.ToString(c.Value, Globalization.CultureInfo.InvariantCulture))
+                    For r = 1 To s.Dimension.End.Row
+                        rows.Add(Enumerable.Range(1, s.Dimension.End.Column).Select(Function(c) s.Cells(r, c).Value).ToArray())
                     Next
                 Next
             End Using
         Else
             Using st = File.OpenRead(f)
-                Dim b As New NPOI.HSSF.UserModel.HSSFWorkbook(st)
-                For i = 0 To b.NumberOfSheets - 1
-                    For Each r As NPOI.SS.UserModel.IRow In b.GetSheetAt(i)
-                        For Each c In r.Cells
-                            sb.AppendLine(b.GetSheetName(i) & "!" & c.Address.ToString() & "=" & If(c.CellType = NPOI.SS.UserModel.CellType.Numeric, c.NumericCellValue.ToString(Globalization.CultureInfo.InvariantCulture), c.ToString()))
-                        Next
+                Dim x As New NPOI.HSSF.UserModel.HSSFWorkbook(st)
+                For i = 0 To x.NumberOfSheets - 1
+                    Dim s = x.GetSheetAt(i), rows = New List(Of Object())
+                    b.Add(s.SheetName, rows)
+                    For r = 0 To s.LastRowNum
+                        Dim row = s.GetRow(r)
+                        rows.Add(If(row Is Nothing, {}, Enumerable.Range(0, row.LastCellNum).Select(Function(c) row.GetCell(c)).Select(Function(c) If(c Is Nothing, Nothing, If(c.CellType = NPOI.SS.UserModel.CellType.Numeric, CObj(c.NumericCellValue), c.ToString()))).ToArray()))
                     Next
                 Next
             End Using
         End If
-        Return sb.ToString()
+        Return b
     End Function
 
-    Private Shared Sub Export(f As String, type As EXPORT_TABLE_TYPE)
-        Dim w As New worker_table_export_years(EXPORT_TYPE.INPUT, New Short() {2020, 2021}, InputColumns())
+    ''' <summary>Every cell of every sheet as "SHEET!A1=value".</summary>
+    Private Shared Function Cells(f As String) As String()
+        Return Book(f).SelectMany(Function(s) s.Value.SelectMany(Function(r, i) r.Select(Function(v, j) s.Key & "!" & ChrW(65 + j) & (i + 1) & "=" & Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))).ToArray()
+    End Function
+
+    ''' <summary>The numbers under a header of the first row (its first line).</summary>
+    Private Shared Function Column(b As Dictionary(Of String, List(Of Object())), sheet As String, header As String) As Double()
+        Dim c = Array.FindIndex(b(sheet)(0), Function(v) Convert.ToString(v).Split(ChrW(10))(0) = header)
+        Assert.True(c >= 0, sheet & " has no column " & header)
+        Return b(sheet).Skip(1).Select(Function(r) If(c < r.Length AndAlso TypeOf r(c) Is Double, CDbl(r(c)), 0.0)).ToArray()
+    End Function
+
+    Private Shared Sub AssertClose(expected As Double, actual As Double)
+        Assert.InRange(actual, expected - Math.Abs(expected) * 0.000000001, expected + Math.Abs(expected) * 0.000000001)
+    End Sub
+
+    Private Shared Function Sql(query As String) As Double
+        Return CDbl(DATA_BASE.get_datatable(query, PROJECT.sqlce_con, "X").Rows(0)(0))
+    End Function
+
+    Private Shared Function InputColumns(Optional filter As String = "") As String()
+        Return BASE._1_COLUMNS.Select("[TYPE] = 'INPUT'" & filter, "ORDERBY ASC").Select(Function(r) CStr(r("COLUMN_NAME"))).ToArray()
+    End Function
+
+    Private Shared Sub Export(w As worker_table_export_years, f As String, type As EXPORT_TABLE_TYPE)
         w.file_path = f : w.file_type_table = type
         w.Init() : Workers.Wait()
     End Sub
 
-    Private Shared Sub Import(f As String, type As EXPORT_TABLE_TYPE)
-        Dim w As New worker_table_import_years(New Short() {2020, 2021}, InputColumns(" AND [IMPORT] = 1"))
-        w.file_path = f : w.file_type_table = type
-        w.Init()
-        ' As the import form does: the active year reloads.
-        Dim r As New worker_year_reselect(PROJECT.active_year.year_ID)
-        r.Init()
-        Workers.Wait()
+    ''' <summary>Exports every input of both years, as the form does with everything ticked.</summary>
+    Private Shared Sub Export(f As String, type As EXPORT_TABLE_TYPE)
+        Export(New worker_table_export_years(EXPORT_TYPE.INPUT, years, InputColumns()), f, type)
     End Sub
 
-    ''' <summary>Sets a cell of a sheet, found by the text of its row's first cell and its column's header.</summary>
+    ''' <summary>Imports every importable input into both years, then reloads the active year as the form does.</summary>
+    Private Shared Sub Import(f As String, type As EXPORT_TABLE_TYPE)
+        Dim w As New worker_table_import_years(years, InputColumns(" AND [IMPORT] = 1"))
+        w.file_path = f : w.file_type_table = type
+        w.Init()
+        Dim r As New worker_year_reselect(PROJECT.active_year.year_ID)
+        r.Init() : Workers.Wait()
+    End Sub
+
+    ''' <summary>Sets a cell, found by the text in one of its row's first two cells and its column's header.</summary>
     Private Shared Sub SetCell(f As String, sheet As String, rowText As String, header As String, value As Object)
         If f.EndsWith(".xlsx") Then
             Using p As New ExcelPackage(New FileInfo(f))
@@ -118,7 +145,7 @@ Public Class ExchangeTests
         Export(f2, type)
         Assert.Empty(Workers.Messages)
         ' Annual activity is not an input: the export works it out from the stored stock and mileage.
-        Dim lines = Function(x As String) x.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(l) Not l.StartsWith("ANNUAL_ACTIVITY!"))
+        Dim lines = Function(x As String()) x.Where(Function(l) Not l.StartsWith("ANNUAL_ACTIVITY!"))
         Assert.Equal({"STOCK!F3=123456"}, lines(Cells(f2)).Except(lines(exported)))
         Assert.Equal({"STOCK!F3=150000"}, lines(exported).Except(lines(Cells(f2))))
         PROJECT.year_funcs.Selects(2021) : Workers.Wait()
@@ -140,5 +167,35 @@ Public Class ExchangeTests
             Workers.Messages.Clear()
             Assert.Equal(0, DATA_BASE.get_datatable("SELECT * FROM E_INPUT_VEHICLES", PROJECT.sqlce_con, "E_INPUT_VEHICLES").Rows.Count)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub Factors_results_and_breakdown_exports_hold_the_calculated_numbers()
+        PROJECT.calc_all_years() : Workers.Wait()
+        Dim modes As Short() = {1, 2, 3, 4, 32767}, emissions As Short() = {1, 2, 3, 32767}
+        Dim f = Path.Combine(dir, "results.xlsx")
+        Export(New worker_table_export_years(EXPORT_TYPE.EMISSIONS, years, {CShort(POLLUTANTS.CO), CShort(POLLUTANTS.NMVOC)}, modes, emissions), f, EXPORT_TABLE_TYPE.EXCEL_2010)
+        Dim b = Book(f)
+        Assert.Equal({"SHEETS", "CO_HOT", "CO_COLD", "CO_TOTAL", "NMVOC_HOT", "NMVOC_COLD", "NMVOC_EVAP", "NMVOC_TOTAL", "NMVOCSPEC_HOT", "NMVOCSPEC_COLD", "NMVOCSPEC_EVAP", "NMVOCSPEC_TOTAL"}, b.Keys)
+        For Each y In years
+            For Each m In {"OP", "PK", "R", "H"}
+                AssertClose(Sql("SELECT SUM(" & m & "_EMISSIONS) FROM H_EMISSIONS WHERE POLLUTANT_ID = 1 AND YEAR = " & y), Column(b, "CO_TOTAL", y & "_" & m).Sum())
+            Next
+            AssertClose(Sql("SELECT SUM(COALESCE(OP_EMISSIONS,0) + COALESCE(PK_EMISSIONS,0) + COALESCE(R_EMISSIONS,0) + COALESCE(H_EMISSIONS,0)) FROM H_EMISSIONS WHERE POLLUTANT_ID = 10 AND EMISSION_ID = 3 AND YEAR = " & y), Column(b, "NMVOC_EVAP", y & "_T").Sum())
+        Next
+
+        f = Path.Combine(dir, "breakdown.xls")
+        Export(New worker_table_export_years(EXPORT_TYPE.ENERGY_BREAKDOWN, years, {CShort(POLLUTANTS.CO2)}, modes, emissions), f, EXPORT_TABLE_TYPE.EXCEL_2003)
+        b = Book(f)
+        Assert.Equal({"SHEETS", "CO2_HOT", "CO2_COLD", "CO2_TOTAL"}, b.Keys)
+        AssertClose(Sql("SELECT SUM(OP_EMISSIONS + PK_EMISSIONS + R_EMISSIONS + H_EMISSIONS) FROM H_ENERGY_BREAKDOWN WHERE POLLUTANT_ID = 11 AND YEAR = 2021"), Column(b, "CO2_TOTAL", "2021_T").Sum())
+
+        f = Path.Combine(dir, "factors.xlsx")
+        Export(New worker_table_export_years(EXPORT_TYPE.FACTORS, years, {CShort(POLLUTANTS.CO)}), f, EXPORT_TABLE_TYPE.EXCEL_2010)
+        b = Book(f)
+        Assert.Contains("EVAP_DRN_CON", b.Keys)
+        Dim diesel = b("HOT_CO").FindIndex(Function(r) "Diesel".Equals(r(1))) - 1
+        Assert.Equal(Sql("SELECT OP_HOT_FACTOR FROM F_EF_HOT_FINAL WHERE POLLUTANT_ID = 1 AND VEH_ID = 3 AND YEAR = 2021"), Column(b, "HOT_CO", "2021_OP")(diesel))
+        Assert.Empty(Workers.Messages)
     End Sub
 End Class
