@@ -187,16 +187,16 @@ Public Class worker_export_NFR
             ProgVal += 1
 
             For Each dataRowNFR As DataRow In dataTableNFR.Rows
-                ' NPOI row and cell indexes are 0-based.
-                row = my_sheet.GetRow(dataRowNFR("ROW"))
+                ' NPOI row and cell indexes are 0-based, ROW and COL_NUM 1-based as in HandleXLSX.
+                row = my_sheet.GetRow(dataRowNFR("ROW") - 1)
                 If row Is Nothing Then
-                    row = my_sheet.CreateRow(dataRowNFR("ROW"))
+                    row = my_sheet.CreateRow(dataRowNFR("ROW") - 1)
                 End If
 
                 For Each dataColumnNFR As DataColumn In dataRowNFR.Table.Columns.Cast(Of DataColumn).Where(Function(x) x.ExtendedProperties("COL_NUM") > 0)
-                    colNFR = row.GetCell(dataColumnNFR.ExtendedProperties("COL_NUM"))
+                    colNFR = row.GetCell(dataColumnNFR.ExtendedProperties("COL_NUM") - 1)
                     If colNFR Is Nothing Then
-                        colNFR = row.CreateCell(dataColumnNFR.ExtendedProperties("COL_NUM"))
+                        colNFR = row.CreateCell(dataColumnNFR.ExtendedProperties("COL_NUM") - 1)
                     End If
 
                     ' Blanking first drops whatever the template cell held. The switch to Numeric

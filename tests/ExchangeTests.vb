@@ -198,4 +198,124 @@ Public Class ExchangeTests
         Assert.Equal(Sql("SELECT OP_HOT_FACTOR FROM F_EF_HOT_FINAL WHERE POLLUTANT_ID = 1 AND VEH_ID = 3 AND YEAR = 2021"), Column(b, "HOT_CO", "2021_OP")(diesel))
         Assert.Empty(Workers.Messages)
     End Sub
+
+    ''' <summary>A cell by its 1-based row and column, Nothing past the end.</summary>
+    Private Shared Function Cell(b As Dictionary(Of String, List(Of Object())), sheet As String, row As Integer, col As Integer) As Object
+        Dim rows = b(sheet)
+        Return If(row <= rows.Count AndAlso col <= rows(row - 1).Length, rows(row - 1)(col - 1), Nothing)
+    End Function
+
+    Private Shared Function Vehicles(filter As String) As String
+        Return String.Join(",", BASE.tB_VEHICLES.Select(filter).Select(Function(r) r("VEH_ID")))
+    End Function
+
+    <Fact>
+    Public Sub CRF_export_fills_the_mapped_cells_of_the_template()
+        PROJECT.calc_all_years() : Workers.Wait()
+        Dim template = Path.Combine(dir, "crf_template.xlsx"), f = Path.Combine(dir, "crf.xlsx")
+        Using p As New ExcelPackage(New FileInfo(template))
+            For Each name In {"Fuel", "CO2", "CH4", "N2O"}
+                Dim s = p.Workbook.Worksheets.Add(name)
+                s.Cells(1, 1).Value = "Road transport: " & name
+                s.Cells(4, 1).Value = "Vehicles" : s.Cells(4, 3).Value = 2019 : s.Cells(4, 4).Value = 2020 : s.Cells(4, 5).Value = 2021
+                s.Cells(5, 1).Value = "Passenger cars, gasoline" : s.Cells(16, 1).Value = "Method"
+                s.Cells(5, 3).Value = 7.0 : s.Cells(15, 4).Value = 9.0
+            Next
+            p.Save()
+        End Using
+        Dim w As New worker_export_CRF(years, {1S, 2S, 3S, 4S, 5S, 6S, 7S, 8S}, template, False)
+        w.file_path = f : w.file_type_table = EXPORT_TABLE_TYPE.EXCEL_2010
+        w.Init() : Workers.Wait()
+        Assert.Empty(Workers.Messages)
+        Dim b = Book(f)
+        Dim dieselCars = "SELECT SUM(OP_EMISSIONS + PK_EMISSIONS + R_EMISSIONS + H_EMISSIONS) FROM H_ENERGY_BREAKDOWN WHERE YEAR = 2021 AND FOSSILBIO_ID = 1 AND FUEL_FOSSILBIO_ID IN (3, 14) AND VEH_ID IN (" & Vehicles("CATEGORY_ID = 1") & ") AND POLLUTANT_ID = "
+        AssertClose(Sql(dieselCars & "5"), Cell(b, "Fuel", 6, 5))
+        AssertClose(Sql(dieselCars & "11") / 1000, Cell(b, "CO2", 6, 5))
+        AssertClose(Sql(dieselCars & "8") / 1000, Cell(b, "N2O", 6, 5))
+        Assert.Equal({"NCV", "T2", "T3"}, {Cell(b, "Fuel", 16, 4), Cell(b, "CO2", 16, 5), Cell(b, "CH4", 16, 4)})
+        ' The chosen years' columns are cleared from row 5 down, other years keep their numbers.
+        Assert.Equal(7.0, Cell(b, "Fuel", 5, 3))
+        Assert.Equal("", Convert.ToString(Cell(b, "Fuel", 15, 4)))
+        Assert.Equal("Road transport: Fuel", Cell(b, "Fuel", 1, 1))
+
+        ' Clearing everything first also blanks the other years.
+        w = New worker_export_CRF({2021S}, {1S}, template, True)
+        w.file_path = f : w.file_type_table = EXPORT_TABLE_TYPE.EXCEL_2010
+        w.Init() : Workers.Wait()
+        b = Book(f)
+        Assert.Equal("", Convert.ToString(Cell(b, "Fuel", 5, 3)))
+        AssertClose(Sql(dieselCars & "5"), Cell(b, "Fuel", 6, 5))
+    End Sub
+
+    <Theory>
+    <InlineData("nfr.xlsx")>
+    <InlineData("nfr.xls")>
+    Public Sub NFR_export_writes_the_NFR_sheet_of_each_year(name As String)
+        PROJECT.calc_all_years() : Workers.Wait()
+        Dim f = Path.Combine(dir, name)
+        Dim sheets = {"NFR-20", "NFR-21"}
+        If name.EndsWith(".xlsx") Then
+            Using p As New ExcelPackage(New FileInfo(f))
+                For Each s In sheets
+                    p.Workbook.Worksheets.Add(s).Cells(26, 1).Value = "1.A.3.b"
+                Next
+                p.Save()
+            End Using
+        Else
+            Dim x As New NPOI.HSSF.UserModel.HSSFWorkbook()
+            For Each s In sheets
+                x.CreateSheet(s).CreateRow(25).CreateCell(0).SetCellValue("1.A.3.b")
+            Next
+            Using st = File.Create(f)
+                x.Write(st)
+            End Using
+        End If
+        ' As the form does: one worker for each chosen year.
+        For Each y In years
+            Dim w As New worker_export_NFR(f, y, False)
+            w.Init()
+        Next
+        Workers.Wait()
+        Assert.Empty(Workers.Messages)
+        Dim b = Book(f)
+        For Each y In years
+            Dim s = "NFR-" & (y Mod 100)
+            Assert.Equal("1.A.3.b", Cell(b, s, 26, 1))
+            ' Row 27 passenger cars, row 29 heavy duty vehicles and buses; column M carbon monoxide,
+            ' AF the energy of liquid fuels; keys where the program has no number.
+            AssertClose(Sql("SELECT SUM(COALESCE(OP_EMISSIONS,0) + COALESCE(PK_EMISSIONS,0) + COALESCE(R_EMISSIONS,0) + COALESCE(H_EMISSIONS,0)) FROM H_EMISSIONS WHERE POLLUTANT_ID = 1 AND EMISSION_ID NOT IN (3,14,15,16,17) AND YEAR = " & y & " AND VEH_ID IN (" & Vehicles("CATEGORY_ID = 1") & ")") * 0.001, Cell(b, s, 27, 13))
+            AssertClose(Sql("SELECT SUM(OP_EMISSIONS + PK_EMISSIONS + R_EMISSIONS + H_EMISSIONS) FROM H_ENERGY_BREAKDOWN WHERE POLLUTANT_ID = 5 AND EMISSION_ID <> 3 AND FUEL_FOSSILBIO_ID IN (2,3,4) AND YEAR = " & y & " AND VEH_ID IN (" & Vehicles("CATEGORY_ID = 1") & ")"), Cell(b, s, 27, 32))
+            Assert.Equal({"NE", "NA", "NO"}, {Cell(b, s, 27, 23), Cell(b, s, 31, 5), Cell(b, s, 33, 33)})
+            Assert.Equal(0.0, Cell(b, s, 29, 13))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Exchange_workers_refuse_what_they_cannot_do()
+        Dim f = Path.Combine(dir, "x.xlsx")
+        Export(New worker_table_export_years(EXPORT_TYPE.INPUT, {}, {"POPULATION"}), f, EXPORT_TABLE_TYPE.EXCEL_2010)
+        Export(New worker_table_export_years(EXPORT_TYPE.INPUT, {2019S}, {"POPULATION"}), f, EXPORT_TABLE_TYPE.EXCEL_2010)
+        Import(f, EXPORT_TABLE_TYPE.EXCEL_2010)
+        Dim crf As New worker_export_CRF(years, {1S}, f, False)
+        crf.file_path = "" : crf.Init() : Workers.Wait()
+        Dim nfr As New worker_export_NFR("", 2020, False)
+        nfr.Init() : Workers.Wait()
+        Dim expected = {"Please select at least one year to be exported.", "Year 2019 does not exists in project.", "Cannot find selected file.",
+                        "Please select a proper filename.", "Please select a proper NFR file path."}
+        Assert.Equal(expected.Length, Workers.Messages.Count)
+        For i = 0 To expected.Length - 1
+            Assert.Contains(expected(i), Workers.Messages(i))
+        Next
+        Assert.False(File.Exists(f))
+
+        ' A workbook without the year's NFR sheet is left as it was.
+        Using p As New ExcelPackage(New FileInfo(f))
+            p.Workbook.Worksheets.Add("NFR-19").Cells(1, 1).Value = "kept"
+            p.Save()
+        End Using
+        Dim before = File.ReadAllBytes(f)
+        nfr = New worker_export_NFR(f, 2020, False)
+        nfr.Init() : Workers.Wait()
+        Assert.Equal(before, File.ReadAllBytes(f))
+    End Sub
 End Class

@@ -257,6 +257,9 @@ INSERT INTO [A_COUNTRY] VALUES
 
 CREATE TABLE [A_CRF] ([CRF_ID] smallint NOT NULL, [NAME] nvarchar(100), [ORDER] smallint);
 CREATE UNIQUE INDEX [PK_A_CRF] ON [A_CRF] ([CRF_ID]);
+-- CRF lists: 1 is written as summed (TJ), 2 to 4 divided by 1000; 5 to 8 write notation labels.
+INSERT INTO [A_CRF] VALUES (1,'Fuel consumption',1), (2,'CO2',2), (3,'CH4',3), (4,'N2O',4), (5,'Net calorific value',5),
+  (6,'CO2 method',6), (7,'CH4 method',7), (8,'N2O method',8);
 
 CREATE TABLE [A_EMISSION] ([EMISSION_ID] smallint NOT NULL, [NAME] nvarchar(100), [ORDER] smallint);
 CREATE UNIQUE INDEX [PK_A_EMISSION] ON [A_EMISSION] ([EMISSION_ID]);
@@ -449,11 +452,33 @@ CREATE TABLE [B_CO2_CORRECTION_TE] ([FUEL_LABEL_ID] smallint NOT NULL, [YEAR_COR
 INSERT INTO [B_CO2_CORRECTION_TE] VALUES (1,2015,0.3), (1,2016,0.35), (1,2017,0.4), (1,2018,0.45),
   (3,2015,0.25), (3,2016,0.3), (3,2017,0.35), (3,2018,0.4);
 
+-- NFR sheet columns (1-based, E = 5) and the pollutants summed into them; 1032 to 1037 are the energy
+-- of liquid, gaseous, biomass and other fuels and the activity that the NFR export works out itself.
 CREATE TABLE [B_NFR_COLS] ([COL_NUM] smallint NOT NULL, [POLLUTANT_ID] smallint, [MULTIPLIER] float);
+INSERT INTO [B_NFR_COLS] VALUES (5,2,0.001), (6,10,0.001), (7,12,0.001), (8,7,0.001), (9,22,0.001), (10,23,0.001),
+  (11,29,0.001), (12,24,0.001), (13,1,0.001), (14,13,0.001), (15,14,0.001), (16,26,0.001), (17,27,0.001),
+  (18,16,0.001), (19,15,0.001), (20,17,0.001), (21,18,0.001), (22,19,0.001),
+  (32,1032,1), (34,1034,1), (35,1035,1), (36,1036,1), (37,1037,1);
+-- Notation keys for the NFR cells the program has no number for (rows 27 to 33: the vehicle
+-- categories, evaporation, tyre and brake wear, road abrasion).
 CREATE TABLE [B_NFR_KEYS] ([ROW] smallint NOT NULL, [COL_NUM] smallint NOT NULL, [NFR_KEY] nvarchar(100));
 CREATE UNIQUE INDEX [PK_B_NFR_KEYS] ON [B_NFR_KEYS] ([ROW], [COL_NUM]);
+INSERT INTO [B_NFR_KEYS] SELECT r.column1, c.column1, c.column2
+FROM (VALUES (27), (28), (29), (30), (31), (32), (33)) r,
+     (VALUES (23,'NE'), (24,'NE'), (25,'NE'), (26,'NE'), (27,'NE'), (28,'NE'), (29,'NE'), (30,'NE'), (33,'NO')) c;
+INSERT INTO [B_NFR_KEYS] VALUES (31,5,'NA'), (31,7,'NA'), (31,8,'NA'), (31,9,'NA'), (31,10,'NA'), (31,11,'NA'),
+  (31,12,'NA'), (31,13,'NA');
+-- CRF cells: list, template sheet, row, and the category, fossil/bio part and fuel part whose
+-- grouped results are summed into it (year columns are found by the years in row 4).
 CREATE TABLE [B_CRF_EXPORT] ([CRF_ID] smallint NOT NULL, [SHEET_NAME] nvarchar(100), [CELL_ROW] int,
   [CATEGORY_ID] smallint, [FOSSILBIO_ID] smallint, [FUEL_FOSSILBIO_ID] smallint, [POLLUTANT_ID] smallint);
+INSERT INTO [B_CRF_EXPORT] SELECT l.column1, l.column2, r.column1, r.column2, r.column3, r.column4, l.column3
+FROM (VALUES (1,'Fuel',5), (2,'CO2',11), (3,'CH4',6), (4,'N2O',8)) l,
+     (VALUES (5,1,1,2), (5,1,1,13), (6,1,1,3), (6,1,1,14), (7,1,1,4), (8,1,2,11), (8,1,2,12), (8,1,2,13), (8,1,2,14),
+             (9,2,1,3), (9,2,1,14), (10,2,2,11), (10,2,2,14), (11,3,1,3), (11,3,1,14), (11,4,1,3), (11,4,1,14),
+             (12,3,2,11), (12,3,2,14), (12,4,2,11), (12,4,2,14), (13,5,1,2), (13,5,1,13), (14,5,2,12), (14,5,2,13)) r;
+INSERT INTO [B_CRF_EXPORT] VALUES (5,'Fuel',16,NULL,NULL,NULL,NULL), (6,'CO2',16,NULL,NULL,NULL,NULL),
+  (7,'CH4',16,NULL,NULL,NULL,NULL), (8,'N2O',16,NULL,NULL,NULL,NULL);
 
 -- C: baseline inputs and parameters (E_ tables of a project override them) ---------------------
 

@@ -70,6 +70,8 @@ Namespace System.Data.SqlServerCe
                 m = ConvertCall.Match(sql)
             End While
             sql = Regex.Replace(sql, "\bGETDATE\s*\(\s*\)", "strftime('%Y-%m-%d %H:%M:%f', 'now', 'localtime')", Ic)
+            ' SQL CE ends a number at the first letter ("= 14GROUP BY"); SQLite needs the space.
+            sql = Regex.Replace(sql, "\[[^\]]*\]|'(?:[^']|'')*'|(?<![\w.])\d+(?:\.\d+)?(?=[a-df-z])", Function(x) If(Char.IsDigit(x.Value(0)), x.Value & " ", x.Value), Ic)
             ' INFORMATION_SCHEMA.X becomes a common table expression IS_X built from the SQLite catalog.
             Dim used = SchemaView.Matches(sql).Cast(Of Match).Select(Function(v) v.Groups(1).Value.ToUpperInvariant()).Distinct().Where(AddressOf Views.ContainsKey).ToList()
             If used.Count > 0 Then
