@@ -266,8 +266,6 @@ Public Class GridTests
                        GetType(frm_params_EC_OM_PM), GetType(frm_params_beta_cor), GetType(frm_params_eff)}
             Dim f = FORMS.load_form(t, host) : Workers.Wait()
             Dim g = Grid(f)
-            ' The calculation's parameter tables get their rows with the calculation (C_PARAMS_*).
-            If g.grid_view.RowCount = 0 AndAlso g.baseline_table.TableName.StartsWith("C_PARAMS") Then f.Close() : Continue For
             Assert.True(g.grid_view.RowCount > 0, t.Name & " shows no rows")
             Dim file = Path.Combine(dir, t.Name & ".csv")
             Dim export As New worker_table_export With {.file_path = file, .file_type_table = EXPORT_TABLE_TYPE.CSV, .base_table = g.baseline_table, .proj_table = g.project_table,

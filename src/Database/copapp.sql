@@ -125,14 +125,14 @@ INSERT INTO [1_COLUMNS] VALUES
 ('MAX_SPEED','Hot parameters','Max Speed','Max Speed','km/h',0,1,NULL,NULL),
 ('ALPHA','Coefficients','Alpha','Alpha',NULL,0,1,NULL,NULL),
 ('BETA','Coefficients','Beta','Beta',NULL,0,1,NULL,NULL),
-('GAMMA','Coefficients','Gamma','Gamma',NULL,0,0,NULL,NULL),
-('DELTA','Coefficients','Delta','Delta',NULL,0,0,NULL,NULL),
-('EPSILON','Coefficients','Epsilon','Epsilon',NULL,0,0,NULL,NULL),
-('ZITA','Coefficients','Zita','Zita',NULL,0,0,NULL,NULL),
-('HTA','Coefficients','Hta','Hta',NULL,0,0,NULL,NULL),
-('THITA','Coefficients','Thita','Thita',NULL,0,0,NULL,NULL),
-('RF','Reduction','Reduction Factor','Reduction',NULL,1,0,NULL,NULL),
-('RF_BIO','Reduction','Bio Reduction Factor','Bio Reduction',NULL,1,0,NULL,NULL),
+('GAMMA','Coefficients','Gamma','Gamma',NULL,0,1,NULL,NULL),
+('DELTA','Coefficients','Delta','Delta',NULL,0,1,NULL,NULL),
+('EPSILON','Coefficients','Epsilon','Epsilon',NULL,0,1,NULL,NULL),
+('ZITA','Coefficients','Zita','Zita',NULL,0,1,NULL,NULL),
+('HTA','Coefficients','Hta','Hta',NULL,0,1,NULL,NULL),
+('THITA','Coefficients','Thita','Thita',NULL,0,1,NULL,NULL),
+('RF','Reduction','Reduction Factor','Reduction',NULL,1,1,NULL,NULL),
+('RF_BIO','Reduction','Bio Reduction Factor','Bio Reduction',NULL,1,1,NULL,NULL),
 ('REDUC',NULL,'Reduction','Reduction',NULL,1,1,NULL,NULL),
 ('CH4_COLD',NULL,'CH4 Cold Emission Factor','CH4 Cold','g/km',0,1,NULL,NULL),
 ('SULPHUR_MIN','Sulphur','Min Sulphur','Min','ppm wt',0,1,NULL,NULL),
@@ -575,6 +575,9 @@ UPDATE [C_PARAMS_HOT] SET [RF] = 0.4, [HAS_RF] = 1 WHERE [VEH_ID] = 3 AND [TECH_
 UPDATE [C_PARAMS_HOT] SET [RF_BIO] = 0.2 WHERE [VEH_ID] IN (3, 4, 5) AND [POLLUTANT_ID] = 4;
 UPDATE [C_PARAMS_HOT] SET [HAS_MIL_DEG] = 1 WHERE [VEH_ID] IN (1, 9) AND [POLLUTANT_ID] IN (1, 2, 3);
 UPDATE [C_PARAMS_HOT] SET [BASE_EQUATION_VEH_ID] = 1 WHERE [VEH_ID] = 2;
+-- Coefficients a formula doesn't name, and no reduction, are 0 (a table import takes no empty cells).
+UPDATE [C_PARAMS_HOT] SET [GAMMA] = IFNULL([GAMMA], 0), [DELTA] = IFNULL([DELTA], 0), [EPSILON] = IFNULL([EPSILON], 0),
+  [ZITA] = IFNULL([ZITA], 0), [HTA] = IFNULL([HTA], 0), [THITA] = IFNULL([THITA], 0), [RF] = IFNULL([RF], 0), [RF_BIO] = IFNULL([RF_BIO], 0);
 
 CREATE TABLE [C_PARAMS_COLD] ([VEH_ID] smallint NOT NULL, [POLLUTANT_ID] smallint NOT NULL,
   [RANGE_ID] smallint NOT NULL, [MONTH_ID] smallint NOT NULL, [MIN_SPEED] float, [MAX_SPEED] float, [MIN_TEMP] float,
@@ -583,7 +586,7 @@ CREATE UNIQUE INDEX [PK_C_PARAMS_COLD] ON [C_PARAMS_COLD] ([VEH_ID], [POLLUTANT_
 -- Cold over hot ratio (equation 24: ALPHA*SPEED + BETA*TEMP + GAMMA) for cars and vans, for every month,
 -- in a cold range (-20..15 °C) and a warm one (15..40 °C), mean urban speeds 5..45 km/h.
 INSERT INTO [C_PARAMS_COLD] SELECT v.[VEH_ID], p.column1, r.column1, m.[MONTH_ID], 5, 45, r.column2, r.column3,
-  p.column2, p.column3, r.column4 * p.column4, NULL
+  p.column2, p.column3, r.column4 * p.column4, 0
 FROM [B_VEHICLES] v, [A_MONTH] m, (VALUES (1,0.05,-0.12,3.5), (2,0.01,-0.02,1.4), (3,0.08,-0.2,5.0),
   (4,0,-0.03,2.0), (5,0.002,-0.01,1.3)) p, (VALUES (1,-20,15,1.0), (2,15,40,0.8)) r
 WHERE v.[CATEGORY_ID] IN (1, 2);
@@ -632,7 +635,7 @@ CREATE UNIQUE INDEX [PK_C_PARAMS_NMVOC] ON [C_PARAMS_NMVOC] ([VEH_ID], [NMVOC_ID
 INSERT INTO [C_PARAMS_NMVOC] SELECT v.[VEH_ID], n.column1, CASE v.[1_FUEL_ID] WHEN 3 THEN n.column3 ELSE n.column2 END,
   n.column4, n.column5
 FROM [B_VEHICLES] v, (VALUES (1,0.02,0.01,0.01,0.01), (2,0.01,0.005,0.02,0.02), (3,0.05,0.02,0.01,0.01),
-  (4,0.1,0.01,0.05,0.04), (5,600,2000,NULL,NULL), (6,1,5,NULL,NULL), (7,50,80,NULL,NULL)) n;
+  (4,0.1,0.01,0.05,0.04), (5,600,2000,0,0), (6,1,5,0,0), (7,50,80,0,0)) n;
 CREATE TABLE [C_PARAMS_AC] ([FUEL_ID] smallint NOT NULL, [AC_ID] smallint NOT NULL, [MODE_ID] smallint NOT NULL,
   [A_PARAM] float, [B_PARAM] float, [C_PARAM] float, [D_PARAM] float);
 CREATE UNIQUE INDEX [PK_C_PARAMS_AC] ON [C_PARAMS_AC] ([FUEL_ID], [AC_ID], [MODE_ID]);
