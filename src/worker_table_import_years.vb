@@ -222,8 +222,8 @@ Public Class worker_table_import_years
                 Dim dt_filtered = get_datatable("SELECT " & e_table.TableName & ".* FROM " & e_table.TableName & " WHERE YEAR IN(" + String.Join(Of Short)(",", years_used) + ")", PROJECT.sqlce_con, e_table.TableName + "2", import_dt_full, True)
                 dt_filtered.TableName = e_table.TableName
                 ' The key is YEAR followed by the remaining key columns in table order. It must
-                ' match Find({yr}.Concat(Keys)) in the year loop, which takes the C_ table's key
-                ' order.
+                ' match Find(New Object() {yr}.Concat(Keys)) in the year loop, which takes the C_
+                ' table's key order.
                 Dim col_check As DataColumn() = {dt_filtered.Columns("YEAR")}
                 For Each col_pk As DataColumn In (From x As DataColumn In e_table.PrimaryKey Where Not x.ColumnName.Equals("YEAR"))
                     array_insert(col_check, dt_filtered.Columns(col_pk.ColumnName))

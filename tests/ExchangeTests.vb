@@ -107,12 +107,12 @@ Public Class ExchangeTests
         r.Init() : Workers.Wait()
     End Sub
 
-    ''' <summary>Sets a cell, found by the text in one of its row's first two cells and its column's header.</summary>
+    ''' <summary>Sets a cell, found by the text in its row's second cell and its column's header.</summary>
     Private Shared Sub SetCell(f As String, sheet As String, rowText As String, header As String, value As Object)
         If f.EndsWith(".xlsx") Then
             Using p As New ExcelPackage(New FileInfo(f))
                 Dim s = p.Workbook.Worksheets(sheet)
-                Dim r = Enumerable.Range(1, s.Dimension.End.Row).First(Function(i) {1, 2}.Any(Function(k) s.Cells(i, k).Text = rowText))
+                Dim r = Enumerable.Range(1, s.Dimension.End.Row).First(Function(i) s.Cells(i, 2).Text = rowText)
                 Dim c = Enumerable.Range(1, s.Dimension.End.Column).First(Function(i) s.Cells(1, i).Text = header)
                 s.Cells(r, c).Value = value
                 p.Save()
@@ -123,7 +123,7 @@ Public Class ExchangeTests
                 b = New NPOI.HSSF.UserModel.HSSFWorkbook(st)
             End Using
             Dim s = b.GetSheet(sheet)
-            Dim r = Enumerable.Range(0, s.LastRowNum + 1).Select(Function(i) s.GetRow(i)).First(Function(x) {0, 1}.Any(Function(k) x.GetCell(k)?.ToString() = rowText))
+            Dim r = Enumerable.Range(0, s.LastRowNum + 1).Select(Function(i) s.GetRow(i)).First(Function(x) x.GetCell(1)?.ToString() = rowText)
             Dim c = s.GetRow(0).Cells.First(Function(x) x.ToString() = header).ColumnIndex
             If TypeOf value Is String Then r.GetCell(c).SetCellValue(CStr(value)) Else r.GetCell(c).SetCellValue(CDbl(value))
             Using st = File.Create(f)
