@@ -278,9 +278,8 @@ Friend Class frm_emissions
             .Caption = New COLUMN(.FieldName, True).get_caption_full
             .Options.AllowFilter = DefaultBoolean.True
             .Options.AllowSort = DefaultBoolean.False
-            ' The fuel field is always unbound, so a FUEL_LABEL_ID column must exist in
-            ' tB_VEHICLES.
-            .UnboundType = DevExpress.Data.UnboundColumnType.Integer
+            ' Unbound like category and segment: the time series rows carry FUEL_LABEL_ID, not VEH_ID.
+            If (Me.IS_SINGLE_YEAR Or Me.IS_ENERGY) Then .UnboundType = DevExpress.Data.UnboundColumnType.Integer
         End With
         pivot_control.Fields.Add(fld_fuel)
 

@@ -167,7 +167,7 @@ INSERT INTO [1_COLUMNS] VALUES
 ('FUEL_EFFECTS_FACTOR',NULL,'Fuel Effect Factor','Fuel Effect',NULL,0,0,NULL,NULL),
 ('CONT_FACTOR',NULL,'Controlled','Controlled','g',0,0,NULL,NULL),
 ('UNCONT_FACTOR',NULL,'Uncontrolled','Uncontrolled','g',0,0,NULL,NULL),
-('TL_EMISSIONS','Emissions','Total','Total',NULL,0,0,NULL,NULL),
+('TL_EMISSIONS','Emissions','Total','Total','t',0,0,NULL,NULL),
 ('TL_NMVOC','Emissions','Total','Total',NULL,0,0,NULL,NULL),
 ('ENERGY_CONSUMPTION','Energy consumption','Total Energy','Total','TJ',0,0,NULL,NULL),
 ('ENERGY_CONSUMPTION_FOSSIL','Energy consumption','Fossil Energy','Fossil','TJ',0,0,NULL,NULL),
@@ -194,7 +194,7 @@ FROM (VALUES ('OP_','Urban Off Peak',1), ('PK_','Urban Peak',2), ('R_','Rural',3
              ('MIL_DEG_FACTOR','Mileage degradation',' Degradation',NULL,0,0,NULL,NULL),
              ('AC_FACTOR','A/C correction',' AC Correction',NULL,0,0,NULL,NULL),
              ('LUBE_FACTOR','Lubricant emission factor',' Lubricant EF','g/km',0,0,NULL,NULL),
-             ('EMISSIONS','Emissions','',NULL,0,0,NULL,NULL)) s;
+             ('EMISSIONS','Emissions','','t',0,0,NULL,NULL)) s;
 
 -- A: lookup tables (ID, NAME, ORDER + extras) ----------------------------------------------------
 

@@ -89,11 +89,13 @@ Namespace DevExpress.XtraPivotGrid
             Dim names = {"Filters", "Columns", "Rows", "Data", "Hidden"}
             Dim areas As PivotArea?() = {PivotArea.FilterArea, PivotArea.ColumnArea, PivotArea.RowArea, PivotArea.DataArea, Nothing}
             For i = 0 To 4
-                Dim z As New FlowLayoutPanel With {.AutoSize = True, .MinimumSize = New Size(90, 30), .BorderStyle = BorderStyle.FixedSingle, .Margin = New Padding(2)}
+                Dim z As New FlowLayoutPanel With {.AutoSize = True, .MinimumSize = New Size(90, 30), .BorderStyle = BorderStyle.FixedSingle, .Margin = New Padding(2), .Padding = New Padding(0, 0, 24, 0)}
                 z.Controls.Add(New Label With {.AutoSize = True, .Margin = New Padding(3, 7, 3, 0), .ForeColor = SystemColors.GrayText, .Text = names(i) & ":"})
                 zones.Add(z, areas(i))
                 strip.Controls.Add(z)
             Next
+            ' The filter area has a line of its own, as in the library, leaving room beside it.
+            strip.SetFlowBreak(strip.Controls(0), True)
             Controls.Add(Grid)
             Controls.Add(strip)
         End Sub
