@@ -455,14 +455,11 @@ Public NotInheritable Class PROJECT
 
         year_funcs.Close()
 
-        ' Every year is flagged for fuel balance. AcceptChanges commits the flag, so the rows are
-        ' not left as modified.
+        ' Every year is flagged for fuel balance where the year reads it (E_INPUT_YEARS); a year
+        ' never selected gets its row first.
         If autorunfuel Then
-            For Each row As DataRow In tD_YEAR.Rows
-                row("FUEL_BALANCE") = True
-                row.AcceptChanges()
-            Next
-            tD_YEAR.AcceptChanges()
+            DATA_BASE.exec_sql("INSERT INTO E_INPUT_YEARS ([YEAR]) SELECT [YEAR] FROM D_YEAR WHERE [YEAR] NOT IN (SELECT [YEAR] FROM E_INPUT_YEARS)", sqlce_con)
+            DATA_BASE.exec_sql("UPDATE E_INPUT_YEARS SET FUEL_BALANCE = 1", sqlce_con)
         End If
 
         For Each year_ID As Int16 In years

@@ -203,10 +203,11 @@ CREATE UNIQUE INDEX [PK_A_AC] ON [A_AC] ([AC_ID]);
 INSERT INTO [A_AC] VALUES (1,'Humidity 20%',1), (2,'Humidity 50%',2), (3,'Humidity 80%',3);
 
 -- FOSSILBIO_PERC is the fossil share of the blend; a fuel with two or more blends has blends.
+-- AutoRun makes E5 (2) and B7 (8) the first blends of petrol and diesel.
 CREATE TABLE [A_BLEND] ([BLEND_ID] smallint NOT NULL, [NAME] nvarchar(100), [ORDER] smallint,
   [FUEL_ID] smallint, [FOSSILBIO_PERC] float);
 CREATE UNIQUE INDEX [PK_A_BLEND] ON [A_BLEND] ([BLEND_ID]);
-INSERT INTO [A_BLEND] VALUES (1,'E0',1,2,1.0), (2,'E5',2,2,0.95), (3,'E10',3,2,0.9), (4,'B0',4,3,1.0), (5,'B7',5,3,0.93);
+INSERT INTO [A_BLEND] VALUES (1,'E0',1,2,1.0), (2,'E5',2,2,0.95), (3,'E10',3,2,0.9), (4,'B0',4,3,1.0), (8,'B7',5,3,0.93);
 
 CREATE TABLE [A_CATEGORY] ([CATEGORY_ID] smallint NOT NULL, [NAME] nvarchar(100), [ORDER] smallint);
 CREATE UNIQUE INDEX [PK_A_CATEGORY] ON [A_CATEGORY] ([CATEGORY_ID]);
@@ -430,8 +431,8 @@ INSERT INTO [B_VEHICLES] VALUES
 CREATE TABLE [B_PARAMS_DEFAULT_FUELBLENDS] ([FUEL_ID] smallint NOT NULL, [SEGMENT_ID] smallint NOT NULL,
   [1_BLEND_ID] smallint, [2_BLEND_ID] smallint, [BLEND_PERC] float);
 CREATE UNIQUE INDEX [PK_B_PARAMS_DEFAULT_FUELBLENDS] ON [B_PARAMS_DEFAULT_FUELBLENDS] ([FUEL_ID], [SEGMENT_ID]);
-INSERT INTO [B_PARAMS_DEFAULT_FUELBLENDS] VALUES (2,1,2,3,0.7), (3,1,4,5,0.2), (2,2,2,3,0.7), (2,3,2,3,0.7), (2,36,2,3,0.8),
-  (3,3,4,5,0.2), (3,4,4,5,0.2), (3,7,4,5,0.2), (3,10,4,5,0.1), (3,20,4,5,0.1);
+INSERT INTO [B_PARAMS_DEFAULT_FUELBLENDS] VALUES (2,1,2,3,0.7), (3,1,4,8,0.2), (2,2,2,3,0.7), (2,3,2,3,0.7), (2,36,2,3,0.8),
+  (3,3,4,8,0.2), (3,4,4,8,0.2), (3,7,4,8,0.2), (3,10,4,8,0.1), (3,20,4,8,0.1);
 
 -- Parking: start hour, parking time (minutes) and share of parkings; trips: length (km) and share.
 CREATE TABLE [B_PARAMS_EVAP_PARK] ([HOUR_ID] smallint NOT NULL, [DURATION] float, [PERC] float);
