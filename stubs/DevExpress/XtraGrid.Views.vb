@@ -305,7 +305,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Friend LookupOwner As Global.DevExpress.XtraEditors.Repository.RepositoryItemGridLookUpEdit ' set for a lookup's popup view
         Private visCache As List(Of Global.DevExpress.XtraGrid.Columns.GridColumn)
         Private fRow As Integer, fCol As Global.DevExpress.XtraGrid.Columns.GridColumn
-        Private updating, selLock, selBatch, dirtyRow As Integer, syncing, attached As Boolean
+        Private updating, selLock, selBatch, dirtyRow, dataLock As Integer, syncing, attached As Boolean
         Private lastCell As DataGridViewCell, lastValue As Object, editStart As String, listArmed As Boolean
         Private ReadOnly errCells As New List(Of DataGridViewCell)(), errorTip As New ToolTip()
         Private editError As DataGridViewCell
@@ -473,9 +473,13 @@ Namespace DevExpress.XtraGrid.Views.Grid
             If updating = 0 Then LayoutChanged()
         End Sub
         Public Sub BeginDataUpdate()
+            If dataLock = 0 AndAlso GridControl IsNot Nothing Then GridControl.Freeze(True)
+            dataLock += 1
             BeginUpdate()
         End Sub
         Public Sub EndDataUpdate()
+            dataLock = Math.Max(0, dataLock - 1)
+            If dataLock = 0 AndAlso GridControl IsNot Nothing Then GridControl.Freeze(False)
             EndUpdate()
         End Sub
         Public Sub RefreshData()

@@ -54,7 +54,27 @@ Namespace DevExpress.XtraGrid
         End Sub
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
-            If GView IsNot Nothing Then GView.PaintPanels(e.Graphics)
+            If panels IsNot Nothing Then
+                e.Graphics.DrawImage(panels, 0, 0)
+            ElseIf GView IsNot Nothing Then
+                GView.PaintPanels(e.Graphics)
+            End If
+        End Sub
+        Private panels As Bitmap
+        ''' <summary>During a data update (a background worker may be changing the rows) the grid shows pictures of its
+        ''' panels and rows taken when the update began and reads no data; afterwards it paints them anew.</summary>
+        Friend Sub Freeze(frozen As Boolean)
+            panels?.Dispose()
+            panels = Nothing
+            If frozen Then
+                panels = New Bitmap(Math.Max(1, Width), Math.Max(1, Height))
+                Using g = Graphics.FromImage(panels)
+                    g.Clear(BackColor)
+                    If GView IsNot Nothing Then GView.PaintPanels(g)
+                End Using
+            End If
+            Dgv.Freeze(frozen)
+            Invalidate(True)
         End Sub
         ''' <summary>The DataGridView takes the focus (Mono gives it to its parent when an edit is cancelled).</summary>
         Protected Overrides Sub OnGotFocus(e As EventArgs)
@@ -166,8 +186,26 @@ Namespace DevExpress.XtraGrid
             If Not e.Handled Then MyBase.OnKeyDown(e)
         End Sub
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            If Picture IsNot Nothing Then
+                e.Graphics.DrawImage(Picture, 0, 0)
+                Return
+            End If
             MyBase.OnPaint(e)
             If grid.GView IsNot Nothing Then grid.GView.PaintOver(e.Graphics)
+        End Sub
+        ''' <summary>The picture shown during a data update (see GridControl.Freeze).</summary>
+        Friend Picture As Bitmap
+        Friend Sub Freeze(frozen As Boolean)
+            Picture?.Dispose()
+            Picture = Nothing
+            If Not frozen Then Return
+            Dim pic As New Bitmap(Math.Max(1, Width), Math.Max(1, Height))
+            Using g = Graphics.FromImage(pic)
+                Dim e As New PaintEventArgs(g, ClientRectangle)
+                OnPaintBackground(e)
+                OnPaint(e)
+            End Using
+            Picture = pic
         End Sub
     End Class
 
