@@ -201,9 +201,8 @@ Namespace DevExpress.XtraGrid
             If Not frozen Then Return
             Dim pic As New Bitmap(Math.Max(1, Width), Math.Max(1, Height))
             Using g = Graphics.FromImage(pic)
-                Dim e As New PaintEventArgs(g, ClientRectangle)
-                OnPaintBackground(e)
-                OnPaint(e)
+                g.Clear(BackgroundColor)
+                If IsHandleCreated Then OnPaint(New PaintEventArgs(g, ClientRectangle))
             End Using
             Picture = pic
         End Sub
