@@ -47,6 +47,11 @@ Namespace DevExpress.XtraGrid
                 Return TryCast(view, Views.Grid.GridView)
             End Get
         End Property
+        ''' <summary>A closed grid lets go of its rows, so changes to the table no longer reach it.</summary>
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing Then Dgv.DataSource = Nothing
+            MyBase.Dispose(disposing)
+        End Sub
         Protected Overrides Sub OnLayout(e As LayoutEventArgs)
             MyBase.OnLayout(e)
             Dim top = If(GView Is Nothing, 0, GView.GroupPanelHeight), bottom = If(GView Is Nothing, 0, GView.FooterHeight)
