@@ -7,15 +7,14 @@ Public Class ArgsInputs
     Public ReadOnly Property OutputFileBreakdown As String = String.Empty
     ''' <summary>
     ''' The .cop file sits beside the factors output, or beside the breakdown output when there is
-    ''' no factors path. For example, C:\out\r.xlsx gives C:\out\r.cop. One of the two paths must be
-    ''' set.
+    ''' no factors path. For example, C:\out\r.xlsx gives C:\out\r.cop, and r.xlsx the r.cop of the current folder.
     ''' </summary>
     Public ReadOnly Property CopOutputFile As String
         Get
             If Not String.IsNullOrEmpty(OutputFileFactors) Then
-                Return Path.GetDirectoryName(OutputFileFactors) & "\" & Path.GetFileNameWithoutExtension(OutputFileFactors) & ".cop"
+                Return Path.ChangeExtension(Path.GetFullPath(OutputFileFactors), ".cop")
             Else
-                Return Path.GetDirectoryName(OutputFileBreakdown) & "\" & Path.GetFileNameWithoutExtension(OutputFileBreakdown) & ".cop"
+                Return Path.ChangeExtension(Path.GetFullPath(OutputFileBreakdown), ".cop")
             End If
         End Get
     End Property

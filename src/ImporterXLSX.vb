@@ -150,7 +150,7 @@ Public Class ImporterJSON
 			' columns, at ordinals 0 to n-1.
 			t.PrimaryKey = t.Columns.Cast(Of DataColumn).ToArray
 
-			Years.ForEach(Sub(x)
+			s.YEARS.Select(Function(y) y.YEAR).ToList.ForEach(Sub(x)
 							  Dim colYear As DataColumn = t.Columns.Add(x.ToString)
 							  colYear.DataType = If(tableId Is Nothing OrElse tableId.Columns.Contains("VALUE"), GetType(Double), GetType(String))
 							  colYear.ExtendedProperties.Add("IS_PERC", importColumn.IS_PERC)
@@ -176,17 +176,16 @@ Public Class ImporterJSON
 						If tableId Is Nothing OrElse tableId.Columns.Contains("VALUE") Then
 							' Years without data hold Double.MinValue or "#N/I!", the marker the
 							' spreadsheet reader skips.
-							Years.ForEach(Sub(x) row(x.ToString) = Double.MinValue)
+							s.YEARS.Select(Function(y) y.YEAR).ToList.ForEach(Sub(x) row(x.ToString) = Double.MinValue)
 						Else
-							Years.ForEach(Sub(x) row(x.ToString) = "#N/I!")
+							s.YEARS.Select(Function(y) y.YEAR).ToList.ForEach(Sub(x) row(x.ToString) = "#N/I!")
 						End If
 						t.Rows.Add(row)
 					End If
 
 					If dataData.VAL IsNot Nothing Then
 						If tableId Is Nothing OrElse tableId.Columns.Contains("VALUE") Then
-							' A value that does not parse is stored like a missing one, and a YEAR
-							' not in Years has no column, so the indexer throws.
+							' A value that does not parse is stored like a missing one.
 							row(dataYear.YEAR.ToString) = If(dataData.VALtoDouble, Double.MinValue)
 						Else
 							row(dataYear.YEAR.ToString) = If(dataData.VAL, "#N/I!")

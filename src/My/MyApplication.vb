@@ -13,7 +13,9 @@ Namespace My
             If VARS.IsConsoleApp Then batch = New BatchRun()
 
             appLoader = New AppLoader
-            ' The batch runs only after AppLoader has been constructed.
+            ' The batch runs only after AppLoader has been constructed. Its workers finish in the main
+            ' window's message loop, as they do when the window is shown.
+            If batch IsNot Nothing Then Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
             If batch IsNot Nothing Then batch.Run()
         End Sub
 
