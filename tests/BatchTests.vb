@@ -4,6 +4,7 @@
 ''' </summary>
 <Collection("app")>
 Public Class BatchTests
+    Inherits OnFormsThread
     Implements IDisposable
     Private Shared ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "batch_tests")
     Private Shared ReadOnly example As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/Examples/batch_input.xlsx"))

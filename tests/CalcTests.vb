@@ -4,6 +4,7 @@
 ''' </summary>
 <Collection("app")>
 Public Class CalcTests
+    Inherits OnFormsThread
     Private Shared ReadOnly modes As String() = {"OP", "PK", "R", "H"}
 
     ''' <summary>A new project with 2020 and 2021, the given vehicles (all when none) in both; 2020 active.</summary>

@@ -4,6 +4,7 @@
 ''' </summary>
 <Collection("app")>
 Public Class DatabaseTests
+    Inherits OnFormsThread
     <Fact>
     Public Sub Keys_follow_dropped_and_added_constraints()
         Dim keys = DATA_BASE.drop_contraints(BASE.sqlce_con)

@@ -6,6 +6,7 @@ Imports OfficeOpenXml
 ''' </summary>
 <Collection("app")>
 Public Class ExchangeTests
+    Inherits OnFormsThread
     Implements IDisposable
     Private ReadOnly main As frm_main
     Private Shared ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "exchange_tests")

@@ -3,6 +3,7 @@
 ''' </summary>
 <Collection("app")>
 Public Class FactorsTests
+    Inherits OnFormsThread
     <Fact>
     Public Sub A_factors_form_stays_drawn_while_a_calculation_rewrites_its_rows()
         Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext())

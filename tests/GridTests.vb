@@ -5,6 +5,7 @@
 ''' </summary>
 <Collection("app")>
 Public Class GridTests
+    Inherits OnFormsThread
     Implements IDisposable
 
     Private ReadOnly host As New Windows.Forms.Form With {.IsMdiContainer = True}

@@ -1,6 +1,7 @@
 ''' <summary>Project files (J2–J6): create, rename, open, save, upgrade, and the checks on opening.</summary>
 <Collection("app")>
 Public Class ProjectTests
+    Inherits OnFormsThread
     Implements IDisposable
     Private Shared ReadOnly made As New List(Of String)
 

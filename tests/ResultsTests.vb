@@ -6,6 +6,7 @@ Imports DevExpress.XtraPivotGrid
 ''' </summary>
 <Collection("app")>
 Public Class ResultsTests
+    Inherits OnFormsThread
     Implements IDisposable
 
     Private ReadOnly main As frm_main

@@ -1,5 +1,6 @@
 <Collection("app")>
 Public Class StartTests
+    Inherits OnFormsThread
     <Fact>
     Public Sub Start_loads_the_baseline_with_its_keys()
         Assert.True(BASE.tA_COUNTRY.Rows.Count >= 117)

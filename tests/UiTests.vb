@@ -6,6 +6,7 @@ Imports System.Windows.Forms
 ''' </summary>
 <Collection("app")>
 Public Class UiTests
+    Inherits OnFormsThread
     ''' <summary>The menu strip item shown for a path of captions, e.g. "Year", "Add Year".</summary>
     Private Shared Function Item(main As frm_main, ParamArray path As String()) As ToolStripMenuItem
         Dim items = main.MainMenuStrip.Items

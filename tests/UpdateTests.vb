@@ -7,6 +7,7 @@ Imports System.Reflection
 ''' </summary>
 <Collection("app")>
 Public Class UpdateTests
+    Inherits OnFormsThread
     Private Shared ReadOnly site As New Dictionary(Of String, Byte())
     Private Shared ReadOnly root As String = StartSite()
     Private Shared ReadOnly msi As Byte() = Enumerable.Range(0, 300000).Select(Function(i) CByte(i Mod 251)).ToArray()

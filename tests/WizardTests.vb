@@ -3,6 +3,7 @@ Imports System.Windows.Forms
 ''' <summary>The New Run Wizard (J31) and AutoRun (J36), each from the main window as the user starts them.</summary>
 <Collection("app")>
 Public Class WizardTests
+    Inherits OnFormsThread
 
     Private Shared Function NewMain() As frm_main
         ' The workers' completions then run on this thread while Workers.Wait pumps its messages.

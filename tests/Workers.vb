@@ -30,3 +30,32 @@ Public Module Workers
         Next
     End Sub
 End Module
+
+''' <summary>
+''' Makes the test's thread the program's UI thread, as the main window's thread is when the program
+''' runs: the workers' progress and completion are posted to it, and run when Wait pumps messages,
+''' not on pool threads beside it. A control of the thread's own carries them, as Mono's shared
+''' one may belong to another thread.
+''' </summary>
+Public MustInherit Class OnFormsThread
+    Protected Sub New()
+        Threading.SynchronizationContext.SetSynchronizationContext(New FormsThreadContext())
+    End Sub
+
+    Private Class FormsThreadContext
+        Inherits Threading.SynchronizationContext
+        Private ReadOnly target As New Windows.Forms.Control
+
+        Public Sub New()
+            target.CreateControl()
+        End Sub
+
+        Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+            target.BeginInvoke(d, state)
+        End Sub
+
+        Public Overrides Sub Send(d As Threading.SendOrPostCallback, state As Object)
+            target.Invoke(d, state)
+        End Sub
+    End Class
+End Class

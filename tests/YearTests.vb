@@ -1,6 +1,7 @@
 ''' <summary>Years and entities (J7–J13): add, select, close, copy, remove, add entity, the per-year switches.</summary>
 <Collection("app")>
 Public Class YearTests
+    Inherits OnFormsThread
     ''' <summary>The env override (minimum temperature of the first month) of the active year, or Nothing.</summary>
     Private Shared Property MinTemp As Object
         Get
