@@ -6,7 +6,6 @@ Public Class FactorsTests
     Inherits OnFormsThread
     <Fact>
     Public Sub A_factors_form_stays_drawn_while_a_calculation_rewrites_its_rows()
-        Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext())
         Dim failures As New List(Of Exception)
         Dim onFailure As Threading.ThreadExceptionEventHandler = Sub(s, e) failures.Add(e.Exception)
         AddHandler Windows.Forms.Application.ThreadException, onFailure

@@ -385,7 +385,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Dim src = GridControl.DataSource
             If Columns.Count = 0 AndAlso src IsNot Nothing Then PopulateColumns(src)
             SyncColumns()
-            If Dgv.DataSource IsNot src Then Dgv.DataSource = src
+            If If(GridControl.Rows Is Nothing, Nothing, GridControl.Rows.Source) IsNot src Then GridControl.Bind(src)
             ApplyOptions()
         End Sub
         ''' <summary>Gives each column a DataGridView column of its editor's kind, in display order, and applies visibility,

@@ -47,9 +47,16 @@ Namespace DevExpress.XtraGrid
                 Return TryCast(view, Views.Grid.GridView)
             End Get
         End Property
+        Friend Rows As GridRows
+        ''' <summary>Shows the rows of src (Nothing: none) in the DataGridView, through GridRows.</summary>
+        Friend Sub Bind(src As Object)
+            If Rows IsNot Nothing Then Rows.Release()
+            Rows = If(src Is Nothing, Nothing, New GridRows(Me, src))
+            Dgv.DataSource = Rows
+        End Sub
         ''' <summary>A closed grid lets go of its rows, so changes to the table no longer reach it.</summary>
         Protected Overrides Sub Dispose(disposing As Boolean)
-            If disposing Then Dgv.DataSource = Nothing
+            If disposing Then Bind(Nothing)
             MyBase.Dispose(disposing)
         End Sub
         Protected Overrides Sub OnLayout(e As LayoutEventArgs)
@@ -79,8 +86,14 @@ Namespace DevExpress.XtraGrid
                 End Using
             End If
             Dgv.Freeze(frozen)
+            If Not frozen AndAlso Rows IsNot Nothing Then Rows.CatchUp()
             Invalidate(True)
         End Sub
+        Friend ReadOnly Property Frozen As Boolean
+            Get
+                Return panels IsNot Nothing
+            End Get
+        End Property
         ''' <summary>The DataGridView takes the focus (Mono gives it to its parent when an edit is cancelled).</summary>
         Protected Overrides Sub OnGotFocus(e As EventArgs)
             MyBase.OnGotFocus(e)
@@ -98,6 +111,172 @@ Namespace DevExpress.XtraGrid
         Public Sub BeginInit() Implements Global.System.ComponentModel.ISupportInitialize.BeginInit
         End Sub
         Public Sub EndInit() Implements Global.System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
+    End Class
+
+    ''' <summary>The rows the DataGridView shows: the list of the grid's data source, whose changes reach the
+    ''' DataGridView only on the grid's own thread. A change made on another thread (a background worker rewriting
+    ''' the table) makes the rows be read again there, once any data update has ended; until then the grid's own
+    ''' changes wait too. (A BindingSource over the program's one would clear its filter under Mono.)</summary>
+    Friend Class GridRows
+        Implements ComponentModel.IBindingList, ComponentModel.ITypedList
+        Private ReadOnly grid As GridControl, list As IList, bound As ComponentModel.IBindingList
+        Private missed As Integer
+        Public Event ListChanged As ComponentModel.ListChangedEventHandler Implements ComponentModel.IBindingList.ListChanged
+
+        Public Sub New(owner As GridControl, source As Object)
+            grid = owner
+            Me.Source = source
+            list = DirectCast(ListBindingHelper.GetList(source), IList)
+            bound = TryCast(list, ComponentModel.IBindingList)
+            If bound IsNot Nothing Then AddHandler bound.ListChanged, AddressOf Changed
+        End Sub
+        Friend ReadOnly Property Source As Object
+        Friend Sub Release()
+            If bound IsNot Nothing Then RemoveHandler bound.ListChanged, AddressOf Changed
+        End Sub
+        Private Sub Changed(sender As Object, e As ComponentModel.ListChangedEventArgs)
+            If missed = 0 AndAlso Not grid.InvokeRequired Then
+                RaiseEvent ListChanged(Me, e)
+            ElseIf Not grid.InvokeRequired Then
+                CatchUp()
+            ElseIf Threading.Interlocked.Exchange(missed, 1) = 0 AndAlso grid.IsHandleCreated Then
+                grid.BeginInvoke(New MethodInvoker(AddressOf CatchUp))
+            End If
+        End Sub
+        ''' <summary>Reads the rows again if a change was missed, unless a data update is open (its end calls this).</summary>
+        Friend Sub CatchUp()
+            If Not grid.Frozen AndAlso Threading.Interlocked.Exchange(missed, 0) = 1 Then RaiseEvent ListChanged(Me, New ComponentModel.ListChangedEventArgs(ComponentModel.ListChangedType.Reset, -1))
+        End Sub
+
+        Public Function GetItemProperties(listAccessors() As ComponentModel.PropertyDescriptor) As ComponentModel.PropertyDescriptorCollection Implements ComponentModel.ITypedList.GetItemProperties
+            Return ListBindingHelper.GetListItemProperties(list, listAccessors)
+        End Function
+        Public Function GetListName(listAccessors() As ComponentModel.PropertyDescriptor) As String Implements ComponentModel.ITypedList.GetListName
+            Return ListBindingHelper.GetListName(list, listAccessors)
+        End Function
+        Default Public Property Item(index As Integer) As Object Implements IList.Item
+            Get
+                Return list(index)
+            End Get
+            Set(value As Object)
+                list(index) = value
+            End Set
+        End Property
+        Public ReadOnly Property Count As Integer Implements ICollection.Count
+            Get
+                Return list.Count
+            End Get
+        End Property
+        Public ReadOnly Property IsReadOnly As Boolean Implements IList.IsReadOnly
+            Get
+                Return list.IsReadOnly
+            End Get
+        End Property
+        Public ReadOnly Property IsFixedSize As Boolean Implements IList.IsFixedSize
+            Get
+                Return list.IsFixedSize
+            End Get
+        End Property
+        Public ReadOnly Property SyncRoot As Object Implements ICollection.SyncRoot
+            Get
+                Return list.SyncRoot
+            End Get
+        End Property
+        Public ReadOnly Property IsSynchronized As Boolean Implements ICollection.IsSynchronized
+            Get
+                Return False
+            End Get
+        End Property
+        Public Function Add(value As Object) As Integer Implements IList.Add
+            Return list.Add(value)
+        End Function
+        Public Sub Clear() Implements IList.Clear
+            list.Clear()
+        End Sub
+        Public Function Contains(value As Object) As Boolean Implements IList.Contains
+            Return list.Contains(value)
+        End Function
+        Public Function IndexOf(value As Object) As Integer Implements IList.IndexOf
+            Return list.IndexOf(value)
+        End Function
+        Public Sub Insert(index As Integer, value As Object) Implements IList.Insert
+            list.Insert(index, value)
+        End Sub
+        Public Sub Remove(value As Object) Implements IList.Remove
+            list.Remove(value)
+        End Sub
+        Public Sub RemoveAt(index As Integer) Implements IList.RemoveAt
+            list.RemoveAt(index)
+        End Sub
+        Public Sub CopyTo(array As Array, index As Integer) Implements ICollection.CopyTo
+            list.CopyTo(array, index)
+        End Sub
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return list.GetEnumerator()
+        End Function
+        Public Function AddNew() As Object Implements ComponentModel.IBindingList.AddNew
+            Return bound.AddNew()
+        End Function
+        Public ReadOnly Property AllowNew As Boolean Implements ComponentModel.IBindingList.AllowNew
+            Get
+                Return bound IsNot Nothing AndAlso bound.AllowNew
+            End Get
+        End Property
+        Public ReadOnly Property AllowEdit As Boolean Implements ComponentModel.IBindingList.AllowEdit
+            Get
+                Return bound Is Nothing OrElse bound.AllowEdit
+            End Get
+        End Property
+        Public ReadOnly Property AllowRemove As Boolean Implements ComponentModel.IBindingList.AllowRemove
+            Get
+                Return bound IsNot Nothing AndAlso bound.AllowRemove
+            End Get
+        End Property
+        Public ReadOnly Property SupportsChangeNotification As Boolean Implements ComponentModel.IBindingList.SupportsChangeNotification
+            Get
+                Return True
+            End Get
+        End Property
+        Public ReadOnly Property SupportsSearching As Boolean Implements ComponentModel.IBindingList.SupportsSearching
+            Get
+                Return bound IsNot Nothing AndAlso bound.SupportsSearching
+            End Get
+        End Property
+        Public ReadOnly Property SupportsSorting As Boolean Implements ComponentModel.IBindingList.SupportsSorting
+            Get
+                Return bound IsNot Nothing AndAlso bound.SupportsSorting
+            End Get
+        End Property
+        Public ReadOnly Property IsSorted As Boolean Implements ComponentModel.IBindingList.IsSorted
+            Get
+                Return bound IsNot Nothing AndAlso bound.IsSorted
+            End Get
+        End Property
+        Public ReadOnly Property SortProperty As ComponentModel.PropertyDescriptor Implements ComponentModel.IBindingList.SortProperty
+            Get
+                Return If(bound Is Nothing, Nothing, bound.SortProperty)
+            End Get
+        End Property
+        Public ReadOnly Property SortDirection As ComponentModel.ListSortDirection Implements ComponentModel.IBindingList.SortDirection
+            Get
+                Return If(bound Is Nothing, ComponentModel.ListSortDirection.Ascending, bound.SortDirection)
+            End Get
+        End Property
+        Public Sub ApplySort([property] As ComponentModel.PropertyDescriptor, direction As ComponentModel.ListSortDirection) Implements ComponentModel.IBindingList.ApplySort
+            bound.ApplySort([property], direction)
+        End Sub
+        Public Sub RemoveSort() Implements ComponentModel.IBindingList.RemoveSort
+            bound.RemoveSort()
+        End Sub
+        Public Function Find([property] As ComponentModel.PropertyDescriptor, key As Object) As Integer Implements ComponentModel.IBindingList.Find
+            Return bound.Find([property], key)
+        End Function
+        Public Sub AddIndex([property] As ComponentModel.PropertyDescriptor) Implements ComponentModel.IBindingList.AddIndex
+            bound.AddIndex([property])
+        End Sub
+        Public Sub RemoveIndex([property] As ComponentModel.PropertyDescriptor) Implements ComponentModel.IBindingList.RemoveIndex
+            bound.RemoveIndex([property])
         End Sub
     End Class
 
