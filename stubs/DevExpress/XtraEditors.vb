@@ -654,8 +654,9 @@ Namespace DevExpress.XtraEditors
             EndUpdate()
             syncing = False
         End Sub
+        ''' <summary>A change made on another thread (a background worker) is shown on the editor's own thread.</summary>
         Private Sub OnListChanged(sender As Object, e As ComponentModel.ListChangedEventArgs)
-            Sync()
+            If InvokeRequired Then BeginInvoke(New MethodInvoker(AddressOf Sync)) Else Sync()
         End Sub
         Protected Overrides Sub OnDropDown(e As EventArgs)
             Sync()
