@@ -9,16 +9,7 @@ Public Class CalcTests
 
     ''' <summary>A new project with 2020 and 2021, the given vehicles (all when none) in both; 2020 active.</summary>
     Private Shared Sub NewProject(ParamArray vehicles As Short())
-        ' The workers' completions then run on this thread while Workers.Wait pumps its messages,
-        ' not on pool threads beside the test.
-        Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext())
-        If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-        PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Workers.Wait()
-        PROJECT.year_funcs.Add(New Short() {2020, 2021}) : Workers.Wait()
-        PROJECT.year_funcs.Selects(2020) : Workers.Wait()
-        If vehicles.Length = 0 Then vehicles = BASE.tB_VEHICLES.AsEnumerable().Select(Function(r) r.Field(Of Short)("VEH_ID")).ToArray()
-        PROJECT.vehicle_funcs.select_vehicles(vehicles, True, True) : Workers.Wait()
-        Workers.Messages.Clear()
+        Workers.NewProject({2020S, 2021S}, vehicles)
     End Sub
 
     ''' <summary>Writes a value of the active year into a project table, as the input grids leave it.</summary>

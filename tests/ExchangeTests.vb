@@ -13,25 +13,14 @@ Public Class ExchangeTests
     Private Shared ReadOnly years As Short() = {2020, 2021}
 
     Public Sub New()
-        ' Worker completions run on this thread while Workers.Wait pumps, so chained workers start.
-        Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext())
         main = New frm_main()
         main.Show()
         Directory.CreateDirectory(dir)
-        If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-        PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Workers.Wait()
-        PROJECT.year_funcs.Add(years) : Workers.Wait()
-        PROJECT.year_funcs.Selects(2020) : Workers.Wait()
-        PROJECT.vehicle_funcs.select_vehicles(New Short() {1, 3, 5, 9, 20009}, True, True) : Workers.Wait()
-        Workers.Messages.Clear()
+        Workers.NewProject(years, 1, 3, 5, 9, 20009)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-        main.bar_manager.Dispose()
-        main.Dispose()
-        MAIN_FORM.frm_main_obj = Nothing
-        PROGRESS.frm_main_obj = Nothing
+        Workers.CloseMain(main)
         Directory.Delete(dir, True)
     End Sub
 

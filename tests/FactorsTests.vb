@@ -14,11 +14,7 @@ Public Class FactorsTests
         main.Show()
         main.Show()
         Try
-            If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-            PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Workers.Wait()
-            PROJECT.year_funcs.Add(New Short() {2020}) : Workers.Wait()
-            PROJECT.year_funcs.Selects(2020) : Workers.Wait()
-            PROJECT.vehicle_funcs.select_vehicles(BASE.tB_VEHICLES.AsEnumerable().Select(Function(r) r.Field(Of Short)("VEH_ID")).ToArray(), True, True) : Workers.Wait()
+            Workers.NewProject({2020S})
             PROJECT.active_year.fuel_balance = True
             PROJECT.calc_fuel_balanced() : Workers.Wait()
             PROJECT.calc_year() : Workers.Wait()
@@ -39,14 +35,7 @@ Public Class FactorsTests
             Assert.Equal(CDbl(row("OP_HOT_FACTOR")), CDbl(grid.grid_view.GetRowCellValue(0, "OP_HOT_FACTOR")))
         Finally
             RemoveHandler Windows.Forms.Application.ThreadException, onFailure
-            If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-            For Each f In main.MdiChildren
-                f.Close()
-            Next
-            main.bar_manager.Dispose()
-            main.Dispose()
-            MAIN_FORM.frm_main_obj = Nothing
-            PROGRESS.frm_main_obj = Nothing
+            Workers.CloseMain(main)
         End Try
     End Sub
 End Class

@@ -15,12 +15,7 @@ Public Class GridTests
     Public Sub New()
         Directory.CreateDirectory(dir)
         host.Show()
-        If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-        PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Workers.Wait()
-        PROJECT.year_funcs.Add(New Short() {2020, 2021}) : Workers.Wait()
-        PROJECT.year_funcs.Selects(2020) : Workers.Wait()
-        PROJECT.vehicle_funcs.select_vehicles(BASE.tB_VEHICLES.Rows.Cast(Of DataRow).Select(Function(r) CShort(r("VEH_ID"))).ToArray(), True, True) : Workers.Wait()
-        Workers.Messages.Clear()
+        Workers.NewProject({2020S, 2021S})
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -13,12 +13,7 @@ Public Class ResultsTests
 
     ''' <summary>A project with 2020 and 2021 and all vehicles, both years calculated, 2020 active; a main window.</summary>
     Public Sub New()
-        Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext())
-        If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-        PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Workers.Wait()
-        PROJECT.year_funcs.Add(New Short() {2020, 2021}) : Workers.Wait()
-        PROJECT.year_funcs.Selects(2020) : Workers.Wait()
-        PROJECT.vehicle_funcs.select_vehicles(BASE.tB_VEHICLES.AsEnumerable().Select(Function(r) r.Field(Of Short)("VEH_ID")).ToArray(), True, True) : Workers.Wait()
+        Workers.NewProject({2020S, 2021S})
         PROJECT.calc_all_years() : Workers.Wait()
         Workers.Messages.Clear()
         main = New frm_main()
@@ -27,14 +22,7 @@ Public Class ResultsTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In main.MdiChildren
-            f.Close()
-        Next
-        main.bar_manager.Dispose()
-        main.Dispose()
-        MAIN_FORM.frm_main_obj = Nothing
-        PROGRESS.frm_main_obj = Nothing
-        PROJECT.close() : Workers.Wait()
+        Workers.CloseMain(main)
     End Sub
 
     ''' <summary>Opens a results window from the main menu, as the user does.</summary>

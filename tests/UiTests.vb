@@ -24,17 +24,6 @@ Public Class UiTests
         Return main
     End Function
 
-    Private Shared Sub Done(main As frm_main)
-        If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-        For Each f In main.MdiChildren
-            f.Close()
-        Next
-        main.bar_manager.Dispose()
-        main.Dispose()
-        MAIN_FORM.frm_main_obj = Nothing
-        PROGRESS.frm_main_obj = Nothing
-    End Sub
-
     <Fact>
     Public Sub Menus_follow_the_project_from_none_to_an_active_year()
         Dim main = NewMain()
@@ -67,7 +56,7 @@ Public Class UiTests
             Assert.False(Item(main, "Factors").Enabled)
             Assert.False(Item(main, "Results").Enabled)
         Finally
-            Done(main)
+            Workers.CloseMain(main)
         End Try
     End Sub
 
@@ -89,7 +78,7 @@ Public Class UiTests
             Assert.True(form.IsDisposed)
             Assert.Equal("Testland", PROJECT.properties.Name)
         Finally
-            Done(main)
+            Workers.CloseMain(main)
         End Try
     End Sub
 
@@ -125,7 +114,7 @@ Public Class UiTests
             Assert.Equal("http://copert.pelrebex.com/", File.ReadAllText(opened).Trim())
         Finally
             Environment.SetEnvironmentVariable("PATH", oldPath)
-            Done(main)
+            Workers.CloseMain(main)
         End Try
     End Sub
 End Class

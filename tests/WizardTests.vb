@@ -6,8 +6,6 @@ Public Class WizardTests
     Inherits OnFormsThread
 
     Private Shared Function NewMain() As frm_main
-        ' The workers' completions then run on this thread while Workers.Wait pumps its messages.
-        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
         Dim main As New frm_main()
         ' The first Show keeps the window hidden in console mode; children load only in a shown one.
@@ -15,17 +13,6 @@ Public Class WizardTests
         Workers.Messages.Clear()
         Return main
     End Function
-
-    Private Shared Sub Done(main As frm_main)
-        For Each f In main.MdiChildren
-            f.Close()
-        Next
-        If PROJECT.is_opened Then PROJECT.close() : Workers.Wait()
-        main.bar_manager.Dispose()
-        main.Dispose()
-        MAIN_FORM.frm_main_obj = Nothing
-        PROGRESS.frm_main_obj = Nothing
-    End Sub
 
     Private Shared Function MenusEnabled(main As frm_main) As Boolean()
         Return main.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().Select(Function(i) i.Enabled).Distinct().ToArray()
@@ -88,7 +75,7 @@ Public Class WizardTests
             wizard.btn_close.PerformClick()
             Assert.Contains(True, MenusEnabled(main))
         Finally
-            Done(main)
+            Workers.CloseMain(main)
         End Try
     End Sub
 
@@ -157,7 +144,7 @@ Public Class WizardTests
             autorun.Close()
         Finally
             Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Nothing)
-            Done(main)
+            Workers.CloseMain(main)
             For Each f In files
                 SETTINGS.remove_mru_item(f)
             Next

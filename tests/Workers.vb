@@ -20,6 +20,30 @@ Public Module Workers
         Windows.Forms.Application.DoEvents()
     End Sub
 
+    ''' <summary>A new project of country 117 in year mode, Tier 3, with the given years (the first one active)
+    ''' and vehicles (all when none) in each.</summary>
+    Public Sub NewProject(years As Short(), ParamArray vehicles As Short())
+        If PROJECT.is_opened Then PROJECT.close() : Wait()
+        PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3, "Year") : Wait()
+        PROJECT.year_funcs.Add(years) : Wait()
+        PROJECT.year_funcs.Selects(years(0)) : Wait()
+        If vehicles.Length = 0 Then vehicles = BASE.tB_VEHICLES.AsEnumerable().Select(Function(r) r.Field(Of Short)("VEH_ID")).ToArray()
+        PROJECT.vehicle_funcs.select_vehicles(vehicles, True, True) : Wait()
+        Messages.Clear()
+    End Sub
+
+    ''' <summary>Closes a main window a test opened, its child windows and the project, so the next test starts afresh.</summary>
+    Public Sub CloseMain(main As frm_main)
+        For Each f In main.MdiChildren
+            f.Close()
+        Next
+        If PROJECT.is_opened Then PROJECT.close() : Wait()
+        main.bar_manager.Dispose()
+        main.Dispose()
+        MAIN_FORM.frm_main_obj = Nothing
+        PROGRESS.frm_main_obj = Nothing
+    End Sub
+
     Private Sub AnswerBoxes(state As Object)
         For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray()
             If f.GetType().Name <> "MessageBoxForm" OrElse Not f.IsHandleCreated OrElse Not answered.Add(f) Then Continue For
