@@ -38,7 +38,7 @@ Public Class validator
     Private bifuel_perc_cols() As String = {"1_BIFUEL_PERC", "2_BIFUEL_PERC"}
     Private NO2_NOx_perc_cols() As String = {"RATIO_NO2_NOX"}
     Private REDUC_COLD_perc_cols() As String = {"REDUC"}
-    Private etbe_perc_cols() As String = {"ETBE_CONTENT"}
+    Private etbe_perc_cols() As String = {"ETBE"}
 
     ''' <summary>
     ''' RF columns limited to between -10 and 10.

@@ -164,6 +164,15 @@ Public Class GridTests
         Assert.Empty(TypeIn(g, Row(g, "VEH_ID", CShort(9)), "POPULATION", "25000"))
         f.btn_ok.PerformClick()
         Assert.Equal(25000.0, PROJECT.tE_INPUT_VEHICLES_fleet.Rows.Find(CShort(20009))("POPULATION"))
+
+        ' Bifuel Share shows the car once, and its split holds for both halves.
+        Dim b = Open(Of frm_vehicles_bifuel_share)()
+        Dim s = Grid(b)
+        Assert.Equal(0, Enumerable.Range(0, s.grid_view.RowCount).Count(Function(i) s.grid_view.GetDataRow(i)("VEH_ID").Equals(CShort(20009))))
+        Assert.Empty(TypeIn(s, Row(s, "VEH_ID", CShort(9)), "1_BIFUEL_PERC", "60%"))
+        Assert.Empty(TypeIn(s, Row(s, "VEH_ID", CShort(9)), "2_BIFUEL_PERC", "40%"))
+        b.btn_ok.PerformClick()
+        Assert.Equal({0.6, 0.6}, PROJECT.tE_INPUT_VEHICLES_BIFUELS.Select("VEH_ID IN (9, 20009)").Select(Function(r) CDbl(r("1_BIFUEL_PERC"))))
     End Sub
 
     <Fact>
@@ -194,6 +203,16 @@ Public Class GridTests
         Dim techs = Grid(Open(Of frm_vehicles_tech_share)())
         Assert.Empty(TypeIn(techs, Row(techs, "VEH_ID", CShort(2)), "1_TECH_PERC", "70"))
         Assert.Equal("Sum of technology share must equal to 100%.", techs.grid_view.GetDataRow(Row(techs, "VEH_ID", CShort(2))).RowError)
+        ' The ETBE share and the fuel properties of Advanced Specifications are fractions shown as percents.
+        Dim etbe = Grid(Open(Of frm_fuel_share_etbe)())
+        refused = Sub(rowHandle As Integer, field As String, text As String, message As String) Assert.Equal(message, TypeIn(etbe, rowHandle, field, text))
+        refused(0, "ETBE", "150%", "Please insert values between 0 and 1 (0% and 100%).")
+        Assert.Empty(TypeIn(etbe, 0, "ETBE", "5%"))
+        Assert.Equal(0.05, etbe.grid_view.GetDataRow(0)("ETBE"))
+        Dim advanced = Grid(Open(Of frm_fuel_specs_advanced)())
+        Assert.Equal("50%", Shown(advanced, 0, "GAS_E100"))
+        Assert.Empty(TypeIn(advanced, 0, "GAS_E100", "45%"))
+        Assert.Equal(0.45, advanced.grid_view.GetDataRow(0)("GAS_E100"))
     End Sub
 
     <Fact>

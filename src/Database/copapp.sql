@@ -11,7 +11,7 @@ CREATE TABLE [0_TABLES] ([TABLE_NAME] nvarchar(100) NOT NULL, [SHOW_BIFUELS] bit
 CREATE UNIQUE INDEX [PK_0_TABLES] ON [0_TABLES] ([TABLE_NAME]);
 -- Bifuel secondary vehicles are shown (and kept apart) where values differ per fuel.
 INSERT INTO [0_TABLES] VALUES
-('C_INPUT_VEHICLES_BIFUELS',1,0), ('C_INPUT_VEHICLES_BLENDS',1,0), ('C_INPUT_VEHICLES_TECHS',0,1),
+('C_INPUT_VEHICLES_BIFUELS',0,0), ('C_INPUT_VEHICLES_BLENDS',1,0), ('C_INPUT_VEHICLES_TECHS',0,1),
 ('C_PARAMS_HOT',1,1), ('C_PARAMS_COLD',1,0), ('C_PARAMS_BETA_COR',1,0), ('C_PARAMS_CH4_COLD',1,0),
 ('C_PARAMS_N2ONH3',1,0), ('C_PARAMS_MILDEG',1,0), ('C_PARAMS_EFFICIENCY',1,0), ('C_PARAMS_LUBE',1,0),
 ('C_PARAMS_NMVOC',1,0), ('C_PARAMS_SCR',1,0), ('F_CF_AC',1,0), ('F_CF_BETA_VEH',1,0), ('F_CF_FUEL_EFFECTS',1,0),
@@ -154,11 +154,11 @@ INSERT INTO [1_COLUMNS] VALUES
 ('EVAP_ETHANOL',NULL,'Evaporation Share with Ethanol','Evap. Ethanol',NULL,1,1,NULL,NULL),
 ('EVAP_ETHER',NULL,'Evaporation Share with Ether','Evap. Ether',NULL,1,1,NULL,NULL),
 ('SER_UC_PERC',NULL,'SCR Usage','SCR Usage',NULL,1,1,NULL,NULL),
-('GAS_E100','Petrol','E100','E100','%',0,1,NULL,NULL),
-('GAS_150','Petrol','E150','E150','%',0,1,NULL,NULL),
-('GAS_AROMATICS','Petrol','Aromatics','Aromatics','%',0,1,NULL,NULL),
-('GAS_OLEFINS','Petrol','Olefins','Olefins','%',0,1,NULL,NULL),
-('DSL_PCA','Diesel','Polycyclic Aromatics','PCA','%',0,1,NULL,NULL),
+('GAS_E100','Petrol','E100','E100','%',1,1,NULL,NULL),
+('GAS_150','Petrol','E150','E150','%',1,1,NULL,NULL),
+('GAS_AROMATICS','Petrol','Aromatics','Aromatics','%',1,1,NULL,NULL),
+('GAS_OLEFINS','Petrol','Olefins','Olefins','%',1,1,NULL,NULL),
+('DSL_PCA','Diesel','Polycyclic Aromatics','PCA','%',1,1,NULL,NULL),
 ('DSL_CN','Diesel','Cetane Number','Cetane',NULL,0,1,NULL,NULL),
 ('DSL_T95','Diesel','T95','T95','°C',0,1,NULL,NULL),
 ('COLD_FACTOR',NULL,'Cold Over Hot Ratio','Cold/Hot',NULL,0,0,NULL,NULL),
