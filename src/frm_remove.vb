@@ -76,7 +76,7 @@ Public Class frm_remove
                         year,
                         year.ToString,
                         IIf(years_selected.ContainsKey(year), CheckState.Checked, CheckState.Unchecked),
-                         Not PROJECT.active_year.year_ID.Equals(year))
+                         Not PROJECT.active_year.year_actual.Equals(year))
 
                     Dim g As System.Drawing.Graphics = check_years.CreateGraphics()
                     Dim size As System.Drawing.SizeF

@@ -364,6 +364,7 @@ Partial Class status_panel
 
         ' Turning this off only stores the flag; rows already copied keep their values.
         PROJECT.properties.AllYears = checkbox_all_years.Checked
+        PROJECT.active_year.changed()
 
         If PROJECT.properties.AllYears Then
             UpdateAllYears()

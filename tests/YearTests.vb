@@ -99,6 +99,14 @@ Public Class YearTests
         Assert.Equal("South ~ 2020", PROJECT.tD_YEAR.Rows.Find(4040S)("LABEL"))
         Assert.Equal(2020S, PROJECT.tD_YEAR.Rows.Find(4040S)("ACTUAL_YEAR"))
 
+        ' Remove Year lists calendar years and greys the active entity-year's own.
+        Selects(4040)
+        Dim main As New frm_main()
+        main.Show()
+        Dim remove = DirectCast(FORMS.load_form(GetType(frm_remove), Nothing, New Object() {}, main.menu_year_remove.Name), frm_remove) : Workers.Wait()
+        Assert.Equal({True, False}, remove.check_years.Items.Select(Function(i) i.Enabled))
+        remove.Close()
+
         Selects(4038)
         MinTemp = 9.0
         Selects(2019)
@@ -106,7 +114,7 @@ Public Class YearTests
         Assert.Equal({"North"}, PROJECT.tD_Entity.Rows.Cast(Of DataRow).Select(Function(r) r("ENTITY_NAME")))
         Assert.Equal({2019S, 2020S}, PROJECT.years)
         Assert.Equal(0, RowsInFile("E_INPUT_MONTHS", 4038))
-        PROJECT.close() : Workers.Wait()
+        Workers.CloseMain(main)
     End Sub
 
     <Fact>
@@ -124,7 +132,10 @@ Public Class YearTests
             Assert.True(PROJECT.active_year.ac_effect)
 
             panel.refresh_status()
+            PROJECT.save_as(Path.Combine(Path.GetTempPath(), "year_switches.cop")) : Workers.Wait()
+            Threading.Thread.Sleep(1100)
             panel.checkbox_all_years.Checked = True
+            Assert.True(PROJECT.has_changes)
             panel.checkbox_lube_oil.Checked = True
         End Using
         For Each y As Short In {2018, 2020}
