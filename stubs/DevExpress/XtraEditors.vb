@@ -569,8 +569,26 @@ Namespace DevExpress.XtraEditors
             If item IsNot Nothing AndAlso Not item.Enabled Then e = New DrawItemEventArgs(e.Graphics, e.Font, e.Bounds, e.Index, e.State Or DrawItemState.Disabled, SystemColors.GrayText, e.BackColor)
             MyBase.OnDrawItem(e)
         End Sub
+        ' Mono scrolls a partly shown column into view on mouse down and ticks, on mouse up, the item then
+        ' under the pointer: a click ticks the item it went down on, and only that one.
+        Private clicked As Integer = -1, clickTicked As Boolean
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            clicked = If(e.Button = MouseButtons.Left, IndexFromPoint(e.Location), -1)
+            If clicked >= MyBase.Items.Count Then clicked = -1
+            clickTicked = False
+            MyBase.OnMouseDown(e)
+        End Sub
+        Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
+            MyBase.OnMouseUp(e)
+            Dim i = clicked
+            clicked = -1
+            If i >= 0 AndAlso CheckOnClick AndAlso Not clickTicked Then SetItemChecked(i, Not GetItemChecked(i))
+        End Sub
         Protected Overrides Sub OnItemCheck(e As ItemCheckEventArgs)
             Dim item = TryCast(MyBase.Items(e.Index), XtraEditors.Controls.CheckedListBoxItem)
+            If clicked >= 0 AndAlso Not programmatic Then
+                If e.Index = clicked Then clickTicked = True Else e.NewValue = e.CurrentValue
+            End If
             If item IsNot Nothing Then
                 If Not item.Enabled AndAlso Not programmatic Then e.NewValue = e.CurrentValue
                 item.State = e.NewValue
