@@ -204,11 +204,19 @@ Public Class GridTests
         Assert.Empty(TypeIn(techs, Row(techs, "VEH_ID", CShort(2)), "1_TECH_PERC", "70"))
         Assert.Equal("Sum of technology share must equal to 100%.", techs.grid_view.GetDataRow(Row(techs, "VEH_ID", CShort(2))).RowError)
         ' The ETBE share and the fuel properties of Advanced Specifications are fractions shown as percents.
-        Dim etbe = Grid(Open(Of frm_fuel_share_etbe)())
-        refused = Sub(rowHandle As Integer, field As String, text As String, message As String) Assert.Equal(message, TypeIn(etbe, rowHandle, field, text))
-        refused(0, "ETBE", "150%", "Please insert values between 0 and 1 (0% and 100%).")
+        ' An ETBE share typed and left for Apply, as a user clicks it, is refused and not stored.
+        Dim etbeForm = Open(Of frm_fuel_share_etbe)()
+        Dim etbe = Grid(etbeForm)
+        Dim d = DirectCast(etbe.grid_control.Controls(0), Windows.Forms.DataGridView)
+        etbe.grid_view.FocusedColumn = etbe.grid_view.Columns("ETBE")
+        d.Focus() : d.BeginEdit(True) : d.EditingControl.Text = "150%"
+        etbeForm.btn_apply.Focus() : etbeForm.btn_apply.PerformClick()
+        Assert.Equal("Please insert values between 0 and 1 (0% and 100%).", d.CurrentCell.ErrorText)
+        Assert.Equal(0, PROJECT.tE_FUEL_ETBE.Rows.Count)
+        etbe.grid_view.HideEditor()
         Assert.Empty(TypeIn(etbe, 0, "ETBE", "5%"))
-        Assert.Equal(0.05, etbe.grid_view.GetDataRow(0)("ETBE"))
+        etbeForm.btn_apply.PerformClick()
+        Assert.Equal(0.05, PROJECT.tE_FUEL_ETBE.Rows(0)("ETBE"))
         Dim advanced = Grid(Open(Of frm_fuel_specs_advanced)())
         Assert.Equal("50%", Shown(advanced, 0, "GAS_E100"))
         Assert.Empty(TypeIn(advanced, 0, "GAS_E100", "45%"))

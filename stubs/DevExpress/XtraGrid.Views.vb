@@ -1010,8 +1010,14 @@ Namespace DevExpress.XtraGrid.Views.Grid
             lastCell = Dgv(e.ColumnIndex, e.RowIndex) ' an unchanged value written back is no change
             lastValue = lastCell.Value
         End Sub
+        ''' <summary>Also when the editor is left for another cell or a button, where Mono hands the value already parsed (150% as 1.5): the editor's own text is checked.
+        ''' A refusal the handler would throw has no caller here (a form closing during a history update): the edit stays open.</summary>
         Private Sub OnCellValidating(sender As Object, e As DataGridViewCellValidatingEventArgs)
-            If EditorModified() AndAlso Not ValidateValue(EditorValue(e.FormattedValue)) Then e.Cancel = True
+            Try
+                If EditorModified() AndAlso Not ValidateValue(EditorValue(Dgv.CurrentCell.EditedFormattedValue)) Then e.Cancel = True
+            Catch ex As ArgumentException
+                e.Cancel = True
+            End Try
         End Sub
         ''' <summary>A value written by the grid's editor: unbound columns get it through CustomUnboundColumnData; CellValueChanged follows once per value.</summary>
         Private Sub OnCellValueChanged(sender As Object, e As DataGridViewCellEventArgs)

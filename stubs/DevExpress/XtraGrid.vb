@@ -54,8 +54,9 @@ Namespace DevExpress.XtraGrid
             Rows = If(src Is Nothing, Nothing, New GridRows(Me, src))
             Dgv.DataSource = Rows
         End Sub
-        ''' <summary>A closed grid lets go of its rows, so changes to the table no longer reach it.</summary>
+        ''' <summary>A closed grid drops an open editor (a refused value is not written) and lets go of its rows, so changes to the table no longer reach it.</summary>
         Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing AndAlso GView IsNot Nothing Then GView.HideEditor()
             If disposing Then Bind(Nothing)
             MyBase.Dispose(disposing)
         End Sub
