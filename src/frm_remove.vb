@@ -177,9 +177,9 @@ Public Class frm_remove
             check_years.CheckAll()
 
             If Not PROJECT.active_year Is Nothing Then
-                ' CheckAll also ticks the active item, so it is unticked again by matching
-                ' year_ID.
-                Dim active_item As DevExpress.XtraEditors.Controls.CheckedListBoxItem = check_years.Items.Where(Function(x) x.Value = PROJECT.active_year.year_ID).FirstOrDefault
+                ' CheckAll also ticks the active item, so it is unticked again: the one item
+                ' re_calc disabled (its year, calendar year or entity, whatever the list holds).
+                Dim active_item As DevExpress.XtraEditors.Controls.CheckedListBoxItem = check_years.Items.Where(Function(x) Not x.Enabled).FirstOrDefault
                 If active_item IsNot Nothing Then active_item.CheckState = CheckState.Unchecked
             End If
         ElseIf e.Item Is pop_btn_check_none Then
