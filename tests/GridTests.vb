@@ -59,10 +59,6 @@ Public Class GridTests
         Return message
     End Function
 
-    Private Shared Sub Click(item As DevExpress.XtraBars.BarItem)
-        GetType(DevExpress.XtraBars.BarItem).GetMethod("PerformClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(item, Nothing)
-    End Sub
-
     Private Shared Sub SelectCells(g As copert_grid, r1 As Integer, f1 As String, r2 As Integer, f2 As String)
         g.grid_view.ClearSelection()
         g.grid_view.FocusedRowHandle = r1
@@ -203,7 +199,6 @@ Public Class GridTests
         Dim techs = Grid(Open(Of frm_vehicles_tech_share)())
         Assert.Empty(TypeIn(techs, Row(techs, "VEH_ID", CShort(2)), "1_TECH_PERC", "70"))
         Assert.Equal("Sum of technology share must equal to 100%.", techs.grid_view.GetDataRow(Row(techs, "VEH_ID", CShort(2))).RowError)
-        ' The ETBE share and the fuel properties of Advanced Specifications are fractions shown as percents.
         ' An ETBE share typed and left for Apply, as a user clicks it, is refused and not stored.
         Dim etbeForm = Open(Of frm_fuel_share_etbe)()
         Dim etbe = Grid(etbeForm)
@@ -217,6 +212,7 @@ Public Class GridTests
         Assert.Empty(TypeIn(etbe, 0, "ETBE", "5%"))
         etbeForm.btn_apply.PerformClick()
         Assert.Equal(0.05, PROJECT.tE_FUEL_ETBE.Rows(0)("ETBE"))
+        ' The fuel properties of Advanced Specifications are fractions shown as percents.
         Dim advanced = Grid(Open(Of frm_fuel_specs_advanced)())
         Assert.Equal("50%", Shown(advanced, 0, "GAS_E100"))
         Assert.Empty(TypeIn(advanced, 0, "GAS_E100", "45%"))

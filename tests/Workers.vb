@@ -44,6 +44,11 @@ Public Module Workers
         PROGRESS.frm_main_obj = Nothing
     End Sub
 
+    ''' <summary>Clicks a menu or pop-up item as the user does.</summary>
+    Public Sub Click(item As DevExpress.XtraBars.BarItem)
+        GetType(DevExpress.XtraBars.BarItem).GetMethod("PerformClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(item, Nothing)
+    End Sub
+
     Private Sub AnswerBoxes(state As Object)
         For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray()
             If f.GetType().Name <> "MessageBoxForm" OrElse Not f.IsHandleCreated OrElse Not answered.Add(f) Then Continue For

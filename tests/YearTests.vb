@@ -105,7 +105,7 @@ Public Class YearTests
         main.Show()
         Dim remove = DirectCast(FORMS.load_form(GetType(frm_remove), Nothing, New Object() {}, main.menu_year_remove.Name), frm_remove) : Workers.Wait()
         Assert.Equal({True, False}, remove.check_years.Items.Select(Function(i) i.Enabled))
-        GetType(DevExpress.XtraBars.BarItem).GetMethod("PerformClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(remove.pop_btn_check_all, Nothing)
+        Workers.Click(remove.pop_btn_check_all)
         Assert.Equal({True, False}, remove.check_years.Items.Select(Function(i) i.CheckState = Windows.Forms.CheckState.Checked))
         remove.Close()
 

@@ -56,8 +56,10 @@ Namespace DevExpress.XtraGrid
         End Sub
         ''' <summary>A closed grid drops an open editor (a refused value is not written) and lets go of its rows, so changes to the table no longer reach it.</summary>
         Protected Overrides Sub Dispose(disposing As Boolean)
-            If disposing AndAlso GView IsNot Nothing Then GView.HideEditor()
-            If disposing Then Bind(Nothing)
+            If disposing Then
+                If GView IsNot Nothing Then GView.HideEditor()
+                Bind(Nothing)
+            End If
             MyBase.Dispose(disposing)
         End Sub
         Protected Overrides Sub OnLayout(e As LayoutEventArgs)
