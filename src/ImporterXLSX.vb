@@ -103,6 +103,8 @@ Public Class ImporterJSON
 			'Find column with sheet
 			Dim importColumn As COLUMN = allImportsColumns.FirstOrDefault(Function(x) clear_sheet_name(x.get_caption_full).ToUpper.Trim.Equals(s.NAME.ToUpper.Trim))
 			If importColumn Is Nothing Then Continue For
+			' The sheet's own year columns (a user sheet's may be e.g. 2020_OP).
+			Dim sheetYears = s.YEARS.Select(Function(y) y.YEAR).ToList
 
 			'Table
 			Dim tableAssign As DataTable = importColumn.get_parent_table_from_column
@@ -150,7 +152,7 @@ Public Class ImporterJSON
 			' columns, at ordinals 0 to n-1.
 			t.PrimaryKey = t.Columns.Cast(Of DataColumn).ToArray
 
-			s.YEARS.Select(Function(y) y.YEAR).ToList.ForEach(Sub(x)
+			sheetYears.ForEach(Sub(x)
 							  Dim colYear As DataColumn = t.Columns.Add(x.ToString)
 							  colYear.DataType = If(tableId Is Nothing OrElse tableId.Columns.Contains("VALUE"), GetType(Double), GetType(String))
 							  colYear.ExtendedProperties.Add("IS_PERC", importColumn.IS_PERC)
@@ -176,9 +178,9 @@ Public Class ImporterJSON
 						If tableId Is Nothing OrElse tableId.Columns.Contains("VALUE") Then
 							' Years without data hold Double.MinValue or "#N/I!", the marker the
 							' spreadsheet reader skips.
-							s.YEARS.Select(Function(y) y.YEAR).ToList.ForEach(Sub(x) row(x.ToString) = Double.MinValue)
+							sheetYears.ForEach(Sub(x) row(x.ToString) = Double.MinValue)
 						Else
-							s.YEARS.Select(Function(y) y.YEAR).ToList.ForEach(Sub(x) row(x.ToString) = "#N/I!")
+							sheetYears.ForEach(Sub(x) row(x.ToString) = "#N/I!")
 						End If
 						t.Rows.Add(row)
 					End If

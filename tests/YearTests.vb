@@ -121,6 +121,7 @@ Public Class YearTests
 
     <Fact>
     Public Sub Switches_are_kept_per_year_and_apply_for_all_years_writes_every_year()
+        Dim saved = Path.Combine(Path.GetTempPath(), "year_switches.cop")
         PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3) : Workers.Wait()
         PROJECT.year_funcs.Add(New Short() {2018, 2019, 2020}) : Workers.Wait()
         Selects(2019)
@@ -134,7 +135,7 @@ Public Class YearTests
             Assert.True(PROJECT.active_year.ac_effect)
 
             panel.refresh_status()
-            PROJECT.save_as(Path.Combine(Path.GetTempPath(), "year_switches.cop")) : Workers.Wait()
+            PROJECT.save_as(saved) : Workers.Wait()
             Threading.Thread.Sleep(1100)
             panel.checkbox_all_years.Checked = True
             Assert.True(PROJECT.has_changes)
@@ -151,5 +152,6 @@ Public Class YearTests
         Selects(2020)
         Assert.True(PROJECT.active_year.no_evap)
         PROJECT.close() : Workers.Wait()
+        File.Delete(saved) : SETTINGS.remove_mru_item(saved)
     End Sub
 End Class
