@@ -259,7 +259,7 @@ Public Class Upgrader_5_3_01
 
     Public Overrides Function Upgrade() As VersionObj
         'Return value
-        Dim ver As New VersionObj("5.3.0")
+        Dim ver As New VersionObj("5.3.1")
 
         'D_YEAR Update
         Update_D_YEAR()
