@@ -304,8 +304,8 @@ Public Class BatchRun
 
         End If
 
-        ' The exit code is 0 even after an error message.
-        Environment.Exit(0)
+        ' The exit code is 1 after an error message, otherwise 0.
+        Environment.Exit(If(String.IsNullOrEmpty(erroMsg), 0, 1))
         Process.GetCurrentProcess().Kill()
 
     End Sub
