@@ -108,7 +108,10 @@ Public NotInheritable Class BlendFuncs
 
 
     Public Function get_ids_string(hasBlends As Boolean) As String
-        Return String.Join(",", get_ids(hasBlends))
+        Dim ids() As Int16 = get_ids(hasBlends)
+        ' An empty list gives -666, so "VEH_ID IN(...)" filters stay valid and match no vehicle.
+        If ids.Length = 0 Then Return "-666"
+        Return String.Join(",", ids)
     End Function
 
     ''' <summary>
