@@ -33,6 +33,7 @@ Public Class CompareTool
 
         ' This must run before both exports, because each one opens this file and creates its
         ' tables in it.
+        If IO.File.Exists(filepath) Then IO.File.Delete(filepath)
         cat.Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & filepath & ";")
         export_user_data()
         ' Both databases write into the same file, so a table name present in both would make the
@@ -78,11 +79,12 @@ Public Class CompareTool
         Dim access_con_string As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & filepath & ";"
 
         Dim sqlce_command As SqlCeCommand
-        Dim table_name_reader, primary_key_reader As SqlCeDataReader
+        Dim table_name_reader As SqlCeDataReader = Nothing, primary_key_reader As SqlCeDataReader = Nothing
         Dim sql_string As String
         Dim access_con As New OleDb.OleDbConnection(access_con_string)
         DATA_BASE.open_connection(PROJECT.sqlce_con, VARS.WOKING_PATH & "\copuser.saf", "YOUR_DATABASE_PASSWORD")
         access_con.Open()
+        Try
 
         ' This pairs with drop_contraints at the end, which only runs if every table exports
         ' without throwing. Its result replaces PROJECT.constraint_table.
@@ -164,7 +166,11 @@ Public Class CompareTool
         End While
         table_name_reader.Close()
         MessageBox.Show("User Data exported successfully")
-        access_con.Close()
+        Finally
+            If table_name_reader IsNot Nothing Then table_name_reader.Close()
+            If primary_key_reader IsNot Nothing Then primary_key_reader.Close()
+            access_con.Close()
+        End Try
         PROJECT.constraint_table = DATA_BASE.drop_contraints(PROJECT.sqlce_con)
 
     End Sub
@@ -180,11 +186,12 @@ Public Class CompareTool
         Dim access_con_string As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & filepath & ";"
 
         Dim sqlce_command As SqlCeCommand
-        Dim table_name_reader, primary_key_reader As SqlCeDataReader
+        Dim table_name_reader As SqlCeDataReader = Nothing, primary_key_reader As SqlCeDataReader = Nothing
         Dim sql_string As String
         Dim access_con As New OleDb.OleDbConnection(access_con_string)
         DATA_BASE.open_connection(BASE.sqlce_con, VARS.WOKING_PATH & "\copapp.saf", "YOUR_DATABASE_PASSWORD")
         access_con.Open()
+        Try
 
         sql_string = "SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_TYPE = 'TABLE'"
         sqlce_command = New SqlCeCommand(sql_string, BASE.sqlce_con)
@@ -253,7 +260,11 @@ Public Class CompareTool
         End While
         table_name_reader.Close()
         MessageBox.Show("Copert Data exported successfully")
-        access_con.Close()
+        Finally
+            If table_name_reader IsNot Nothing Then table_name_reader.Close()
+            If primary_key_reader IsNot Nothing Then primary_key_reader.Close()
+            access_con.Close()
+        End Try
 
     End Sub
 
