@@ -44,9 +44,9 @@ Friend Class ConsoleProgressBar
     Friend Sub ShowProgressInPercent(currentValue As Integer)
         Dim percentComplete As Integer = 0
 
-        If maximumValue > 0 Then
-            ' A maximum of zero leaves the bar at 0%. For example, 3 of 12 gives 25.
-            percentComplete = CInt(currentValue / maximumValue * 100)
+        If maximumValue > minimumValue Then
+            ' A maximum not above the minimum leaves the bar at 0%. For example, 3 of 0 to 12 gives 25.
+            percentComplete = CInt((currentValue - minimumValue) / (maximumValue - minimumValue) * 100)
         End If
 
         ShowProgress(percentComplete, percentComplete, "%", "100")
@@ -55,12 +55,8 @@ Friend Class ConsoleProgressBar
     End Sub
 
     Private Sub ShowProgress(currentValue As Integer, percentComplete As Integer, unitIndicator As String, maxDisplayValue As String)
-        ' Each bar character stands for this many percent, e.g. size 50 gives 2. Size must be 1 to
-        ' 100, or the next line divides by zero.
-        Dim characterDisplayPartWidth As Integer = 100 \ progressBarSize 'This is the integer division operator!
-
-        ' At 57% with a width of 2, the first 28 characters get the completed colour.
-        Dim characterDisplayCompleted As Integer = CInt(percentComplete \ characterDisplayPartWidth)
+        ' At 57% of a 50-character bar, the first 28 characters get the completed colour.
+        Dim characterDisplayCompleted As Integer = percentComplete * progressBarSize \ 100
 
         ' For 7 this builds "  7% / 100%", with the value padded to the width of the maximum.
         Dim text As String = CStr(CStr(currentValue.ToString.PadLeft(maxDisplayValue.Length, " "c) + unitIndicator + " / ") + maxDisplayValue) + unitIndicator
