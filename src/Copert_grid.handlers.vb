@@ -74,7 +74,7 @@ Class handler_mouse
                         ' was modified by the in-place editor, save changes to
                         ' the data source and quit the in-place editing mode.
                         ' Otherwise, cancel editing.
-                        If hit_info.RowHandle <> grid_view.FocusedRowHandle OrElse Not hit_info.Column.VisibleIndex = grid_view.FocusedColumn.VisibleIndex Then
+                        If hit_info.RowHandle <> grid_view.FocusedRowHandle OrElse hit_info.Column Is Nothing OrElse Not hit_info.Column.VisibleIndex = grid_view.FocusedColumn.VisibleIndex Then
                             ' The value is posted only if it validates. The editor is then closed
                             ' and row changes are cancelled in both cases.
                             If grid_view.ValidateEditor() Then
@@ -167,8 +167,8 @@ Class handler_mouse
                 Next
                 grid_view.SelectCells(0, leftmost, grid_view.RowCount - 1, rightmost)
 
-                ' A drag that starts on a band header is anchored at the band's first column.
-                start_col_visible_index = hit_info.Band.Columns(0).VisibleIndex
+                ' A drag that starts on a band header is anchored at the band's leftmost visible column.
+                start_col_visible_index = If(leftmost Is Nothing, -1, leftmost.VisibleIndex)
                 last_col_visible_index = start_col_visible_index
 
             ElseIf (Not My.Computer.Keyboard.CtrlKeyDown AndAlso hit_info.HitTest = BandedGridHitTest.RowCell) Or hit_info.HitTest = BandedGridHitTest.EmptyRow Then
@@ -278,7 +278,7 @@ Class handler_keyboard
             Dim temp As grid_clipboard = New grid_clipboard(copert_grid)
             temp.copy(e.KeyCode = Keys.Insert)
 
-        ElseIf e.KeyCode = Keys.Delete Or e.KeyCode = Keys.Back Then
+        ElseIf (e.KeyCode = Keys.Delete Or e.KeyCode = Keys.Back) AndAlso Not grid_view.IsEditing AndAlso grid_view.ActiveEditor Is Nothing Then
             e.SuppressKeyPress = True
             e.Handled = True
             copert_grid.delete_values()
