@@ -191,6 +191,7 @@ Friend NotInheritable Class DATA_BASE
         Dim source_table As DataTable = get_datatable("SELECT " & table_name & ".* FROM " & table_name, source_conn, table_name)
         bulkCopy.DestinationTableName = table_name
         bulkCopy.WriteToServer(source_table)
+        bulkCopy.Close()
     End Sub
 
     Friend Shared Sub copy_datatable_to_tabledata(ByVal data_table As DataTable, ByRef sqlce_con As System.Data.SqlServerCe.SqlCeConnection)
@@ -200,6 +201,7 @@ Friend NotInheritable Class DATA_BASE
         empty_datatable(data_table.TableName, sqlce_con)
         bulkCopy.DestinationTableName = data_table.TableName
         bulkCopy.WriteToServer(data_table)
+        bulkCopy.Close()
     End Sub
 
     Friend Shared Sub change_column_type(ByRef data_table As DataTable, ByVal col_name As String, ByRef new_type As Type)
@@ -330,8 +332,8 @@ Friend NotInheritable Class DATA_BASE
     End Function
 
     Friend Shared Function compact(ByRef sqlce_con As System.Data.SqlServerCe.SqlCeConnection, Optional empty As EMPTY_DB = EMPTY_DB.NO) As Boolean
+        Dim sql_state As ConnectionState
         Try
-            Dim sql_state As ConnectionState
             If Not sqlce_con Is Nothing Then sql_state = sqlce_con.State
             If empty = EMPTY_DB.YES Then
                 If Not empty_database(sqlce_con) Then Throw New Exception("Error while updating database")
@@ -348,6 +350,10 @@ Friend NotInheritable Class DATA_BASE
             If sql_state = Data.ConnectionState.Open Then sqlce_con.Open()
             Return True
         Catch ex As Exception
+            Try
+                If sql_state = Data.ConnectionState.Open AndAlso sqlce_con IsNot Nothing AndAlso sqlce_con.State <> Data.ConnectionState.Open Then sqlce_con.Open()
+            Catch
+            End Try
             Return False
         End Try
     End Function
