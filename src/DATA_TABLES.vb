@@ -75,9 +75,9 @@ Public NotInheritable Class DATA_TABLES
                         If DATA_TABLES.is_numeric(dc_col) Then
                             select_string = select_string & "[" & group_col & "]" & " = " & dr_row(group_col) & " AND "
                         ElseIf Type.GetTypeCode(source_datatable.Columns(group_col).DataType) = TypeCode.Char Or Type.GetTypeCode(source_datatable.Columns(group_col).DataType) = TypeCode.String Then
-                            ' An empty string adds no condition for this column. Single quotes are
+                            ' An empty string is matched as an empty literal. Single quotes are
                             ' doubled so the value stays one string literal in the filter.
-                            If dr_row(group_col) IsNot DBNull.Value AndAlso dr_row(group_col) <> "" Then
+                            If dr_row(group_col) IsNot DBNull.Value Then
                                 'windows CASE INSENSITIVE
                                 select_string = select_string & "[" & group_col & "]" & " = '" & CStr(dr_row(group_col)).Replace("'", "''") & "' AND "
                             End If
@@ -111,11 +111,11 @@ Public NotInheritable Class DATA_TABLES
         End If
 
         If (table_1 IsNot Nothing And table_2 Is Nothing) Then
-            Return True
+            Return False
         End If
 
         If (table_1 Is Nothing And table_2 IsNot Nothing) Then
-            Return True
+            Return False
         End If
 
         'shaped
@@ -354,7 +354,9 @@ Public NotInheritable Class DATA_TABLES
                 dr_target.Item(target_column_name) = dr_source(datacolumn_value.Ordinal)
             Next
 
-            dt_target = DATA_TABLES.sort(dt_target, sort_string.Substring(0, sort_string.Length - 2))
+            If sort_string.Length > 0 Then
+                dt_target = DATA_TABLES.sort(dt_target, sort_string.Substring(0, sort_string.Length - 2))
+            End If
 
             Return dt_target
 
@@ -417,6 +419,8 @@ Public NotInheritable Class DATA_TABLES
         Else
             dt_larger = datatable_second
             dt_shorter = datatable_first
+            large_key = datatable_second.PrimaryKey
+            short_key = datatable_first.PrimaryKey
         End If
 
         'check if all primary keys from first primary key are present in second primary key
