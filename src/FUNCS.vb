@@ -19,14 +19,16 @@ Friend NotInheritable Class FUNCS
                 key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\COPERT")
             End If
 
-            key.SetValue(key_name, key_value)
+            Try : key.SetValue(key_name, key_value)
+            Finally : key.Close()
+            End Try
 
             Return True
         Catch ex As Exception : Return False
         End Try
     End Function
     Friend Shared Function registry_get(ByVal key_name$) As String
-        Dim key As Microsoft.Win32.RegistryKey
+        Dim key As Microsoft.Win32.RegistryKey = Nothing
         Dim key_value$ = Nothing
 
         Try
@@ -37,6 +39,8 @@ Friend NotInheritable Class FUNCS
             ' yields Nothing. A missing key and a missing value look the same.
             key_value = key.GetValue(key_name).ToString
         Catch ex As Exception : key_value = Nothing
+        Finally
+            If key IsNot Nothing Then key.Close()
         End Try
 
         Return key_value
@@ -206,7 +210,7 @@ Friend NotInheritable Class FUNCS
             Dim last_supp_path As String = IIf(FUNCS.registry_get("last_path") = "",
                                                My.Computer.FileSystem.SpecialDirectories.Desktop,
                                                FUNCS.registry_get("last_path"))
-            If System.IO.File.Exists(last_supp_path) Then
+            If System.IO.File.Exists(last_supp_path) OrElse System.IO.Directory.Exists(last_supp_path) Then
                 Dim attr As IO.FileAttributes = System.IO.File.GetAttributes(last_supp_path)
 
                 If Not ((attr And IO.FileAttributes.Directory) = IO.FileAttributes.Directory) Then
@@ -290,10 +294,13 @@ Friend NotInheritable Class FUNCS
                 ' Returns 32 uppercase hex characters. A missing file or any read error gives "".
                 Dim fs As New IO.FileStream(file_path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read, 8192)
                 Dim md5 As New System.Security.Cryptography.MD5CryptoServiceProvider
-                md5.ComputeHash(fs)
+                Try
+                    md5.ComputeHash(fs)
+                Finally
+                    fs.Close()
+                End Try
                 Dim hash() As Byte = md5.Hash
                 md5.Dispose()
-                fs.Close()
                 Dim sb As New Text.StringBuilder
                 Dim bt As Byte
                 For Each bt In hash
