@@ -113,6 +113,7 @@ Class FrmImport
         existsFile.CopyTo(filePath)
         existsFile = New FileInfo(filePath)
         Dim excelPackage As ExcelPackage = New ExcelPackage(existsFile)
+        Try
 
         Dim excelWorkbook As ExcelWorkbook = excelPackage.Workbook
         Dim workSheet As ExcelWorksheet = excelWorkbook.Worksheets.FirstOrDefault(Function(x) x.Name.Equals(tableName))
@@ -201,9 +202,11 @@ Class FrmImport
             DATA_BASE.bulk_save_table(sqlConn, dataTable, "")
         End If
 
+        Finally
         excelPackage.Dispose()
         existsFile = Nothing
         FILE_FOLD.file_delete(filePath)
+        End Try
 
 
         GC.Collect()
@@ -298,14 +301,14 @@ Class FrmImport
 
                 rVehFuels = Convert.ToInt16(dataRowVeh2("2_FUEL_ID"))
 
-                ' A source id below 20000 is a base vehicle, and the fuel is compared using this
-                ' row's 1_FUEL_ID. A higher id is a dual-fuel copy, which uses 2_FUEL_ID.
+                ' A source id below 20000 is a base vehicle, and the fuel is compared using the
+                ' source row's 1_FUEL_ID. A higher id is a dual-fuel copy, which uses 2_FUEL_ID.
                 If vehIdChild < 20000 Then
                     r2VeTargetRow = BASE.tB_VEHICLES.Rows.Find(vehIdChild)
-                    rbVehChild = Convert.ToInt16(dataRowVeh2("1_FUEL_ID"))
+                    rbVehChild = Convert.ToInt16(r2VeTargetRow("1_FUEL_ID"))
                 Else
                     r2VeTargetRow = BASE.tB_VEHICLES.Rows.Find(vehIdChild - 20000)
-                    rbVehChild = Convert.ToInt16(dataRowVeh2("2_FUEL_ID"))
+                    rbVehChild = Convert.ToInt16(r2VeTargetRow("2_FUEL_ID"))
                 End If
 
                 ' Rows are copied unless the second fuel is electric and the source fuel is not.
@@ -330,6 +333,8 @@ Class FrmImport
                         newParamRow = dataTable.NewRow
                         newParamRow.ItemArray = r2VehSourceRow.ItemArray
                         newParamRow("VEH_ID") = vehIdParent
+                        Dim existKeys() As Object = dataTable.PrimaryKey.Select(Function(c) newParamRow(c.ColumnName)).ToArray
+                        If existKeys.Length > 0 AndAlso dataTable.Rows.Find(existKeys) IsNot Nothing Then Continue For
                         dataTable.Rows.Add(newParamRow)
                     Next
 
@@ -342,6 +347,8 @@ Class FrmImport
                         newParamRow("RATIO_NO2_NOX") = DBNull.Value
                         newParamRow("RATIO_EC_PM") = DBNull.Value
                         newParamRow("RATIO_OM_EC") = DBNull.Value
+                        Dim existKeys() As Object = dataTable.PrimaryKey.Select(Function(c) newParamRow(c.ColumnName)).ToArray
+                        If existKeys.Length > 0 AndAlso dataTable.Rows.Find(existKeys) IsNot Nothing Then Continue For
                         dataTable.Rows.Add(newParamRow)
                     Next
                 End If
