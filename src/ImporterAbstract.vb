@@ -81,7 +81,7 @@ Public MustInherit Class ImporterAbstract
         For Each y In _Years
             ' Keys without exactly four parts, or with no matching label row, are dropped. A year
             ' with no matched vehicle stops the whole import.
-            _VehIDs.Add(y, _ImportedSheets.Where(Function(c) c.get_parent_table_from_column IsNot Nothing AndAlso c.get_parent_table_from_column.Columns.Contains("VEH_ID")).SelectMany(Function(x) CopertData.SHEETS.First(Function(s) clear_sheet_name(x.get_caption_full).ToUpper.Trim.Equals(s.NAME.ToUpper.Trim)).YEARS.Where(Function(s) s.YEAR.Equals(y.ToString)).SelectMany(Function(s) s.DATA.Select(Function(d) d.KEY))).Where(Function(k) k.Count = dtVehsLabels.PrimaryKey.Count).Select(Function(k) dtVehsLabels.Rows.Find(k.ToArray)).Where(Function(r) r IsNot Nothing).Select(Function(r) Convert.ToInt16(r("VEH_ID"))).Distinct.ToList)
+            _VehIDs.Add(y, _ImportedSheets.Where(Function(c) c.get_parent_table_from_column IsNot Nothing AndAlso c.get_parent_table_from_column.Columns.Contains("VEH_ID")).SelectMany(Function(x) CopertData.SHEETS.First(Function(s) clear_sheet_name(x.get_caption_full).ToUpper.Trim.Equals(s.NAME.ToUpper.Trim)).YEARS.Where(Function(s) s.YEAR.Equals(y.ToString)).SelectMany(Function(s) s.DATA.Select(Function(d) d.KEY.Where(Function(e) e IsNot Nothing).Select(Function(e) e.Split("~"c).First.Trim).ToArray))).Where(Function(k) k.Count = dtVehsLabels.PrimaryKey.Count).Select(Function(k) dtVehsLabels.Rows.Find(k.ToArray)).Where(Function(r) r IsNot Nothing).Select(Function(r) Convert.ToInt16(r("VEH_ID"))).Distinct.ToList)
             If _VehIDs(y).Count = 0 Then Throw New Exception("Could not found any vehicles to import for year [" & y.ToString & "].")
         Next
         ' Rows added from the file have a null IS_BASE, so they are picked up here as user
@@ -126,8 +126,9 @@ Public MustInherit Class ImporterAbstract
         ' missing level returns Nothing.
         sheet = CopertData.SHEETS.FirstOrDefault(Function(x) x.NAME.Equals(sheetName))
         If sheet IsNot Nothing Then xsheet = sheet.YEARS.FirstOrDefault(Function(x) x.YEAR.Equals(year))
-        ' The key must equal the vehicle's four labels in order. An unknown VEH_ID throws.
-        If xsheet IsNot Nothing Then data = xsheet.DATA.FirstOrDefault(Function(x) x.KEY.SequenceEqual(GetVehLabels(VEH_ID)))
+        ' The key, each part cut at "~" and trimmed, must equal the vehicle's four labels in
+        ' order. An unknown VEH_ID throws.
+        If xsheet IsNot Nothing Then data = xsheet.DATA.FirstOrDefault(Function(x) x.KEY.Where(Function(e) e IsNot Nothing).Select(Function(e) e.Split("~"c).First.Trim).SequenceEqual(GetVehLabels(VEH_ID)))
         If data IsNot Nothing Then Return data.VALtoDouble
         Return Nothing
     End Function
