@@ -20,6 +20,7 @@ Public Class ImporterXLSX
 		Dim package As OfficeOpenXml.ExcelPackage = Nothing
 		Dim workbook As OfficeOpenXml.ExcelWorkbook = Nothing
 
+		Try
 		package = New OfficeOpenXml.ExcelPackage(xlsFileRand)
 
 		'Get the work book in the file
@@ -51,10 +52,12 @@ Public Class ImporterXLSX
 		   ).ToList
 		}
 
-		workbook.Dispose()
-		package.Dispose()
+		Finally
+		If workbook IsNot Nothing Then workbook.Dispose()
+		If package IsNot Nothing Then package.Dispose()
 
 		FILE_FOLD.file_delete(fileRand)
+		End Try
 
 		ParseJson()
 	End Sub
