@@ -173,7 +173,7 @@ Public Class fuel_calculated
     End Property
     Public ReadOnly Property ratio_bio_total_calculated() As Double
         Get
-            Return energy_consumption_bio / energy_consumption
+            Return energy_consumption_bio / CDbl(DirectCast(data_row, DataRow)("ENERGY_CONSUMPTION"))
         End Get
     End Property
 
@@ -309,7 +309,7 @@ Public NotInheritable Class RowFuncs
                 Else
                     Return New Exception("Slope value is incorrect.")
                 End If
-                dataRows = idTable.Select("[VALUE] = " & value.ToString(idTable.Locale))
+                dataRows = idTable.Select("[VALUE] = " & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             Else
                 ' Single quotes are doubled so that names containing them do not break the
                 ' Select expression.
@@ -328,10 +328,10 @@ Public NotInheritable Class RowFuncs
         filter = filter.Replace(" ", "")
         If filter.IndexOf(colName & "=") > -1 Then
             Dim id As Short
-            ' At most two characters after "=" are parsed. Two are tried only when more text
-            ' follows them; otherwise only the first digit is read. Returns -1 if the column
+            ' At most two characters after "=" are parsed. Two are tried when at least two
+            ' characters remain; otherwise only the first digit is read. Returns -1 if the column
             ' is not in the filter or nothing parses.
-            If filter.IndexOf(colName & "=") + (colName & "=").Length + 2 < filter.Length AndAlso Short.TryParse(filter.Substring(filter.IndexOf(colName & "=") + (colName & "=").Length, 2), id) Then
+            If filter.IndexOf(colName & "=") + (colName & "=").Length + 2 <= filter.Length AndAlso Short.TryParse(filter.Substring(filter.IndexOf(colName & "=") + (colName & "=").Length, 2), id) Then
                 Return id
             ElseIf Short.TryParse(filter.Substring(filter.IndexOf(colName & "=") + (colName & "=").Length, 1), id) Then
                 Return id
@@ -354,7 +354,7 @@ Public NotInheritable Class RowFuncs
         Dim arr As String() = filter.Split(spl_str, StringSplitOptions.None)
         arr = arr(1).Split("="c)
         If arr.Length > 1 Then
-            pollutant_id = Convert.ToInt16(arr(1))
+            pollutant_id = Convert.ToInt16(New String(arr(1).TakeWhile(AddressOf Char.IsDigit).ToArray()))
         End If
         Return pollutant_id
     End Function
@@ -391,7 +391,7 @@ Public Class TechFuncs
     Public Function techs_count(ByRef dataRowVehicle As DataRow) As Short
         Dim count As Integer = 0
         For i As Integer = 1 To 4
-            If Not dataRowVehicle(i & "_TECH_ID") Is DBNull.Value Then
+            If has_tech_index(dataRowVehicle, CShort(i)) Then
                 count += 1
             End If
         Next
