@@ -292,9 +292,9 @@ Friend NotInheritable Class SETTINGS
     End Function
 
     Public Shared Function converToEnum(Of EnumType)(ByVal enumValue As String) As EnumType
-        ' The string is always parsed against SETTINGS_OPTIONS and then converted to EnumType; an
+        ' The string is parsed against EnumType; an
         ' unknown name throws.
-        Return CType([Enum].Parse(GetType(SETTINGS_OPTIONS), enumValue), EnumType)
+        Return CType([Enum].Parse(GetType(EnumType), enumValue), EnumType)
     End Function
 
 
