@@ -88,7 +88,7 @@ Public Class TABLE
             Dim prop As Object
             prop = get_extended_prop(ec, "DYNAMIC")
             If prop IsNot Nothing AndAlso TypeOf prop Is Boolean Then
-                Return True
+                Return CBool(prop)
             Else
                 Return False
             End If
