@@ -62,7 +62,7 @@ Public Class UPDATER
         End Try
 
         Try
-            Dim src_file As New System.IO.StreamReader(xml_path_local)
+            Using src_file As New System.IO.StreamReader(xml_path_local)
             Dim text As String = ""
             Dim description As String = ""
             Dim a As String()
@@ -102,6 +102,7 @@ Public Class UPDATER
             src_file.Close()
             ' Only the parsed version decides the result.
             e.Result = PROJECT.scenario_funcs.IsOlderVersion(major_v & "." & minor_v & "." & revision_v)
+            End Using
 
         Catch ex As Exception
             e.Result = False
