@@ -27,13 +27,13 @@ Public MustInherit Class UpgraderAbstract
     ''' rather than being added to them.
     ''' </summary>
     Protected Sub SetData(dataTable As DataTable, Optional empyBefore As Boolean = True)
-        Dim SqlCeBulkCopy As New SqlCeBulkCopy(_sqlConUser)
+        Using SqlCeBulkCopy As New SqlCeBulkCopy(_sqlConUser)
         If empyBefore Then
             ExecSql("DELETE FROM " & dataTable.TableName)
         End If
         SqlCeBulkCopy.DestinationTableName = dataTable.TableName
         SqlCeBulkCopy.WriteToServer(dataTable)
-        SqlCeBulkCopy.Dispose()
+        End Using
     End Sub
 
     Protected Sub SetEqualVersion(versionString As String)
