@@ -107,9 +107,11 @@ Public Class Upgrader_5_4_52
                 End If
 
                 tech_index_last_input = 0.0
+                Dim kept_count As Integer = 0
                 For index As Integer = 1 To index_last_tech
                     If Not dr_input_vehicles_techs(index & "_TECH_PERC") Is DBNull.Value Then
                         tech_index_last_input += CDbl(dr_input_vehicles_techs(index & "_TECH_PERC"))
+                        kept_count += 1
                     End If
                 Next
                 Dim techs As New Dictionary(Of Short, Double)
@@ -119,7 +121,7 @@ Public Class Upgrader_5_4_52
                         ' defines techs 1 and 2, and the inputs are 0.5, 0.3 and 0.2. The weights
                         ' are 0.625 and 0.375; the 0.2 is split into 0.125 and 0.075, giving 0.625
                         ' and 0.375.
-                        techs.Add(CShort(index), dr_input_vehicles_techs(index & "_TECH_PERC") / tech_index_last_input)
+                        techs.Add(CShort(index), If(tech_index_last_input = 0.0, 1.0 / kept_count, dr_input_vehicles_techs(index & "_TECH_PERC") / tech_index_last_input))
                     End If
                 Next
 
