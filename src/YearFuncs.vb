@@ -84,7 +84,7 @@ Public Class YearFuncs
             PROJECT.tD_YEAR.AcceptChanges()
         Catch ex As Exception
             ERROR_LOGGER.LOG(ex, "Copy year properties")
-            XtraMessageBox.Show("Error while copying properties to other years", VARS.MSGBOX_TITLE, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Hand)
+            XtraMessageBox.Show("Error while copying properties to other years", VARS.MSGBOX_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Hand)
         Finally
             PROGRESS.Reset()
         End Try
