@@ -19,6 +19,7 @@ Public Class YearToYear
         Dim d3, d As DataRow
         Dim connection As SqlCeConnection = Nothing
 
+        Try
         DATA_BASE.open_connection(connection, VARS.WOKING_PATH & "\copuser.saf", "DATABASE_PASSWORD")
 
         For Each r In BASE.tA_FUEL_PRIMARY.Rows
@@ -65,6 +66,8 @@ Public Class YearToYear
                     End If
 
                 End If
+                reader_year.Dispose()
+                command_year.Dispose()
             Next
 
             ' Years without a tD_YEAR row still have their user rows written; only the flag and
@@ -79,7 +82,9 @@ Public Class YearToYear
 
         Next
 
-
+        Finally
+            If connection IsNot Nothing Then connection.Dispose()
+        End Try
     End Sub
 
 End Class
