@@ -20,10 +20,11 @@ Public Class AutoRun
             Try
                 ' Pumps messages until the worker finishes, so each project is processed before it
                 ' is closed.
-                Do While (backworker IsNot Nothing) And (backworker.IsBusy)
+                Do While (backworker IsNot Nothing) AndAlso (backworker.IsBusy)
                     Application.DoEvents()
                 Loop
             Catch ex As Exception
+                MsgBox(file & vbCrLf & ex.Message)
             End Try
             PROJECT.close()
         Next
