@@ -29,14 +29,14 @@ Class calc_emissions_NMVOC : Inherits kernel_base_veh
                     K = 1000
 
                     '=======MASS_PER_CONS
-                    Dim EMISS As Object = get_emissions(EMISSIONS.HOT) * K
-                    If EMISS IsNot Nothing Then add_emission(EMISSIONS.HOT, NMVOC_ID, hot_cold * EMISS)
+                    Dim EMISS As Object = get_emissions(EMISSIONS.HOT)
+                    If EMISS IsNot Nothing Then add_emission(EMISSIONS.HOT, NMVOC_ID, hot_cold * EMISS * K)
 
-                    EMISS = get_emissions(EMISSIONS.COLD) * K
-                    If EMISS IsNot Nothing Then add_emission(EMISSIONS.COLD, NMVOC_ID, hot_cold * EMISS)
+                    EMISS = get_emissions(EMISSIONS.COLD)
+                    If EMISS IsNot Nothing Then add_emission(EMISSIONS.COLD, NMVOC_ID, hot_cold * EMISS * K)
                     '=======COPERT_4 EVAP
-                    EMISS = get_emissions(EMISSIONS.EVAP) * K
-                    If EMISS IsNot Nothing Then add_emission(EMISSIONS.EVAP, NMVOC_ID, EVAP_EtOH * EMISS)
+                    EMISS = get_emissions(EMISSIONS.EVAP)
+                    If EMISS IsNot Nothing Then add_emission(EMISSIONS.EVAP, NMVOC_ID, EVAP_EtOH * EMISS * K)
 
                 ' PAH and furans come from HOT_COLD times total mileage and population. They are
                 ' scaled by 1e-9 or 1e-13 and always stored under HOT.
