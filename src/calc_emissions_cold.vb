@@ -143,14 +143,14 @@ Friend Class calc_emissions_cold
                             Case MODES.PEAK, MODES.OFF_PEAK
                                 ' Unlike the VOC slope, this ignores reduc and the rural
                                 ' spill-over.
-                                slope_coeff = beta * (share / pkoffpk)
+                                If pkoffpk <> 0 Then slope_coeff = beta * (share / pkoffpk) Else slope_coeff = 0
                             Case MODES.RURAL
                                 slope_coeff = 0
                         End Select
                         If vehicle.fuel.id = FUELS.CNG Then
                             ' The terms cancel to 0.62069 times this month's VOC value for peak
                             ' and off-peak.
-                            tempSum2 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * (fHot_Ru * 0.62069 * 12 / (share / pkoffpk)))
+                            If slope_coeff <> 0 Then tempSum2 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * (fHot_Ru * 0.62069 * 12 / (share / pkoffpk)))
                         Else
                             tempSum2 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * cCH4)
                         End If
