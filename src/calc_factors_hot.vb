@@ -92,7 +92,7 @@ Friend Class calc_factors_hot
                                 End If
 
                                 dr_params_hot_base = BASE.tC_PARAMS_HOT.Rows.Find(find_key)
-                                If dr_params_hot_base Is Nothing Then dr_params_hot_base = get_row_with_tech(find_key, TECH_ID)
+                                If dr_params_hot_base Is Nothing Then dr_params_hot_base = get_row_with_tech(find_key, CShort(-1))
                             End If
 
                             If dr_params_hot_base Is Nothing Then
@@ -102,14 +102,14 @@ Friend Class calc_factors_hot
 
                                 dr_params_hot_base = BASE.tC_PARAMS_HOT.Rows.Find(find_key)
                                 If dr_params_hot_base Is Nothing Then
-                                    dr_params_hot_base = get_row_with_tech(find_key, TECH_ID)
+                                    dr_params_hot_base = get_row_with_tech(find_key, CShort(-1))
                                 End If
 
                                 If dr_params_hot_base Is Nothing Then
                                     find_key(3) = MODE_ID
                                     dr_params_hot_base = BASE.tC_PARAMS_HOT.Rows.Find(find_key)
                                     If dr_params_hot_base Is Nothing Then
-                                        dr_params_hot_base = get_row_with_tech(find_key, TECH_ID)
+                                        dr_params_hot_base = get_row_with_tech(find_key, CShort(-1))
                                     End If
                                 End If
                             End If
