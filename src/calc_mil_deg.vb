@@ -20,6 +20,7 @@ Class calc_mil_deg
 
             Dim mil_max As Double = row_funcs.get_proj_value(row_mildeg, row_mayor, "MAX_MIL", DataRowVersion.Original)
             ' Mileage beyond MAX_MIL adds no further degradation.
+            cumulative_mileage = vehicle.cummulative_mileage
             If cumulative_mileage > mil_max Then cumulative_mileage = mil_max
 
             mil_deg_ac_urban = row_funcs.get_proj_value(row_mildeg, row_mayor, "KM19_AM", DataRowVersion.Original)
