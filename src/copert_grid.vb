@@ -81,9 +81,9 @@ Public Class copert_grid
         Set(ByVal value As GRID_MODE)
             Select Case value
                 Case GRID_MODE.FILL_GRID
-                    ' In fill mode the vertical scrollbar is never shown. Auto-width mode always
+                    ' In fill mode the vertical scrollbar is shown when needed. Auto-width mode always
                     ' shows it.
-                    grid_view.VertScrollVisibility = DevExpress.XtraGrid.Views.Base.ScrollVisibility.Never
+                    grid_view.VertScrollVisibility = DevExpress.XtraGrid.Views.Base.ScrollVisibility.Auto
                     grid_view.OptionsView.ColumnAutoWidth = True
 
                 Case GRID_MODE.AUTO_WIDTH
