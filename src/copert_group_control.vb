@@ -8,11 +8,11 @@ Public Class copert_group_control
     Inherits GroupControl
 
     ''' <summary>
-    ''' The custom painter is used only under the WindowsXP style. Every other style keeps the base
+    ''' The custom painter is used only under the Skin style. Every other style keeps the base
     ''' painter.
     ''' </summary>
     Protected Overrides Function CreatePainter() As DevExpress.Utils.Drawing.ObjectPainter
-        If LookAndFeel.ActiveStyle = ActiveLookAndFeelStyle.WindowsXP Then Return New copert_group_control_paint(Me, LookAndFeel.ActiveLookAndFeel)
+        If LookAndFeel.ActiveStyle = ActiveLookAndFeelStyle.Skin Then Return New copert_group_control_paint(Me, LookAndFeel.ActiveLookAndFeel)
         Return MyBase.CreatePainter()
     End Function
 End Class
