@@ -161,7 +161,9 @@ Public Class ExporterJSON
         ' Only sheets with a year header in row 1 are kept. Each key is made of the cells left of
         ' the first year column. Values come from row 2 down, keeping only cells that pass IsCell
         ' and are not "#N/I!".
-        Dim copertData = New CopertData With {.SHEETS = workBook.Worksheets _
+        Dim copertData As CopertData = Nothing
+        Try
+            copertData = New CopertData With {.SHEETS = workBook.Worksheets _
                                                                 .Where(Function(s) Enumerable.Range(1, s.Dimension.End.Column) _
                                                                                              .Any(Function(col) xlFuncs.GetCellYear(s.Cells(1, col), 0) > 0)) _
                                                                 .Select(Function(s) New CopertData_SHEET With {.NAME = s.Name, .YEARS = Enumerable.Range(1, s.Dimension.End.Column) _
@@ -172,9 +174,11 @@ Public Class ExporterJSON
                                                                                                                                                                                                                                                                                           .Select(Function(cellColV) s.Cells(row, cellColV).GetValue(Of String)).ToList,
                                                                                                                                                                                                                           .VAL = s.Cells(row, cellCol).GetValue(Of String)}).ToList}).ToList}).ToList}
 
-        ' The package is released before the JSON is written.
-        workBook.Dispose()
-        xpTemplate.Dispose()
+        Finally
+            ' The package is released before the JSON is written.
+            workBook.Dispose()
+            xpTemplate.Dispose()
+        End Try
         SaveJSONtoFile(copertData)
 
     End Sub
