@@ -19,8 +19,9 @@ Public Class exporter_csv
         'This string separate items
         Dim delimeter As String = ","
         Dim row, column As Integer
-        ' The file is opened in append mode, so an existing file is extended, not replaced.
-        strtowrite = New System.IO.StreamWriter(file_path_used, True, System.Text.Encoding.UTF8)
+        ' The file is opened in overwrite mode, so an existing file is replaced, not extended.
+        strtowrite = New System.IO.StreamWriter(file_path_used, False, System.Text.Encoding.UTF8)
+        Try
 
         'Write data
         For column = 0 To data_table.Columns.Count - 1
@@ -45,22 +46,24 @@ Public Class exporter_csv
                 If data_table.Rows(row).Item(column).Equals(Double.MinValue) Then
                     strtowrite.Write(Chr(34) + "#N/I!" + Chr(34) + delimeter)
                 ElseIf IsNumeric(data_table.Rows(row).Item(column)) Then
-                    strtowrite.Write(data_table.Rows(row).Item(column) & delimeter)
+                    strtowrite.Write(Convert.ToString(data_table.Rows(row).Item(column), System.Globalization.CultureInfo.InvariantCulture) & delimeter)
                 ElseIf data_table.Rows(row).Item(column) Is DBNull.Value Then
                     ' DBNull becomes an empty field.
                     strtowrite.Write(delimeter)
                 Else
-                    strtowrite.Write(Chr(34) & data_table.Rows(row).Item(column).Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34) + delimeter)
+                    strtowrite.Write(Chr(34) & data_table.Rows(row).Item(column).ToString().Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34) + delimeter)
                 End If
             Next
             strtowrite.WriteLine()
         Next
 
+        Finally
         'Shut down the streamwriter
         strtowrite.Close()
 
         strtowrite.Dispose()
         strtowrite = Nothing
+        End Try
     End Sub
 
     Protected Overrides Sub to_data_set()
