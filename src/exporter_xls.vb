@@ -66,8 +66,11 @@ Public Class exporter_xls
             ' The existing file is read fully and closed before the same path is reopened for
             ' writing.
             excel_read_stream = New FileStream(file_path_used, FileMode.Open, FileAccess.ReadWrite)
-            excel_book = New HSSFWorkbook(excel_read_stream)
-            excel_read_stream.Close()
+            Try
+                excel_book = New HSSFWorkbook(excel_read_stream)
+            Finally
+                excel_read_stream.Close()
+            End Try
         End If
 
         ' Styles must exist before the sheets are written, because add_sheet_to_book assigns them
@@ -81,12 +84,11 @@ Public Class exporter_xls
         If Not My.Computer.FileSystem.FileExists(file_path_used) Then
             excel_write_stream = New FileStream(file_path_used, FileMode.Create)
         Else
-            excel_write_stream = New FileStream(file_path_used, FileMode.Open, FileAccess.ReadWrite)
+            excel_write_stream = New FileStream(file_path_used, FileMode.Create)
         End If
 
-        ' GetSheetAt(0) is always the first sheet in the book, which in an existing file is its
-        ' earliest sheet.
-        Dim excel_sheet As HSSFSheet = excel_book.GetSheetAt(0)
+        ' The last sheet in the book is the one just added for data_table.
+        Dim excel_sheet As HSSFSheet = excel_book.GetSheetAt(excel_book.NumberOfSheets - 1)
 
         ' The box starts at row 1, two columns past the last data column: with 4 columns it is
         ' anchored at column 6.
@@ -110,8 +112,11 @@ Public Class exporter_xls
             excel_book = New HSSFWorkbook
         Else
             excel_read_stream = New FileStream(file_path_used, FileMode.Open, FileAccess.ReadWrite)
-            excel_book = New HSSFWorkbook(excel_read_stream)
-            excel_read_stream.Close()
+            Try
+                excel_book = New HSSFWorkbook(excel_read_stream)
+            Finally
+                excel_read_stream.Close()
+            End Try
         End If
 
         If format Then
@@ -135,7 +140,7 @@ Public Class exporter_xls
         If Not My.Computer.FileSystem.FileExists(file_path_used) Then
             excel_write_stream = New FileStream(file_path_used, FileMode.Create)
         Else
-            excel_write_stream = New FileStream(file_path_used, FileMode.Open, FileAccess.ReadWrite)
+            excel_write_stream = New FileStream(file_path_used, FileMode.Create)
         End If
 
         ' Only document properties are set here. No info box is added in data-set export.
@@ -184,7 +189,7 @@ Public Class exporter_xls
             .Color = HSSFColor.Blue.Index
             .FontName = file_fond
             .IsItalic = False
-            .Underline = CType(255, FontUnderlineType)
+            .Underline = FontUnderlineType.[Single]
             .FontHeightInPoints = 11
         End With
 
@@ -353,9 +358,10 @@ Public Class exporter_xls
 
                         If data_column.ExtendedProperties.ContainsKey("HYPERLINKS") Then
                             ' The link jumps to A1 of the sheet named by the cell value: "Cars"
-                            ' gives HYPERLINK("#Cars!$A$1", "Cars"). Values must match sheet names
+                            ' gives HYPERLINK("#'Cars'!$A$1", "Cars"). Values must match sheet names
                             ' as create_sheet produced them.
-                            excel_cell.SetCellFormula("HYPERLINK(" & Chr(34) & "#" & data_row(data_column) & "!$A$1" & Chr(34) & ", " & Chr(34) & data_row(data_column) & Chr(34) & ")")
+                            Dim link_name As String = CStr(data_row(data_column)).Replace(Chr(34), Chr(34) & Chr(34))
+                            excel_cell.SetCellFormula("HYPERLINK(" & Chr(34) & "#'" & link_name & "'!$A$1" & Chr(34) & ", " & Chr(34) & link_name & Chr(34) & ")")
                             ' The link style is assigned whether or not format is set.
                             excel_cell.CellStyle = style_hyper_link
                         Else
@@ -435,7 +441,8 @@ Public Class exporter_xls
         ' A taken name gets the first free suffix: "Data", then "Data (2)", "Data (3)", and so on.
         Do While Not excel_sheet Is Nothing
             cntr += 1
-            sheet_name_temp = sheet_name + " (" + CStr(cntr) + ")"
+            sheet_name_temp = " (" + CStr(cntr) + ")"
+            sheet_name_temp = sheet_name.Substring(0, Math.Min(sheet_name.Length, 31 - sheet_name_temp.Length)) + sheet_name_temp
             excel_sheet = excel_book.GetSheet(sheet_name_temp)
             If excel_sheet Is Nothing Then
                 sheet_name = sheet_name_temp
