@@ -107,6 +107,7 @@ Public Class exporter_xlsx : Inherits exporter_base
     Protected Overrides Sub to_data_table()
 
         Dim package As New ExcelPackage(New FileInfo(file_path_used))
+        Try
         With package.Workbook
 
 
@@ -120,14 +121,16 @@ Public Class exporter_xlsx : Inherits exporter_base
 
             ' The column index Columns.Count + 2 is zero-based, so two blank columns separate
             ' the data from the box. With 4 data columns (A-D), the box starts in column G.
-            add_info_shape(package.Workbook.Worksheets(1), 1, data_table.Columns.Count + 2)
+            add_info_shape(package.Workbook.Worksheets(package.Workbook.Worksheets.Count), 1, data_table.Columns.Count + 2)
 
             add_book_info(package)
 
 
             package.Save()
         End With
-        package.Dispose()
+        Finally
+            package.Dispose()
+        End Try
 
 
     End Sub
@@ -135,6 +138,7 @@ Public Class exporter_xlsx : Inherits exporter_base
     Protected Overrides Sub to_data_set()
 
         Dim package_data_set As ExcelPackage = New ExcelPackage(New FileInfo(file_path_used))
+        Try
         With package_data_set.Workbook
 
             Dim temp_table As DataTable
@@ -160,7 +164,9 @@ Public Class exporter_xlsx : Inherits exporter_base
             package_data_set.Save()
 
         End With
-        package_data_set.Dispose()
+        Finally
+            package_data_set.Dispose()
+        End Try
         package_data_set = Nothing
 
     End Sub
@@ -396,7 +402,8 @@ Public Class exporter_xlsx : Inherits exporter_base
         ' path.
         While excel_sheet IsNot Nothing
             sheet_counter += 1
-            Dim new_name As String = sheet_name & " (" & sheet_counter & ")"
+            Dim suffix As String = " (" & sheet_counter & ")"
+            Dim new_name As String = sheet_name.Substring(0, Math.Min(sheet_name.Length, 31 - suffix.Length)) & suffix
             excel_sheet = excel_book.Worksheets(new_name)
             If excel_sheet Is Nothing Then
                 sheet_name = new_name
@@ -491,7 +498,9 @@ Public Class exporter_xlsx : Inherits exporter_base
                 ' The block starts one row below the header and is as tall as the data part of
                 ' the source range. For a source of A1:F11 that is 10 rows by 1 column, read
                 ' back as a 10x1 Object array.
-                Dim range = DirectCast(firstFieldHeaderRangeValue.Offset(1, 0, (wsSourceDataAddress.End.Row - wsSourceDataAddress.Start.Row), 1).Value, Object(,))
+                Dim range_value = firstFieldHeaderRangeValue.Offset(1, 0, (wsSourceDataAddress.End.Row - wsSourceDataAddress.Start.Row), 1).Value
+                Dim range = TryCast(range_value, Object(,))
+                If range Is Nothing Then range = New Object(,) {{range_value}}
                 uniqueItemsList = range.Cast(Of Object).Distinct().ToList()
                 If uniqueItemsList.FirstOrDefault(Function(v) TypeOf (v) Is String) IsNot Nothing AndAlso uniqueItemsList.FirstOrDefault(Function(v) Not TypeOf (v) Is String) IsNot Nothing Then
                     Throw New NotImplementedException("Filter function does not (yet) support mixed parameter types")
@@ -503,11 +512,11 @@ Public Class exporter_xlsx : Inherits exporter_base
                 ' indexes written into the pivot table XML have entries to refer to.
                 uniqueItemsXmlElement.RemoveAllAttributes()
                 ' Mixed types were rejected above, so a list with no strings holds only
-                ' numbers. Such values are written as <n> items, and all others as <s>.
+                ' numbers and blanks. Numbers are written as <n> items, blanks as <m>, and all others as <s>.
                 Dim is_numeric As Boolean = uniqueItemsList.FirstOrDefault(Function(v) TypeOf (v) Is String) Is Nothing
                 If is_numeric Then
                     Dim xAttribute As XmlAttribute = cacheDefinitionXml.CreateAttribute("containsSemiMixedTypes")
-                    xAttribute.Value = "0"
+                    xAttribute.Value = If(uniqueItemsList.Contains(Nothing), "1", "0")
                     uniqueItemsXmlElement.Attributes.Append(xAttribute)
                     xAttribute = cacheDefinitionXml.CreateAttribute("containsString")
                     xAttribute.Value = "0"
@@ -524,11 +533,18 @@ Public Class exporter_xlsx : Inherits exporter_base
                 Dim countXAttribute As XmlAttribute = cacheDefinitionXml.CreateAttribute("count")
                 countXAttribute.Value = uniqueItemsList.Count.ToString(CultureInfo.InvariantCulture)
                 uniqueItemsXmlElement.Attributes.Append(countXAttribute)
+                If uniqueItemsList.Contains(Nothing) Then
+                    Dim blankXAttribute As XmlAttribute = cacheDefinitionXml.CreateAttribute("containsBlank")
+                    blankXAttribute.Value = "1"
+                    uniqueItemsXmlElement.Attributes.Append(blankXAttribute)
+                End If
                 For Each uniqueItem In uniqueItemsList
-                    Dim uniqueItemXmlElement As XmlElement = cacheDefinitionXml.CreateElement(If(is_numeric, "n", "s"), uniqueItemsXmlElement.NamespaceURI)
-                    Dim vXAttribute = cacheDefinitionXml.CreateAttribute("v")
-                    vXAttribute.Value = uniqueItem.ToString()
-                    uniqueItemXmlElement.Attributes.Append(vXAttribute)
+                    Dim uniqueItemXmlElement As XmlElement = cacheDefinitionXml.CreateElement(If(uniqueItem Is Nothing, "m", If(is_numeric, "n", "s")), uniqueItemsXmlElement.NamespaceURI)
+                    If uniqueItem IsNot Nothing Then
+                        Dim vXAttribute = cacheDefinitionXml.CreateAttribute("v")
+                        vXAttribute.Value = Convert.ToString(uniqueItem, CultureInfo.InvariantCulture)
+                        uniqueItemXmlElement.Attributes.Append(vXAttribute)
+                    End If
                     uniqueItemsXmlElement.AppendChild(uniqueItemXmlElement)
                 Next
 
