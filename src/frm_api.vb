@@ -68,7 +68,11 @@ Friend NotInheritable Class SplashHandler
     Friend Sub CloseSpash()
 
         If frm_splash IsNot Nothing Then
-            If frm_splash.Visible = True Then
+            ' Wait for the splash thread to create the window so the close can be queued to it.
+            Do While Not frm_splash.IsHandleCreated AndAlso Not frm_splash.IsDisposed
+                Threading.Thread.Sleep(10)
+            Loop
+            If frm_splash.IsHandleCreated AndAlso Not frm_splash.IsDisposed Then
                 ' Close is marshalled to the splash thread. Closing the form ends Application.Run
                 ' in Load.
                 Dim del As New DisposeDelegate(AddressOf frm_splash.Close)
