@@ -30,9 +30,10 @@ Public Class frm_copy
                                            row("LABEL").ToString, _
                                            IIf(checked.ContainsKey(row("YEAR")), CheckState.Checked, CheckState.Unchecked), _
                                            Not PROJECT.active_year.year_ID.Equals(row("YEAR")))
-            Dim gr As Graphics = Me.check_years.CreateGraphics
-            Dim text_size As SizeF = gr.MeasureString(row("LABEL").ToString, New Font("Tahoma", 8.25))
-            If width < text_size.Width Then width = text_size.Width
+            Using gr As Graphics = Me.check_years.CreateGraphics, fnt As New Font("Tahoma", 8.25)
+                Dim text_size As SizeF = gr.MeasureString(row("LABEL").ToString, fnt)
+                If width < text_size.Width Then width = text_size.Width
+            End Using
         Next
         ' Columns fit the widest label, for example 60 px wide gives 95.
         Me.check_years.ColumnWidth = width + 35
