@@ -36,7 +36,7 @@ Friend Class frm_error
     End Sub
 
     Private Sub backworker_check_DoWork(sender As Object, e As DoWorkEventArgs)
-        Dim oSmtpClient = New SmtpClient()
+        Using oSmtpClient = New SmtpClient()
 
         e.Result = False
 
@@ -46,7 +46,7 @@ Friend Class frm_error
         oSmtpClient.Port = 25
         oSmtpClient.Host = "mail.errorreports.example"
 
-        Dim oMessage = New MailMessage()
+        Using oMessage = New MailMessage()
         oMessage.From = New MailAddress("support@errorreports.example")
         oMessage.To.Add("support@errorreports.example")
         oMessage.Subject = "COPERT 5 Error File"
@@ -59,6 +59,8 @@ Friend Class frm_error
         oSmtpClient.Send(oMessage)
 
         e.Result = True
+        End Using
+        End Using
     End Sub
 
     Private Sub backworker_check_ProgressChanged(sender As Object, e As ProgressChangedEventArgs)
