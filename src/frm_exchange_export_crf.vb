@@ -89,6 +89,7 @@ Public Class frm_exchange_export_crf
         input = oFileDialog.FileName
         If input = "" Or Path.GetFileName(input).ToLower = ".xls" Then
             XtraMessageBox.Show("Please select a proper filename.", MSGBOX_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return
         End If
 
         Dim dialogFilter As String
