@@ -44,6 +44,7 @@ Public Class frm_exchange_export_nfr
         ' A name that is only an extension, such as ".xlsx", counts as invalid.
         If file_path = "" Or Path.GetFileName(file_path).ToLower = ".xls" Or Path.GetFileName(file_path).ToLower = ".xlsx" Then
             XtraMessageBox.Show("Please select a proper filename.", VARS.MSGBOX_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            file_path = ""
         End If
         Me.btn_browse.EditValue = file_path
     End Sub
