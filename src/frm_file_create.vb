@@ -105,7 +105,11 @@ Partial Friend Class frm_file_create
     Friend Sub re_calc()
 
         binding_continent.Filter = ""
-        binding_country.Filter = "CONTINENT_ID = " & Me.combo_continent.EditValue
+        If String.IsNullOrEmpty(Convert.ToString(Me.combo_continent.EditValue)) Then
+            binding_country.Filter = ""
+        Else
+            binding_country.Filter = "CONTINENT_ID = " & Me.combo_continent.EditValue
+        End If
 
         Me.label_continent.Enabled = Not (Me.check_custom_country.Checked)
         Me.combo_continent.Enabled = Not (Me.check_custom_country.Checked)
