@@ -84,11 +84,13 @@ Friend Class frm_fuel_specs_advanced
         'set parameters
         PROJECT.active_year.fuel_year = combo_year.EditValue
 
-        ' fuel_year is assigned above, so it stays changed even if submit fails and the form stays
-        ' open.
+        ' fuel_year is assigned above and is set back to the last saved year if submit fails and
+        ' the form stays open.
         If Not copert_grid.submit() Then
+            PROJECT.active_year.fuel_year = first_year
             Return
         End If
+        first_year = PROJECT.active_year.fuel_year
 
         'close if ok button clicked
         If sender Is btn_ok Then
