@@ -102,7 +102,7 @@ Partial Friend Class frm_implied_emissions_factors
             .DataSource = PROJECT.tH_EMISSIONS
         }
 
-        Text = "Implied Emission Factors For " & PROJECT.properties.EntityLabel & " ~ " & PROJECT.active_year.label
+        Text = "Implied Emission Factors For " & PROJECT.properties.EntityLabel & " ~ " & If(PROJECT.active_year IsNot Nothing, PROJECT.active_year.label, "")
 
         ' Used when no year is active, so the NOT IN list always holds a value.
         Dim proj_year As Short = -666
