@@ -587,7 +587,9 @@ Partial Public Class frm_main
         MAIN_FORM.is_busy = True
         ' Append is False, so each run replaces copert5.html on the desktop rather than adding to
         ' it.
-        Dim objWriter As New StreamWriter(My.Computer.FileSystem.SpecialDirectories.Desktop & "\copert5.html", False)
+        Dim objWriter As StreamWriter = Nothing
+        Try
+        objWriter = New StreamWriter(My.Computer.FileSystem.SpecialDirectories.Desktop & "\copert5.html", False)
         ' The lines are written in a fixed order: version, build time, download address, MD5, then
         ' the version page text. Changing the order changes the layout of the file.
         objWriter.WriteLine(get_msi_version(seupDirectory & "Release\COPERT_v.msi"))
@@ -602,9 +604,11 @@ Partial Public Class frm_main
         ' the same bytes, so the value also matches the desktop file.
         objWriter.WriteLine(FUNCS.get_file_md5(seupDirectory & "Release\COPERT_v.msi"))
         ' The version page text is appended whole after the checksum line.
-        objWriter.WriteLine(File.ReadAllText(Directory.GetParent(Directory.GetParent(Directory.GetParent(seupDirectory).FullName).FullName).FullName & "\SETUP\copert5_version.html"))
-        objWriter.Close()
-        MAIN_FORM.is_busy = False
+        objWriter.WriteLine(File.ReadAllText(seupDirectory & "copert5_version.html"))
+        Finally
+            If objWriter IsNot Nothing Then objWriter.Close()
+            MAIN_FORM.is_busy = False
+        End Try
 
     End Sub
 
@@ -628,6 +632,11 @@ Partial Public Class frm_main
         ' Record fields are numbered from 1, and field 1 is the single Value column selected in
         ' the query.
         Dim result As String = record(1).ToString()
+        view.Close()
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(record)
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(view)
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(database)
+        System.Runtime.InteropServices.Marshal.ReleaseComObject(installer)
         Return result
     End Function
 

@@ -34,6 +34,7 @@ Namespace WindowsInstaller
     Public Interface View
         Sub Execute(Optional params As Record = Nothing)
         Function Fetch() As Record
+        Sub Close()
     End Interface
     Public Interface Database
         Function OpenView(sql As String) As View
