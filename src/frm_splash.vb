@@ -180,25 +180,31 @@ Partial Friend Class frm_splash
         Try
             Dim topLoc As System.IntPtr = System.IntPtr.Zero, oldBitMap As System.IntPtr = System.IntPtr.Zero
             Dim backBitmap As New Bitmap(backgroundImage)
-            Dim g As Graphics = Graphics.FromImage(backBitmap)
-            g.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
-            g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-            g.TextContrast = 6
-            g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-            If Me.label_register.Visible Then
-                Dim formatI As New StringFormat()
-                formatI.LineAlignment = StringAlignment.Near
-                formatI.Alignment = StringAlignment.Far
-                ' The text is right-aligned, with its right edge at Width - 30 instead of the
-                ' label's X. On a 620-wide form the text ends at x = 590.
-                g.DrawString(Me.label_register.Text, Me.label_register.Font, New SolidBrush(Me.label_register.ForeColor), New PointF(CSng(Me.Width - 30), Me.label_register.Location.Y), formatI)
-            End If
-            If Me.label_status.Visible Then
-                g.DrawString(Me.label_status.Text, Me.label_status.Font, New SolidBrush(Me.label_status.ForeColor), New PointF(Me.label_status.Location.X, Me.label_status.Location.Y))
-            End If
-            If Me.label_version.Visible Then
-                g.DrawString(Me.label_version.Text, Me.label_version.Font, New SolidBrush(Me.label_version.ForeColor), New PointF(Me.label_version.Location.X, Me.label_version.Location.Y))
-            End If
+            Using g As Graphics = Graphics.FromImage(backBitmap)
+                g.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
+                g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+                g.TextContrast = 6
+                g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+                If Me.label_register.Visible Then
+                    Using formatI As New StringFormat(), brushI As New SolidBrush(Me.label_register.ForeColor)
+                        formatI.LineAlignment = StringAlignment.Near
+                        formatI.Alignment = StringAlignment.Far
+                        ' The text is right-aligned, with its right edge at Width - 30 instead of the
+                        ' label's X. On a 620-wide form the text ends at x = 590.
+                        g.DrawString(Me.label_register.Text, Me.label_register.Font, brushI, New PointF(CSng(Me.Width - 30), Me.label_register.Location.Y), formatI)
+                    End Using
+                End If
+                If Me.label_status.Visible Then
+                    Using brushS As New SolidBrush(Me.label_status.ForeColor)
+                        g.DrawString(Me.label_status.Text, Me.label_status.Font, brushS, New PointF(Me.label_status.Location.X, Me.label_status.Location.Y))
+                    End Using
+                End If
+                If Me.label_version.Visible Then
+                    Using brushV As New SolidBrush(Me.label_version.ForeColor)
+                        g.DrawString(Me.label_version.Text, Me.label_version.Font, brushV, New PointF(Me.label_version.Location.X, Me.label_version.Location.Y))
+                    End Using
+                End If
+            End Using
 
             topLoc = backBitmap.GetHbitmap(Drawing.Color.FromArgb(&H0))
             oldBitMap = frm_api.SelectObject(memDc, topLoc)
