@@ -224,7 +224,7 @@ Friend Class frm_updates
         End Try
 
         Try
-            Dim xml_reader As StreamReader = New StreamReader(xml_path_local)
+            Using xml_reader As StreamReader = New StreamReader(xml_path_local)
             Dim line As String
             Dim code As String = ""
             Dim cnt As Integer = 0
@@ -273,10 +273,11 @@ Friend Class frm_updates
                 e.Result = False
                 Exit Sub
             End If
+            End Using
 
         Catch ex As Exception
             ERROR_LOGGER.LOG(ex, "Update XML Decode File Error")
-            Me.backworker_check.ReportProgress(LOG_TYPE.SUCCESS, "There was an error decoding xml file. Please contact COPERT technical support.")
+            Me.backworker_check.ReportProgress(LOG_TYPE.ERRORED, "There was an error decoding xml file. Please contact COPERT technical support.")
             Exit Sub
         End Try
 
@@ -329,8 +330,7 @@ Friend Class frm_updates
         End If
 
         If bit_rate > 1024 Then
-            bit_rate = Math.Round((bit_rate / 1024), 1)
-            Me.lablel_download_status.Text = "Download speed : " & bit_rate & " MB/s  -  Remaining : " & str_eta
+            Me.lablel_download_status.Text = "Download speed : " & Math.Round((bit_rate / 1024), 1) & " MB/s  -  Remaining : " & str_eta
         Else
             Me.lablel_download_status.Text = "Download speed : " & bit_rate & " KB/s  -  Remaining : " & str_eta
         End If
