@@ -46,7 +46,7 @@ Friend Class frm_vehicles_CO2_correction
                 Dim val3 = copert_grid.get_cell_value(row, "CO2_TA")
                 Dim val4 = copert_grid.get_cell_value(row, "TIME_EFFECT")
                 If val1 IsNot DBNull.Value AndAlso val2 IsNot DBNull.Value AndAlso val3 IsNot DBNull.Value Then
-                    e.Value = veh.fuel.fuel_fossil.co2_corrected(CDbl(val1), CDbl(val2), CDbl(val3), CDbl(val4))
+                    e.Value = veh.fuel.fuel_fossil.co2_corrected(CDbl(val1), CDbl(val2), CDbl(val3), If(val4 Is DBNull.Value, 0, CDbl(val4)))
                 Else
                     e.Value = DBNull.Value
                 End If
