@@ -8,12 +8,12 @@ Friend Class frm_vehicles_blend_share_default
     Dim frm_parent As frm_vehicles_blend_share
     Public Sub New(ByRef frm_parent As frm_vehicles_blend_share)
         Me.frm_parent = frm_parent
+        InitializeComponent()
         validation_provider = New DevExpress.XtraEditors.DXErrorProvider.DXValidationProvider
         validation_provider.SetIconAlignment(combo_fuelblends_petrol, ErrorIconAlignment.TopRight)
         validation_provider.SetValidationRule(combo_fuelblends_petrol, New rule_numeric("Ltrip"))
         validation_provider.SetIconAlignment(combo_fuelblends_diesel, ErrorIconAlignment.TopRight)
         validation_provider.SetValidationRule(combo_fuelblends_diesel, New rule_numeric("Ttrip"))
-        InitializeComponent()
     End Sub
     Private Sub frm_fuel_main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The lookups bind to a copy, so the filters here never touch the shared BASE.tA_BLEND.
@@ -79,7 +79,7 @@ Friend Class frm_vehicles_blend_share_default
                 drow_projectparams = PROJECT.tE_PARAMS_DEFAULT_FUELBLENDS.Rows.Find({fuel_id, d("SEGMENT_ID")})
                 ' Segments with no base default row for this fuel are left unchanged.
                 If (Not drow_default Is Nothing) Then
-                    If (drow_default("1_BLEND_ID").Equals(combo_fuelblends_petrol.EditValue)) Then 'is default
+                    If (drow_default("1_BLEND_ID").Equals(If(fuel_id = FUELS.DIESEL, combo_fuelblends_diesel, combo_fuelblends_petrol).EditValue)) Then 'is default
                         If Not drow_projectparams Is Nothing Then
                             ' A choice equal to the base default needs no project override, so the
                             ' override row is removed.
