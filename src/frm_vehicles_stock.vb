@@ -40,8 +40,10 @@ Friend Class frm_vehicles_stock
         Dim strTotalSelectedVehicles As String
         ' Counts included rows over the whole table, ignoring the grid filter.
         Dim totalVehicles As Integer = CInt(BASE_TABLE.Compute("COUNT([INCLUDE])", "INCLUDE = TRUE"))
-        strTotalSelectedVehicles = "Total selected vehicles : " & CStr(totalVehicles) & " - Filter : " & copert_grid.sort
-        e.Appearance.DrawString(e.Cache, strTotalSelectedVehicles, f, New Font(e.Appearance.Font, FontStyle.Bold), stringFormat)
+        strTotalSelectedVehicles = "Total selected vehicles : " & CStr(totalVehicles) & " - Filter : " & copert_grid.filter
+        Using boldFont As New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.DrawString(e.Cache, strTotalSelectedVehicles, f, boldFont, stringFormat)
+        End Using
 
         ' Marking the event handled stops the grid's default footer from painting over this text.
         e.Handled = True
