@@ -106,6 +106,7 @@ Friend Class frm_year_add
         ' stay excluded.
         Me.binding_year.Filter = "YEAR_ID NOT IN(-666, " + String.Join(",", PROJECT.years) + ")"
         Me.combo_year.Enabled = BASE.tA_YEAR.Select(Me.binding_year.Filter).Length > 0
+        Me.btn_ok.Enabled = Me.combo_year.Enabled
 
         ' year range
         Me.binding_year_to.Filter = "YEAR_ID NOT IN(-666, " + String.Join(",", PROJECT.years) + ") AND YEAR_ID > " & Me.combo_year.EditValue
