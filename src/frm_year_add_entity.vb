@@ -76,7 +76,7 @@ Public Class frm_year_add_entity
 
     Private Sub btn_ok_Click(sender As System.Object, e As System.EventArgs) Handles btn_ok.Click
 
-        If Not text_entity.Text.Equals("") Then
+        If Not text_entity.Text.Equals("") AndAlso validation_provider.Validate(text_entity) Then
 
             Dim new_entity_name As String = text_entity.Text
 
