@@ -124,7 +124,7 @@ Public Class fuel
 
     Public ReadOnly Property has_biofuel As Boolean
         Get
-            Return Not Me.fuel_bio Is Nothing
+            Return Me.fuel_bio IsNot Nothing AndAlso Me.fuel_bio.exists
         End Get
     End Property
 
