@@ -471,7 +471,10 @@ Public Class fuel_balance
                             fc += sreader("ENERGY_CONSUMPTION_FOSSIL") + sreader("ENERGY_CONSUMPTION_BIO")
                             dc += sreader("ENERGY_CONSUMPTION_DIURNAL")
                         End While
+                        sreader.Close()
+                        scmd.Dispose()
                     Next
+                    connection.Dispose()
 
                     Dim ratio As Double = (fuel.fuel_fossil.energy_consumption + fuel.fuel_bio.energy_consumption - dc) / (fc)
                     fuel_calculated.energy_correction = ratio
