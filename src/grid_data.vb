@@ -258,6 +258,7 @@ Friend Class grid_data
             ERROR_LOGGER.LOG(ex, "Cancel changes general error")
             XtraMessageBox.Show("There was an error while canceling changes", "Cancel error", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
         Finally
+            copert_grid.EndHistory(True)
             MAIN_FORM.is_busy = False
         End Try
     End Sub
