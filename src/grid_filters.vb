@@ -184,6 +184,7 @@ Friend Class grid_filters
                 length_int = size.Width
             End If
         Next
+        font_tahoma.Dispose()
 
         ' Dropdowns are never narrower than 50 pixels, even for short or empty lists.
         If length_int < 50 Then length_int = 50
@@ -254,7 +255,7 @@ Friend Class grid_filters
             Next
 
             'sort filter (based on order)
-            filters_dataset.Tables(tmp_col.ColumnName).DefaultView.Sort = "ORDER ASC"
+            If filters_dataset.Tables(tmp_col.ColumnName).Columns.Contains("ORDER") Then filters_dataset.Tables(tmp_col.ColumnName).DefaultView.Sort = "ORDER ASC"
             filters_dataset.Tables(tmp_col.ColumnName).AcceptChanges()
             'get old selected row (if any)
             Dim old_filter As DevExpress.XtraEditors.LookUpEdit
@@ -300,7 +301,9 @@ Friend Class grid_filters
         Try
             If Not filters_dataset.Tables.Contains(col_name) Then Exit Sub
             If copert_grid.Controls(col_name) Is Nothing Then Exit Sub
+            Dim removed_filter As DevExpress.XtraEditors.LookUpEdit = copert_grid.Controls(col_name)
             copert_grid.Controls.RemoveByKey(col_name)
+            removed_filter.Dispose()
             filters_dataset.Tables.Remove(col_name)
             ' The grid column is shown again once its filter is gone.
             grid_view.Columns(col_name).Visible = True
@@ -337,7 +340,7 @@ Friend Class grid_filters
 
                 ' Nothing, the All value and non-numeric values add no condition. Only numeric
                 ' values are placed unquoted in the expression.
-                If tmp_combo.EditValue Is Nothing OrElse tmp_combo.EditValue = -666 OrElse Not IsNumeric(tmp_combo.EditValue) Then
+                If tmp_combo.EditValue Is Nothing OrElse Not IsNumeric(tmp_combo.EditValue) OrElse tmp_combo.EditValue = -666 Then
 
                     Continue For
 
