@@ -24,7 +24,7 @@ Public Class grid_format_columns
         ri_text_perc.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Numeric 'data mask
         ri_text_perc.Mask.UseMaskAsDisplayFormat = False
         ri_text_perc.Tag = "PERCENTAGE"
-        Me.copert_grid.grid_control.RepositoryItems.Add(ri_check)
+        Me.copert_grid.grid_control.RepositoryItems.Add(ri_text_perc)
         AddHandler ri_check.EditValueChanged, AddressOf Me.gridcheck_EditValueChanged
     End Sub
 
@@ -256,7 +256,7 @@ Public Class grid_format_columns
                 text_align(grid_column, ALIGN.FAR)
             Case NUM_FORMAT.SCNT
                 grid_column.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Numeric
-                grid_column.DisplayFormat.FormatString = "E" & StrDup(percis, "#")
+                grid_column.DisplayFormat.FormatString = "E" & CInt(percis).ToString()
                 text_align(grid_column, ALIGN.FAR)
             Case NUM_FORMAT.PERC
                 grid_column.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Numeric
