@@ -65,7 +65,7 @@ Friend Class grid_imp_exp
 
     Friend Sub export(ByVal file_type As EXPORT_TABLE_TYPE)
 
-        Dim saveFileDialog As New SaveFileDialog()
+        Using saveFileDialog As New SaveFileDialog()
         ' Must be set before the dialog is configured, because filter and ext both read this
         ' field.
         Me.file_type = file_type
@@ -149,11 +149,12 @@ Friend Class grid_imp_exp
             .Init()
         End With
 
+        End Using
     End Sub
 
     Friend Sub import(ByVal file_type_local As EXPORT_TABLE_TYPE)
 
-        Dim openFileDialog As New OpenFileDialog()
+        Using openFileDialog As New OpenFileDialog()
         ' Set before the dialog is configured, since filter and ext read it.
         file_type = file_type_local
 
@@ -188,6 +189,7 @@ Friend Class grid_imp_exp
         End With
 
 
+        End Using
     End Sub
 
 End Class
