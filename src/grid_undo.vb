@@ -153,15 +153,18 @@ Public Class grid_undo
 
         ' Undo from N restores the selection recorded with snapshot N, the state being left. Redo
         ' restores the one recorded with N+1.
-        Dim cellrow As DataRow = DATASET_CELL.Tables((current_history + If(direction = history_direction.REDO, 1, 0)).ToString).Rows(0)
+        Dim celltable As DataTable = DATASET_CELL.Tables((current_history + If(direction = history_direction.REDO, 1, 0)).ToString)
         DATASET_CELL.DataSetName = (current_history + CInt(direction)).ToString
 
         grid_view.EndDataUpdate()
         grid_view.BeginSelection()
         grid_view.ClearSelection()
-        grid_view.SelectCells(Convert.ToInt32(cellrow("FIRST_ROW")), grid_view.Columns(cellrow("FIRST_COL")), CInt(cellrow("LAST_ROW")), grid_view.Columns(cellrow("LAST_COL")))
-        grid_view.FocusedRowHandle = cellrow("FOCUS_ROW")
-        grid_view.FocusedColumn = grid_view.Columns(cellrow("FOCUS_COL"))
+        If celltable.Rows.Count > 0 Then
+            Dim cellrow As DataRow = celltable.Rows(0)
+            grid_view.SelectCells(Convert.ToInt32(cellrow("FIRST_ROW")), grid_view.Columns(cellrow("FIRST_COL")), CInt(cellrow("LAST_ROW")), grid_view.Columns(cellrow("LAST_COL")))
+            grid_view.FocusedRowHandle = cellrow("FOCUS_ROW")
+            grid_view.FocusedColumn = grid_view.Columns(cellrow("FOCUS_COL"))
+        End If
         grid_view.EndSelection()
         grid_view.BeginDataUpdate()
 
