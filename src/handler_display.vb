@@ -215,6 +215,10 @@ Friend Class handler_display
         Dim text_brush As New SolidBrush(Color.FromArgb(0, 0, 0))
         e.Graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
         e.Graphics.DrawString(text, f, text_brush, e.Bounds, sf)
+        text_brush.Dispose()
+        f.Dispose()
+        ff.Dispose()
+        sf.Dispose()
 
     End Sub
 
@@ -261,7 +265,9 @@ Friend Class handler_display
         strFormat.Alignment = StringAlignment.Near
         strFormat.LineAlignment = StringAlignment.Near
         Dim text As String = "Rows : " & copert_grid.grid_view.RowCount & "       -       Sort : " & copert_grid.sort & vbNewLine & "Filter : " & copert_grid.filter
-        e.Appearance.DrawString(e.Cache, text, rect, New Font(e.Appearance.Font, FontStyle.Bold), strFormat)
+        Using bold_font As New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.DrawString(e.Cache, text, rect, bold_font, strFormat)
+        End Using
         e.Handled = True
     End Sub
 
