@@ -17,11 +17,14 @@ Public Class importer_xls
         Me.sheet_name_val = sheet_name
     End Sub
     Public Overrides Sub init()
-        file = New System.IO.FileStream(Me.path, FileMode.Open, FileAccess.ReadWrite)
-        excel_book = New HSSFWorkbook(Me.file)
-        ' The stream is closed right after loading, so the workbook is read from memory and
-        ' the file is not held open.
-        file.Close()
+        file = New System.IO.FileStream(Me.path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+        Try
+            excel_book = New HSSFWorkbook(Me.file)
+        Finally
+            ' The stream is closed right after loading, so the workbook is read from memory and
+            ' the file is not held open.
+            file.Close()
+        End Try
         Call select_sheet(Me.sheet_name_val)
     End Sub
     Public Overrides Sub select_sheet(ByVal sheet_name As String)
@@ -53,11 +56,13 @@ Public Class importer_xls
     End Function
     Public Overrides Function cell_obj(ByVal col As Integer) As Object
         excel_cell = CType(excel_row.GetCell(col), HSSFCell)
-        ' Blank, error and unknown cells read as DBNull. Every type other than String is read
-        ' through NumericCellValue.
+        ' Blank, error and unknown cells read as DBNull. Boolean and text values are read as such,
+        ' and every other type is read through NumericCellValue.
         If excel_cell Is Nothing OrElse excel_cell.CellType = CellType.Blank OrElse excel_cell.CellType = CellType.Error OrElse excel_cell.CellType = CellType.Unknown Then
             Return DBNull.Value
-        ElseIf excel_cell.CellType = CellType.String Then
+        ElseIf excel_cell.CellType = CellType.Boolean OrElse (excel_cell.CellType = CellType.Formula AndAlso excel_cell.CachedFormulaResultType = CellType.Boolean) Then
+            Return excel_cell.BooleanCellValue
+        ElseIf excel_cell.CellType = CellType.String OrElse (excel_cell.CellType = CellType.Formula AndAlso excel_cell.CachedFormulaResultType = CellType.String) Then
             Return excel_cell.StringCellValue
         Else
             Return excel_cell.NumericCellValue
@@ -67,7 +72,9 @@ Public Class importer_xls
         excel_cell = CType(excel_row.GetCell(col), HSSFCell)
         If excel_cell Is Nothing OrElse excel_cell.CellType = CellType.Blank OrElse excel_cell.CellType = CellType.Error OrElse excel_cell.CellType = CellType.Unknown Then
             Return ""
-        ElseIf excel_cell.CellType = CellType.String Then
+        ElseIf excel_cell.CellType = CellType.Boolean OrElse (excel_cell.CellType = CellType.Formula AndAlso excel_cell.CachedFormulaResultType = CellType.Boolean) Then
+            Return excel_cell.BooleanCellValue.ToString
+        ElseIf excel_cell.CellType = CellType.String OrElse (excel_cell.CellType = CellType.Formula AndAlso excel_cell.CachedFormulaResultType = CellType.String) Then
             Return excel_cell.StringCellValue
         Else
             Return excel_cell.NumericCellValue.ToString
