@@ -39,6 +39,7 @@ Public Class importer_xlsx
         Get
             ' The end row of the used range is 1-based, so it is also the last valid index for
             ' row(). For example, a sheet using rows 1 to 10 returns 10.
+            If excel_sheet.Dimension Is Nothing Then Return 0
             Return excel_sheet.Dimension.[End].Row
         End Get
     End Property
@@ -72,7 +73,7 @@ Public Class importer_xlsx
     ''' </summary>
     Public Overrides Sub clear()
         If excel_cell IsNot Nothing Then
-            excel_book.Dispose()
+            excel_cell.Dispose()
         End If
         excel_cell = Nothing
         excel_row = Nothing
@@ -84,6 +85,9 @@ Public Class importer_xlsx
             excel_book.Dispose()
         End If
         excel_book = Nothing
+        If excel_package IsNot Nothing Then
+            excel_package.Dispose()
+        End If
         excel_package = Nothing
         file_info = Nothing
     End Sub
