@@ -110,7 +110,7 @@ Public Class project_properties
                 data_row_project.Item("NAME") = DBNull.Value
             Else
                 'N.B. Setting a value < 100 characters
-                data_row_project.Item("NAME") = value.Substring(0, If(value.Length > 100, 99, value.Length))
+                data_row_project.Item("NAME") = value.Substring(0, If(value.Length >= 100, 99, value.Length))
             End If
             data_row_project.AcceptChanges()
         End Set
