@@ -229,7 +229,7 @@ Partial Class status_panel
             ' enable_control above turned every control in the group on, so these two lines decide
             ' the buttons' final state. The energy balance button stays off while fuel balance is
             ' off.
-            btn_calculate_fuel.Enabled = PROJECT.active_year IsNot Nothing AndAlso PROJECT.active_year.fuel_balance
+            btn_calculate_fuel.Enabled = Me.Enabled AndAlso PROJECT.active_year IsNot Nothing AndAlso PROJECT.active_year.fuel_balance
 
             ' Same rule as the fuel label: pending changes force a red NO.
             Select Case PROJECT.active_year.has_changes_torun
@@ -245,7 +245,7 @@ Partial Class status_panel
                     Me.label_run.ForeColor = Color.Red
             End Select
 
-            btn_calculate_year.Enabled = PROJECT.active_year IsNot Nothing
+            btn_calculate_year.Enabled = Me.Enabled AndAlso PROJECT.active_year IsNot Nothing
 
         End If
     End Sub
