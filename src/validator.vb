@@ -198,8 +198,8 @@ Public Class validator
                     If val_obj Is DBNull.Value Then Return New Exception("Slope value is incorrect.")
                 End If
             Case data_table Is tC_INPUT_VEHICLES_axles
-                ' Negatives were already rejected above, so this only catches 0.
-                If num_val.Equals(0) Then Return New Exception("Vehicle cannot have less than 2 axles.")
+                ' Negatives were already rejected above, so this catches values from 0 up to 2.
+                If num_val < 2 Then Return New Exception("Vehicle cannot have less than 2 axles.")
             Case data_table Is tC_INPUT_VEHICLES_ac
             Case data_table Is tC_INPUT_VEHICLES_TECHS
                 ' The first character of the column name ("1", "2" or "3") selects the technology
