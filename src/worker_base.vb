@@ -28,7 +28,7 @@ Public MustInherit Class worker_base
             Me.workerGUID = 1
         Else
             If PROJECT.workerChain Is Nothing Then PROJECT.workerChain = New SortedDictionary(Of Int32, worker_base)
-            Me.workerGUID = PROJECT.workerChain.Count + 2 'guid fpor current worker
+            Me.workerGUID = If(PROJECT.workerChain.Count = 0, 2, Math.Max(PROJECT.workerChain.Count + 2, PROJECT.workerChain.Keys.Last + 1)) 'guid fpor current worker
             PROJECT.workerChain.Add(Me.workerGUID, Me)
         End If
         Me.supportsCancel = supportsCancel
@@ -40,7 +40,7 @@ Public MustInherit Class worker_base
         If Me.IsSingle Then Return
         ' In a chain the bar counts one million units per worker. The running worker plus two
         ' queued gives Max = 3,000,000.
-        PROGRESS.Max = (PROJECT.workerChain.Count + 1) * progMulti
+        PROGRESS.Max = Me.workerGUID * progMulti
     End Sub
 
     Public Sub Init()
@@ -140,7 +140,7 @@ Public MustInherit Class worker_base
         ' Undo is settled only by the last worker of a batch. The chain is empty once the last
         ' queued worker has started, or holds only the -1 marker after a failure. apply_undo gets
         ' True after an error or cancellation and False after success.
-        If PROJECT.has_undo AndAlso (PROJECT.workerChain.Count = 0 OrElse (PROJECT.workerChain.Count = 1 AndAlso PROJECT.workerChain.Keys.First = -1)) Then
+        If PROJECT.has_undo AndAlso (Me.IsSingle OrElse PROJECT.workerChain.Count = 0 OrElse (PROJECT.workerChain.Count = 1 AndAlso PROJECT.workerChain.Keys.First = -1)) Then
             If Not e.Error Is Nothing OrElse e.Cancelled Then
                 If Not e.Error Is Nothing Then
                     ERROR_LOGGER.LOG(e.Error, "Workers batch run.")
