@@ -66,6 +66,7 @@ Public Class worker_export_CRF
 
         file_ = New FileInfo(filename_copy)
         file_excel = New ExcelPackage(file_)
+        Try
         excel_book = file_excel.Workbook()
 
         ProgVal += 1
@@ -212,6 +213,11 @@ Public Class worker_export_CRF
 
         ' The package is saved and disposed before the temporary file is moved.
         file_excel.Save()
+        Catch
+            file_excel.Dispose()
+            File.Delete(filename_copy)
+            Throw
+        End Try
         file_excel.Dispose()
         file_excel = Nothing
 
@@ -268,7 +274,7 @@ Public Class worker_export_CRF
 
     End Function
     ''' <summary>
-    ''' Same search as GetYearCol, but the header is converted with CShort instead of TryParse.
+    ''' Same search as GetYearCol. Headers that do not parse are skipped.
     ''' </summary>
     Private Function GetColFromYear(ByVal excelSheet As ExcelWorksheet, ByVal year As Short) As Integer
 
@@ -278,7 +284,8 @@ Public Class worker_export_CRF
 
             cellYear = excelSheet.Cells(4, colIndex)
 
-            If Not cellYear Is Nothing AndAlso year = CShort(cellYear.Value) Then
+            Dim tryYear As Short
+            If Not cellYear Is Nothing AndAlso Short.TryParse(cellYear.Value, tryYear) AndAlso year = tryYear Then
                 Return colIndex
             End If
         Next
