@@ -126,6 +126,7 @@ Public Class worker_export_NFR
     Private Sub HandleXLSX(ByVal sheetName As String, ByVal dataTableNFR As DataTable)
         Dim fileInfo As New IO.FileInfo(filePathTemp)
         Dim excelPackage As New ExcelPackage(fileInfo)
+        Try
         Dim excelWorkbook = excelPackage.Workbook
         ' If the sheet is missing, nothing is written. The copied file is still put back
         ' unchanged.
@@ -162,6 +163,9 @@ Public Class worker_export_NFR
             ' These are the four progress steps the write path would have reported.
             ProgVal += 4
         End If
+        Finally
+            If Not excelPackage Is Nothing Then excelPackage.Dispose()
+        End Try
     End Sub
 
     Private Sub HandleXLS(ByVal sheetName As String, ByVal dataTableNFR As DataTable)
@@ -172,10 +176,13 @@ Public Class worker_export_NFR
             workbook = New HSSFWorkbook
         Else
             myfile = New IO.FileStream(filePathTemp, IO.FileMode.Open, IO.FileAccess.ReadWrite)
-            workbook = New HSSFWorkbook(myfile)
-            ' HSSFWorkbook has read the whole file into memory, so the stream can be closed before
-            ' the file is reopened for writing.
-            myfile.Close()
+            Try
+                workbook = New HSSFWorkbook(myfile)
+            Finally
+                ' HSSFWorkbook has read the whole file into memory, so the stream can be closed before
+                ' the file is reopened for writing.
+                myfile.Close()
+            End Try
         End If
 
         'SHEET
@@ -219,7 +226,7 @@ Public Class worker_export_NFR
             If My.Computer.FileSystem.FileExists(filePathTemp) = False Then
                 myfile = New IO.FileStream(filePathTemp, IO.FileMode.Create)
             Else
-                myfile = New IO.FileStream(filePathTemp, IO.FileMode.Open, IO.FileAccess.ReadWrite)
+                myfile = New IO.FileStream(filePathTemp, IO.FileMode.Create)
             End If
 
             ProgVal += 1
