@@ -148,6 +148,7 @@ Public Class worker_project_open
             Return
         End If
         Dim _ok As Boolean = True
+        If e.EventType = Ionic.Zip.ZipProgressEventType.Extracting_BeforeExtractEntry Then zip_progress = 0
         If e.BytesTransferred > 0 Then
             ProgVal -= zip_progress
             zip_progress = Math.Ceiling(e.BytesTransferred / e.CurrentEntry.UncompressedSize * e.CurrentEntry.CompressedSize / 10000)
