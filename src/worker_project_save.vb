@@ -14,12 +14,15 @@ Public Class worker_project_save
 
     Private prev_date_edited As DateTime
     Private prev_date_saved As DateTime
+    Private lock_released As Boolean
 #End Region
 #Region "Constructors"
     Sub New(ByVal file_path_local As String, ByVal after_action As AFTER_SAVE)
         MyBase.New("Saving file", True, PROGRES_TYPE.PROJECT_SAVE, WOKING_PATH & "\copuser.saf")
         file_path = file_path_local
         after_save_action = after_action
+        prev_date_edited = PROJECT.properties.DateEdited
+        prev_date_saved = PROJECT.properties.DateSaved
         ' Size before saving; the size just before zipping is taken later, and both scale the
         ' progress.
         zip_bytes_total_START = FILE_FOLD.get_file_size(WOKING_PATH & "\copuser.saf")
@@ -40,6 +43,7 @@ Public Class worker_project_save
 
         ' Our own lock is released first, or the in-use check would always fail.
         file_unlock()
+        lock_released = True
         If file_is_inuse(file_path) Then Throw New worker_warning_error("Selected file is already in use by another program.")
 
         'save current year
@@ -113,27 +117,36 @@ Public Class worker_project_save
         ' Closed so the database file can be read into the archive.
         close_connection(PROJECT.sqlce_con)
 
-        Using zip As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile
-            ' Stored without compression and never as Zip64, so the database must fit plain zip
-            ' size limits.
-            zip.CompressionLevel = Ionic.Zlib.CompressionLevel.None
-            zip.ParallelDeflateThreshold = -1
-            zip.UseZip64WhenSaving = Ionic.Zip.Zip64Option.Never
-            zip.ZipErrorAction = Ionic.Zip.ZipErrorAction.InvokeErrorEvent
-            ' Stored at the archive root so opening extracts copuser.saf straight into the working
-            ' folder.
-            zip.AddFile(WOKING_PATH & "\copuser.saf", "/")
-            AddHandler zip.SaveProgress, AddressOf progress_progress
-            ' Written to a random temp file first, so a failed save leaves the existing project
-            ' file untouched.
-            file_path_temp = get_rand_filename(file_extension)
-            zip.Save(file_path_temp)
+        Dim zip_done As Boolean = False
+        Try
+            Using zip As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile
+                ' Stored without compression and never as Zip64, so the database must fit plain zip
+                ' size limits.
+                zip.CompressionLevel = Ionic.Zlib.CompressionLevel.None
+                zip.ParallelDeflateThreshold = -1
+                zip.UseZip64WhenSaving = Ionic.Zip.Zip64Option.Never
+                zip.ZipErrorAction = Ionic.Zip.ZipErrorAction.InvokeErrorEvent
+                ' Stored at the archive root so opening extracts copuser.saf straight into the working
+                ' folder.
+                zip.AddFile(WOKING_PATH & "\copuser.saf", "/")
+                AddHandler zip.SaveProgress, AddressOf progress_progress
+                ' Written to a random temp file first, so a failed save leaves the existing project
+                ' file untouched.
+                file_path_temp = get_rand_filename(file_extension)
+                zip.Save(file_path_temp)
 
-            If backworker.CancellationPending Then
-                e.Cancel = True
-                Return
+                If backworker.CancellationPending Then
+                    e.Cancel = True
+                    Return
+                End If
+            End Using
+            zip_done = True
+        Finally
+            If Not zip_done Then
+                open_connection(PROJECT.sqlce_con, WOKING_PATH + "\copuser.saf", "<database-password>")
+                PROJECT.constraint_table = drop_contraints(PROJECT.sqlce_con)
             End If
-        End Using
+        End Try
 
 
         open_connection(PROJECT.sqlce_con, WOKING_PATH + "\copuser.saf", "<database-password>")
@@ -163,6 +176,7 @@ Public Class worker_project_save
     End Sub
     Protected Overrides Sub BackworkerFinished(e As System.ComponentModel.RunWorkerCompletedEventArgs)
         Dim save_ok As Boolean = False
+        Dim keep_temp As Boolean = False
         If Not (e.Error Is Nothing) Then
             ERROR_LOGGER.LOG(e.Error, "Save file")
             ErrorMessage("Error while saving project.", e.Error)
@@ -172,8 +186,16 @@ Public Class worker_project_save
             ERROR_LOGGER.LOG(New Exception, "Save file delete")
             ErrorMessage("Error while saving project file.", Nothing)
         Else
-            save_ok = True
-            System.IO.File.Copy(file_path_temp, file_path)
+            Try
+                System.IO.File.Copy(file_path_temp, file_path)
+                save_ok = True
+            Catch ex As Exception
+                keep_temp = True
+                ERROR_LOGGER.LOG(ex, "Save file copy")
+                ErrorMessage("Error while saving project file. The saved project is kept in " & file_path_temp, ex)
+            End Try
+        End If
+        If save_ok Then
             PROJECT.save_path = file_path
             last_path = file_path
             SETTINGS.add_mru_item(file_path)
@@ -186,12 +208,13 @@ Public Class worker_project_save
             End If
         End If
 
-        ' The temp archive is removed on every outcome.
-        file_delete(file_path_temp)
+        ' The temp archive is removed unless it holds the only copy of the project.
+        If Not keep_temp Then file_delete(file_path_temp)
 
         If Not save_ok Then
             PROJECT.properties.DateEdited = prev_date_edited
             PROJECT.properties.DateSaved = prev_date_saved
+            If lock_released AndAlso System.IO.File.Exists(PROJECT.save_path) Then file_lock(PROJECT.save_path)
         End If
     End Sub
     Private Sub progress_progress(sender As Object, e As Ionic.Zip.SaveProgressEventArgs)
