@@ -369,7 +369,7 @@ Public Class worker_table_export
                                 If dr_fuel IsNot Nothing Then
                                     ' Bifuel vehicles show both fuels, joined by the bifuel
                                     ' separator.
-                                    dr_new(c.ColumnName) &= PROJECT.bifuel_funcs.BifuelSeparator & dr_fuel("NAME")
+                                    dr_new(c.ColumnName & IIf(base_table.TableName.Equals(BASE.tB_VEHICLES.TableName), "_NEW", "")) &= PROJECT.bifuel_funcs.BifuelSeparator & dr_fuel("NAME")
                                 End If
                             End If
                         End If
