@@ -311,6 +311,8 @@ Public Class worker_table_export_years
                     proj_table.PrimaryKey = mainTable.PrimaryKey.Select(Function(c) proj_table.Columns(c.ColumnName)).ToArray
                     proj_table.AcceptChanges()
 
+                Else
+                    proj_table = Nothing
                 End If
 
                 sheet_name = curCol.get_caption_full
@@ -708,7 +710,7 @@ Public Class worker_table_export_years
 
                                 ' The projection comes from the G_ table whose name matches after
                                 ' the first two characters, e.g. F_XYZ reads G_XYZ.
-                                If base_table.DataSet Is PROJECT.tF_DATASET Then
+                                If curTab.DataSet Is PROJECT.tF_DATASET Then
                                     proj_table = DATA_BASE.get_datatable("SELECT " &
                                                                          String.Join(",", curTab.PrimaryKey.Select(Function(c) "[" & c.ColumnName & "]")) &
                                                                          "," & String.Join(",", modesColsProj) & " FROM " & "G_" & curTab.TableName.Substring(2) &
