@@ -19,6 +19,8 @@ Public Class worker_table_import
 
     Protected importer As importer_base
 
+    Protected values_applied As Boolean
+
 #End Region
 
 #Region "-- Worker methods --"
@@ -39,6 +41,7 @@ Public Class worker_table_import
     Protected Overrides Sub BackworkerDoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
 
         Dim wk as DataTable = Nothing
+        Me.values_applied = False
 
         Me.ProgVal += 1
         If VARS.backworker.CancellationPending Then
@@ -109,6 +112,7 @@ Public Class worker_table_import
         End If
 
         Me.apply_values(wk)
+        Me.values_applied = True
         Me.ProgVal += 1
 
         If VARS.backworker.CancellationPending Then
@@ -150,6 +154,10 @@ Public Class worker_table_import
             PROJECT.Changed
 
         ElseIf e.Cancelled Then
+            If Me.values_applied Then
+                If PROJECT.active_year IsNot Nothing Then PROJECT.active_year.changed
+                PROJECT.Changed
+            End If
             Exit Sub
         Else
             If PROJECT.active_year IsNot Nothing Then PROJECT.active_year.changed
@@ -208,7 +216,7 @@ Public Class worker_table_import
         If import_exception.file_type_table = EXPORT_TABLE_TYPE.CSV Then
 
             desc &= "Row : " & import_exception.row
-            desc &= IIf(import_exception.col > -1, "Column : " & import_exception.col, "")
+            desc &= IIf(import_exception.col > -1, vbCrLf & "Column : " & import_exception.col, "")
 
         Else
             desc &= "Sheet : " & import_exception.sheet_name & vbCrLf
