@@ -175,14 +175,16 @@ Public Class worker_table_import_years
         Next
         dt_import.AcceptChanges()
         apply_values(dt_import)
+        values_applied = True
         ProgVal += 1
         If VARS.backworker.CancellationPending Then
             e.Cancel = True
             Exit Sub
         End If
         Dim Newtime As Date = Date.Now
-        For Each dr As DataRow In PROJECT.tD_YEAR.Rows
-            dr("DATE_EDITED") = Newtime
+        For Each yr As Short In years_used
+            Dim dr As DataRow = PROJECT.tD_YEAR.Rows.Find(yr)
+            If (Not dr Is Nothing) Then dr("DATE_EDITED") = Newtime
         Next
         PROJECT.tD_YEAR.AcceptChanges()
         ' The time is passed as a parameter, and only the chosen years are stamped in the
