@@ -81,14 +81,19 @@ Public Class worker_vehicle_select
             End If
         End If
 
-        ' INCLUDE is only raised here, never lowered, so vehicles already flagged stay flagged.
+        ' Without clear_others, INCLUDE is only raised here, so vehicles already flagged stay flagged.
+        If Me.clear_others Then
+            For Each _dr_veh In BASE.tB_VEHICLES.Rows
+                _dr_veh("INCLUDE") = False
+            Next
+        End If
         drs_veh = BASE.tB_VEHICLES.Select(veh_filter)
         For Each _dr_veh In drs_veh
             _dr_veh("INCLUDE") = True
         Next
         ' A row that is its own 1_VEH_ID passes its INCLUDE flag to the row named by its 2_VEH_ID,
         ' keeping the linked pair in step.
-        For Each _dr_veh In BASE.tB_VEHICLES.Select("[2_VEH_ID] NOT IS NULL")
+        For Each _dr_veh In BASE.tB_VEHICLES.Select("[2_VEH_ID] IS NOT NULL")
             If _dr_veh("VEH_ID").Equals(_dr_veh("1_VEH_ID")) Then
                 y_dr_veh = BASE.tB_VEHICLES.Rows.Find(_dr_veh("2_VEH_ID"))
                 y_dr_veh("INCLUDE") = _dr_veh("INCLUDE")
