@@ -250,7 +250,7 @@ Friend Class calc_emissions_cold
                 mass = CDbl(d("MASS", DataRowVersion.Original))
                 co2_ta = CDbl(d("CO2_TA", DataRowVersion.Original))
                 d2 = BASE.tC_INPUT_CO2_CORRECTION.Rows.Find({vehicle.id, y})
-                If Not d2 Is Nothing Then
+                If Not d2 Is Nothing AndAlso d2("TIME_EFFECT") IsNot DBNull.Value Then
                     time_effect = CDbl(d2("TIME_EFFECT"))
                 Else
                     time_effect = 0

@@ -336,10 +336,10 @@ Friend Class calc_factors_hot
 
                 dr_base_val = BASE.tC_INPUT_CO2_CORRECTION.Rows.Find(New Object() {vehicle.id, c})
 
-                If dr_base_val IsNot Nothing Then
+                If dr_base_val IsNot Nothing AndAlso dr_base_val("TIME_EFFECT") IsNot DBNull.Value Then
                     time_effect = CDbl(dr_base_val("TIME_EFFECT"))
                 Else
-                    ' A missing base row means there is no time effect.
+                    ' A missing base row or an empty TIME_EFFECT means there is no time effect.
                     time_effect = 0
                 End If
 

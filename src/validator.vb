@@ -306,9 +306,8 @@ Public Class validator
         Dim mass = data_row_base("MASS")
         Dim CO2_TA = data_row_base("CO2_TA")
 
-        ' TIME_EFFECT is converted to Double before any empty check, so every row reaching this
-        ' method needs a numeric TIME_EFFECT.
-        Dim time_effect As Double = data_row_base("TIME_EFFECT")
+        ' An empty TIME_EFFECT counts as no time effect.
+        Dim time_effect As Double = If(data_row_base("TIME_EFFECT") Is DBNull.Value, 0, data_row_base("TIME_EFFECT"))
 
         ' A row with all four CO2 inputs empty is treated as unused and gets no errors. Once any
         ' of them is filled, all four become required.
