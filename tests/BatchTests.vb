@@ -19,6 +19,9 @@ Public Class BatchTests
         Directory.Delete(dir, True)
     End Sub
 
+    ''' <summary>The exit code of the last Batch run.</summary>
+    Private Shared exitCode As Integer
+
     ''' <summary>Runs the program in the test folder, answers its "Press any key" and returns what it printed.</summary>
     Private Shared Function Batch(ParamArray args As String()) As String
         Dim start As New Diagnostics.ProcessStartInfo("mono", String.Join(" ", {Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "COPERT.exe")}.Concat(args).Select(Function(a) """" & a & """"))) With {
@@ -29,6 +32,7 @@ Public Class BatchTests
             Dim ended = p.WaitForExit(120000)
             If Not ended Then p.Kill()
             Assert.True(ended, "The program did not end: " & output.Result)
+            exitCode = p.ExitCode
             Return output.Result
         End Using
     End Function
@@ -104,6 +108,23 @@ Public Class BatchTests
     End Sub
 
     <Fact>
+    Public Sub Labels_with_a_trailing_space_are_read_as_the_trimmed_labels()
+        ' The user vehicle's EURO label carries a trailing space in every sheet.
+        Dim spaced = Path.Combine(dir, "spaced.xlsx")
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(example))
+            For Each s In p.Workbook.Worksheets.Where(Function(w) w.Dimension IsNot Nothing)
+                For r = 2 To s.Dimension.End.Row
+                    If s.Cells(r, 4).Text = "Euro 7" Then s.Cells(r, 4).Value = "Euro 7 "
+                Next
+            Next
+            p.SaveAs(New FileInfo(spaced))
+        End Using
+        Dim out = Batch("-i", spaced, "-oEF", "emissions.xlsx")
+        Assert.Contains("1 custom user vehicle(s)", out)
+        AssertClose(12000 * 10000 * (0.00081 * 0.3 + 0.00108 * 0.2 + 0.00045 * 0.3 + 0.00063 * 0.2), Column(Path.Combine(dir, "emissions.xlsx"), "CO_TOTAL", "2021_T")(user))
+    End Sub
+
+    <Fact>
     Public Sub Wrong_arguments_print_the_framed_message_and_write_nothing()
         File.WriteAllText(Path.Combine(dir, "notes.txt"), "")
         File.WriteAllText(Path.Combine(dir, "taken.xlsx"), "")
@@ -115,6 +136,7 @@ Public Class BatchTests
             Dim out = Batch(c.Item1)
             Assert.True(out.Contains("    ERROR    ") AndAlso out.Contains("*!" & Environment.NewLine & c.Item2), out)
             Assert.EndsWith("Press any key to continue..." & Environment.NewLine, out)
+            Assert.Equal(1, exitCode)
         Next
         Assert.Equal({"notes.txt", "taken.xlsx"}, Directory.GetFiles(dir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
     End Sub

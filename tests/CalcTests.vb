@@ -262,4 +262,36 @@ Public Class CalcTests
         Next
         PROJECT.close() : Workers.Wait()
     End Sub
+
+    <Fact>
+    Public Sub NMVOC_species_are_written_only_where_there_is_NMVOC()
+        NewProject(6)
+        PROJECT.calc_year() : Workers.Wait()
+        Assert.Empty(Workers.Messages)
+        ' The truck has hot NMVOC but no cold-start and no evaporation rows.
+        Assert.True(Total(EMISSIONS.HOT, 6, POLLUTANTS.NMVOC) > 0)
+        Assert.Null(PROJECT.tH_EMISSIONS.Rows.Find({EMISSIONS.COLD, CShort(6), POLLUTANTS.NMVOC}))
+        Assert.Null(PROJECT.tH_EMISSIONS.Rows.Find({EMISSIONS.EVAP, CShort(6), POLLUTANTS.NMVOC}))
+        Assert.NotEmpty(PROJECT.tH_NMVOC.Select("VEH_ID = 6 AND EMISSION_ID = 1"))
+        Assert.Empty(PROJECT.tH_NMVOC.Select("VEH_ID = 6 AND EMISSION_ID IN (2, 3)"))
+        PROJECT.close() : Workers.Wait()
+    End Sub
+
+    <Fact>
+    Public Sub Mileage_degradation_limit_of_one_pollutant_leaves_the_others_alone()
+        NewProject(1)
+        PROJECT.active_year.mil_deg_type = MILDEG_EFFECT.WITHOUT_IM_EEFECT
+        ' CO (the car's first degradation row) stops at 50000 km; NOx and VOC keep 160000 km.
+        SetValue(PROJECT.tE_PARAMS_MILDEG, {CShort(1), CShort(POLLUTANTS.CO)}, "MAX_MIL", 50000.0)
+        PROJECT.calc_year() : Workers.Wait()
+        Assert.Empty(Workers.Messages)
+        Dim co = PROJECT.tF_CF_MIL_DEG.Rows.Find({CShort(1), POLLUTANTS.CO})
+        For Each pollutant In {POLLUTANTS.NOx, POLLUTANTS.VOC}
+            Dim other = PROJECT.tF_CF_MIL_DEG.Rows.Find({CShort(1), pollutant})
+            For Each m In modes
+                Assert.True(CDbl(other(m & "_MIL_DEG_FACTOR")) > CDbl(co(m & "_MIL_DEG_FACTOR")), $"{pollutant} {m}")
+            Next
+        Next
+        PROJECT.close() : Workers.Wait()
+    End Sub
 End Class

@@ -143,6 +143,28 @@ Public Class ExchangeTests
     End Sub
 
     <Fact>
+    Public Sub Input_xls_with_a_label_typed_as_a_text_formula_imports_back()
+        Dim f = Path.Combine(dir, "formula.xls")
+        Export(f, EXPORT_TABLE_TYPE.EXCEL_2003)
+        SetCell(f, "STOCK", "Diesel", "2021", 123456)
+        ' The fuel label of that row becomes ="Diesel": a formula whose value is the same text.
+        Dim b As NPOI.HSSF.UserModel.HSSFWorkbook
+        Using st = File.OpenRead(f)
+            b = New NPOI.HSSF.UserModel.HSSFWorkbook(st)
+        End Using
+        Dim c = b.GetSheet("STOCK").GetRow(2).GetCell(1)
+        c.SetCellFormula("""Diesel""")
+        c.SetCellValue("Diesel")
+        Using st = File.Create(f)
+            b.Write(st)
+        End Using
+        Import(f, EXPORT_TABLE_TYPE.EXCEL_2003)
+        Assert.Empty(Workers.Messages)
+        PROJECT.year_funcs.Selects(2021) : Workers.Wait()
+        Assert.Equal(123456.0, PROJECT.tE_INPUT_VEHICLES.Rows.Find(3S)("POPULATION"))
+    End Sub
+
+    <Fact>
     Public Sub Input_workbook_with_a_bad_value_is_refused_with_the_validators_message()
         Dim f = Path.Combine(dir, "bad.xlsx")
         ' The cell checks name the cell, the share check the row (on the table's first sheet).
@@ -186,6 +208,13 @@ Public Class ExchangeTests
         Assert.Contains("EVAP_DRN_CON", b.Keys)
         Dim diesel = b("HOT_CO").FindIndex(Function(r) "Diesel".Equals(r(1))) - 1
         Assert.Equal(Sql("SELECT OP_HOT_FACTOR FROM F_EF_HOT_FINAL WHERE POLLUTANT_ID = 1 AND VEH_ID = 3 AND YEAR = 2021"), Column(b, "HOT_CO", "2021_OP")(diesel))
+        ' A factor set for the project (G_) is the one exported.
+        Using cmd As New System.Data.SqlServerCe.SqlCeCommand("INSERT INTO G_EF_HOT_FINAL (YEAR, VEH_ID, POLLUTANT_ID, OP_HOT_FACTOR) VALUES (2021, 3, 1, @v)", PROJECT.sqlce_con)
+            cmd.Parameters.Add("@v", System.Data.SqlDbType.Float).Value = 4.5 : cmd.ExecuteNonQuery()
+        End Using
+        f = Path.Combine(dir, "factors_set.xlsx")
+        Export(New worker_table_export_years(EXPORT_TYPE.FACTORS, years, {CShort(POLLUTANTS.CO)}), f, EXPORT_TABLE_TYPE.EXCEL_2010)
+        Assert.Equal(4.5, Column(Book(f), "HOT_CO", "2021_OP")(diesel))
         Assert.Empty(Workers.Messages)
     End Sub
 
@@ -235,6 +264,17 @@ Public Class ExchangeTests
         b = Book(f)
         Assert.Equal("", Convert.ToString(Cell(b, "Fuel", 5, 3)))
         AssertClose(Sql(dieselCars & "5"), Cell(b, "Fuel", 6, 5))
+
+        ' A text label among the year headers is passed over.
+        Using p As New ExcelPackage(New FileInfo(template))
+            p.Workbook.Worksheets("Fuel").Cells(4, 3).Value = "Base year"
+            p.Save()
+        End Using
+        w = New worker_export_CRF({2021S}, {1S}, template, False)
+        w.file_path = f : w.file_type_table = EXPORT_TABLE_TYPE.EXCEL_2010
+        w.Init() : Workers.Wait()
+        Assert.Empty(Workers.Messages)
+        AssertClose(Sql(dieselCars & "5"), Cell(Book(f), "Fuel", 6, 5))
     End Sub
 
     <Theory>

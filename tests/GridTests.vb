@@ -117,6 +117,9 @@ Public Class GridTests
         PROJECT.year_funcs.Selects(2021) : Workers.Wait()
         Assert.Null(PROJECT.tE_VEHICLES.Rows.Find(CShort(2)))
         Assert.NotNull(PROJECT.tE_VEHICLES.Rows.Find(CShort(1)))
+        ' Selecting one vehicle with clear_others leaves only that vehicle in the year.
+        PROJECT.vehicle_funcs.select_vehicles({CShort(1)}, False, True) : Workers.Wait()
+        Assert.Equal({CShort(1)}, PROJECT.tE_VEHICLES.AsEnumerable().Select(Function(r) r.Field(Of Short)("VEH_ID")))
     End Sub
 
     <Fact>
@@ -178,10 +181,14 @@ Public Class GridTests
         Dim main = host.MdiChildren.OfType(Of frm_vehicles_blend_share_default).Single()
         Assert.Equal("E5", main.combo_fuelblends_petrol.Text)
         main.combo_fuelblends_petrol.EditValue = CShort(3)
+        Grid(blends).grid_view.ClearSelection()
         main.btn_ok.PerformClick()
         Assert.Equal(CShort(3), PROJECT.tE_PARAMS_DEFAULT_FUELBLENDS.Rows.Find({CShort(FUELS.PETROL), CShort(2)})("1_BLEND_ID"))
         ' The small petrol car now runs on E10 as its first blend: 10% bio.
         Assert.Equal("10%", Shown(Grid(blends), Row(Grid(blends), "VEH_ID", CShort(1)), "1_FOSSILBIO_PERC"))
+        ' Undo of the change made with no cells selected gives the E5 share back.
+        Grid(blends).undo()
+        Assert.Equal("5%", Shown(Grid(blends), Row(Grid(blends), "VEH_ID", CShort(1)), "1_FOSSILBIO_PERC"))
     End Sub
 
     <Fact>

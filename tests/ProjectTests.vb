@@ -98,6 +98,15 @@ Public Class ProjectTests
         Assert.Equal(4.25, PROJECT.tI_EMISSIONS.Select("YEAR = 2020")(0)("OP_EMISSIONS"))
         PROJECT.year_funcs.Selects(2020) : Workers.Wait()
         Assert.Equal(-7.5, PROJECT.tE_INPUT_MONTHS_env.Rows(0)("MIN_TEMP"))
+        ' A save refused because another program holds the target keeps the dates and the lock.
+        Dim edited = PROJECT.properties.DateEdited, held = TempCop()
+        Using hold = File.Open(held, FileMode.Create, FileAccess.ReadWrite, FileShare.None)
+            PROJECT.save_as(held) : Workers.Wait()
+        End Using
+        Assert.Contains(Workers.Messages, Function(m) m.Contains("already in use"))
+        Workers.Messages.Clear()
+        Assert.Equal(edited, PROJECT.properties.DateEdited)
+        Assert.True(FILE_FOLD.file_is_inuse(cop))
         PROJECT.close() : Workers.Wait()
     End Sub
 
@@ -127,12 +136,18 @@ Public Class ProjectTests
         Rewrite(cop, "DROP TABLE [H_ENERGY_BREAKDOWN]",
                 "CREATE TABLE [H_ENERGY_FUEL] ([YEAR] smallint NOT NULL)",
                 "CREATE TABLE [H_EMISSIONS_OTHERFOSSIL] ([YEAR] smallint NOT NULL)",
-                "UPDATE D_PROJECT SET COPERT_VER = '5.4.36'")
+                "UPDATE D_PROJECT SET COPERT_VER = '5.4.36'",
+                "DELETE FROM E_INPUT_VEHICLES_TECHS WHERE VEH_ID = 4",
+                "INSERT INTO E_INPUT_VEHICLES_TECHS VALUES (2020, 4, 0, 1, NULL)")
         Assert.True(Opened(cop))
         Assert.Equal("5.4.52", PROJECT.properties.CopertVersion)
         Assert.True(DATA_BASE.table_exists("H_ENERGY_BREAKDOWN", PROJECT.sqlce_con))
         Assert.False(DATA_BASE.table_exists("H_ENERGY_FUEL", PROJECT.sqlce_con))
         Assert.False(DATA_BASE.table_exists("H_EMISSIONS_OTHERFOSSIL", PROJECT.sqlce_con))
+        ' Vehicle 4 defines one technology: the share left in slot 2 moves to slot 1, even when slot 1 held 0.
+        Dim techs = DATA_BASE.get_datatable("SELECT [1_TECH_PERC], [2_TECH_PERC] FROM E_INPUT_VEHICLES_TECHS WHERE YEAR = 2020 AND VEH_ID = 4", PROJECT.sqlce_con, "T", Nothing, False)
+        Assert.Equal(1.0, CDbl(techs.Rows(0)(0)))
+        Assert.Equal(DBNull.Value, techs.Rows(0)(1))
         ' A project with a single year opens with it selected.
         Assert.Equal(2020S, PROJECT.active_year.year_ID)
         PROJECT.close() : Workers.Wait()

@@ -66,6 +66,8 @@ Public Class UiTests
         Try
             ' Opened on its own: a child of the hidden main window would not load.
             Dim form = DirectCast(FORMS.load_form(GetType(frm_file_create), Nothing), frm_file_create)
+            ' A cleared continent leaves the country list unfiltered instead of breaking the dialog.
+            form.combo_continent.EditValue = Nothing
             form.check_custom_country.Checked = True
             form.btn_ok.PerformClick()
             Workers.Wait()

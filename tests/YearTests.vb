@@ -154,4 +154,16 @@ Public Class YearTests
         PROJECT.close() : Workers.Wait()
         File.Delete(saved) : SETTINGS.remove_mru_item(saved)
     End Sub
+
+    <Fact>
+    Public Sub Add_year_with_every_year_taken_adds_nothing()
+        PROJECT.create(CShort(117), RUN_MODE.YEAR, TIER_TYPE.TIER_3) : Workers.Wait()
+        Dim all = BASE.tA_YEAR.AsEnumerable().Select(Function(r) Convert.ToInt16(r("YEAR_ID"))).ToArray()
+        PROJECT.year_funcs.Add(all) : Workers.Wait()
+        Using f = DirectCast(FORMS.load_form(GetType(frm_year_add), Nothing), frm_year_add)
+            f.btn_ok.PerformClick() : Workers.Wait()
+        End Using
+        Assert.DoesNotContain(-1S, PROJECT.years)
+        PROJECT.close() : Workers.Wait()
+    End Sub
 End Class
