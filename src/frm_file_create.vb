@@ -144,13 +144,13 @@ Partial Friend Class frm_file_create
         ElseIf Not PROJECT.is_opened Then
             run = Me.radio_run_mode.EditValue
             tier = Me.radio_tier_type.EditValue
-            Dim etpa As String = Me.text_entity_name.Text
+            Dim entity_name As String = Me.text_entity_name.Text
             ' No entity name is passed for this run mode.
-            If run = RUN_MODE.YEAR Then etpa = ""
+            If run = RUN_MODE.YEAR Then entity_name = ""
             If Not Me.check_custom_country.Checked Then
-                PROJECT.create(Me.combo_country.EditValue, run, tier, etpa)
+                PROJECT.create(Me.combo_country.EditValue, run, tier, entity_name)
             Else
-                PROJECT.create(Me.text_country_name.Text, run, tier, etpa)
+                PROJECT.create(Me.text_country_name.Text, run, tier, entity_name)
             End If
 
         End If

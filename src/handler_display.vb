@@ -138,7 +138,7 @@ Friend Class handler_display
         If col.IS_ID AndAlso Not col.IS_VEH_ID Then
             If e.Value IsNot DBNull.Value AndAlso IsNumeric(e.Value) Then
 
-                Dim tja As String = ""
+                Dim bifuel_suffix As String = ""
                 Dim ta_row As DataRow = col.get_table_id.Rows.Find(e.Value)
 
                 ' For bi-fuel vehicles the label gets the separator plus the vehicle's fuel name
@@ -152,7 +152,7 @@ Friend Class handler_display
                     Dim type As BIFUEL_TYPE = PROJECT.bifuel_funcs.get_type(v_row)
 
                     If type <> BIFUEL_TYPE.NO Then
-                        tja = PROJECT.bifuel_funcs.BifuelSeparator & BASE.tA_FUEL.Rows.Find(PROJECT.bifuel_funcs.get_fuel(v_row))("NAME")
+                        bifuel_suffix = PROJECT.bifuel_funcs.BifuelSeparator & BASE.tA_FUEL.Rows.Find(PROJECT.bifuel_funcs.get_fuel(v_row))("NAME")
                         If type = BIFUEL_TYPE.SECONDARY Then
                             v_row = BASE.tB_VEHICLES.Rows.Find(v_row("1_VEH_ID"))
                             ta_row = col.get_table_id.Rows.Find(v_row("FUEL_LABEL_ID"))
@@ -162,7 +162,7 @@ Friend Class handler_display
                 End If
 
                 If Not ta_row Is Nothing Then
-                    e.DisplayText = ta_row(copert_grid.id_to_name) & tja
+                    e.DisplayText = ta_row(copert_grid.id_to_name) & bifuel_suffix
                 Else
                     e.DisplayText = ""
 

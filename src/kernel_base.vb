@@ -7,10 +7,10 @@ Friend MustInherit Class kernel_base
     ''' <summary>
     ''' Set when the instance is created, so the measured time runs from construction to Dispose.
     ''' </summary>
-    Dim prin As DateTime = Now
+    Dim start_time As DateTime = Now
     Friend MustOverride Sub calc()
     Friend Function get_time() As TimeSpan
-        Return Now - prin
+        Return Now - start_time
     End Function
 #Region "IDisposable Support"
     Private disposedValue As Boolean ' To detect redundant calls

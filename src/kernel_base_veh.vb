@@ -16,16 +16,16 @@ MustInherit Class kernel_base_veh
     Protected Function calc_factor_N2O_NH3(N2ONH3_ID As N2ONH3_MODES, POLLUTANT_ID As POLLUTANTS, modes As MODES) As Double
         Dim km As Double
         Dim row_base, row_proj As DataRow
-        Dim crusteria As String = "N2ONH3_ID = " & N2ONH3_ID & " AND POLLUTANT_ID = " & POLLUTANT_ID & " AND VEH_ID = " & vehicle.id & " AND MODE_ID = " & modes
+        Dim criteria As String = "N2ONH3_ID = " & N2ONH3_ID & " AND POLLUTANT_ID = " & POLLUTANT_ID & " AND VEH_ID = " & vehicle.id & " AND MODE_ID = " & modes
         calc_factor_N2O_NH3 = Nothing
 
-        If tC_PARAMS_N2ONH3.Compute("COUNT(VEH_ID)", crusteria) = 0 Then Return calc_factor_N2O_NH3
+        If tC_PARAMS_N2ONH3.Compute("COUNT(VEH_ID)", criteria) = 0 Then Return calc_factor_N2O_NH3
         If vehicle.share_by_mode(modes) = 0 Then Return calc_factor_N2O_NH3
 
         ' Mileage is capped at 250000 km.
         km = IIf(vehicle.cummulative_mileage > 250000, 250000, vehicle.cummulative_mileage)
         calc_factor_N2O_NH3 = 0
-        For Each row_base In tC_PARAMS_N2ONH3.Select(crusteria)
+        For Each row_base In tC_PARAMS_N2ONH3.Select(criteria)
             row_proj = row_funcs.get_proj_row(row_base, tE_PARAMS_N2ONH3)
             ' The band includes SULPHUR_MIN and excludes SULPHUR_MAX.
             If vehicle.fuel.heavy_metal_content_PPM(POLLUTANTS.SO2) >= row_funcs.get_proj_value(row_base, row_proj, "SULPHUR_MIN", DataRowVersion.Original) AndAlso

@@ -290,9 +290,9 @@ Public Class worker_table_import_years
                             End If
                             ' validate_cell returns an Exception instead of throwing. The error
                             ' then reports the sheet, the source row and the column index.
-                            Dim shte_izpisva As Object = validator.validate_cell(dr_import_edit, dr_import(str_yr), col.ColumnName)
-                            If (TypeOf shte_izpisva Is Exception) Then
-                                Throw New import_exception(DirectCast(shte_izpisva, Exception).Message, file_type_table, sheet_name, CInt(dr_import.Item("ROW_INDEX")), CInt(import_col.Columns(str_yr).ExtendedProperties.Item("COL_INDEX")))
+                            Dim validation_result As Object = validator.validate_cell(dr_import_edit, dr_import(str_yr), col.ColumnName)
+                            If (TypeOf validation_result Is Exception) Then
+                                Throw New import_exception(DirectCast(validation_result, Exception).Message, file_type_table, sheet_name, CInt(dr_import.Item("ROW_INDEX")), CInt(import_col.Columns(str_yr).ExtendedProperties.Item("COL_INDEX")))
                             Else
                                 dr_full_edit(col.ColumnName) = dr_import(str_yr)
                             End If
