@@ -38,15 +38,15 @@ Friend Class calc_emissions_cold
 
             'hot factors
             Dim cCH4 As Double
-            Dim cN2ONH3N As Double
-            Dim cN2ONH3O As Double
+            Dim cN2O As Double
+            Dim cNH3 As Double
 
 
             ' The CH4, N2O and NH3 factors are needed only for VOC; otherwise they stay 0.
             If polCold = POLLUTANTS_COLD.VOC Then
                 cCH4 = Me.calc_factor_CH4
-                cN2ONH3N = Me.calc_factor_N2O_NH3(N2ONH3_MODES.COLD, POLLUTANTS.N2O, MODES.PEAK)
-                cN2ONH3O = Me.calc_factor_N2O_NH3(N2ONH3_MODES.COLD, POLLUTANTS.NH3, MODES.PEAK)
+                cN2O = Me.calc_factor_N2O_NH3(N2ONH3_MODES.COLD, POLLUTANTS.N2O, MODES.PEAK)
+                cNH3 = Me.calc_factor_N2O_NH3(N2ONH3_MODES.COLD, POLLUTANTS.NH3, MODES.PEAK)
             End If
 
             r = PROJECT.tF_EF_HOT_BASE.Rows.Find({vehicle.id, polCold})
@@ -65,15 +65,15 @@ Friend Class calc_emissions_cold
             For Each modeId As MODES In From c In CType([Enum].GetValues(GetType(MODES)), MODES()) Where Not c.Equals(MODES.NONE) AndAlso Not c.Equals(MODES.HIGHWAY)
 
                 'coeff cold
-                Dim share, slope_coeff, value, beta, tempSum, tempSum2, tempSum3, tempSum4, fCold, fHot_Ru, pkoffpk As Double
+                Dim share, slope_coeff, value, beta, tempSum, tempSumCH4, tempSumN2O, tempSumNH3, fCold, fHot_Ru, pkoffpk As Double
                 Dim monthT As month
 
                 share = CDbl(vehicle.share_by_mode(modeId))
                 pkoffpk = CDbl(vehicle.share_by_mode(MODES.PEAK) + vehicle.share_by_mode(MODES.OFF_PEAK))
                 tempSum = 0
-                tempSum2 = 0 'for voc
-                tempSum3 = 0 'for voc
-                tempSum4 = 0 'for voc
+                tempSumCH4 = 0 'for voc
+                tempSumN2O = 0 'for voc
+                tempSumNH3 = 0 'for voc
                 For Each monthId As MONTHS In CType([Enum].GetValues(GetType(MONTHS)), MONTHS())
 
                     monthT = New month(monthId)
@@ -150,13 +150,13 @@ Friend Class calc_emissions_cold
                         If vehicle.fuel.id = FUELS.CNG Then
                             ' The terms cancel to 0.62069 times this month's VOC value for peak
                             ' and off-peak.
-                            If slope_coeff <> 0 Then tempSum2 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * (fHot_Ru * 0.62069 * 12 / (share / pkoffpk)))
+                            If slope_coeff <> 0 Then tempSumCH4 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * (fHot_Ru * 0.62069 * 12 / (share / pkoffpk)))
                         Else
-                            tempSum2 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * cCH4)
+                            tempSumCH4 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * cCH4)
                         End If
 
-                        tempSum3 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * cN2ONH3N)
-                        tempSum4 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * cN2ONH3O)
+                        tempSumN2O += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * cN2O)
+                        tempSumNH3 += (vehicle.population * (vehicle.mileageTotal / 12) * slope_coeff * cNH3)
                     End If
 
                 Next
@@ -200,11 +200,11 @@ Friend Class calc_emissions_cold
                     End If
                 End If
                 If polCold = POLLUTANTS_COLD.VOC Then
-                    add_emission(modeId, POLLUTANTS.CH4, tempSum2)
-                    add_emission(modeId, POLLUTANTS.N2O, tempSum3)
-                    add_emission(modeId, POLLUTANTS.NH3, tempSum4)
+                    add_emission(modeId, POLLUTANTS.CH4, tempSumCH4)
+                    add_emission(modeId, POLLUTANTS.N2O, tempSumN2O)
+                    add_emission(modeId, POLLUTANTS.NH3, tempSumNH3)
                     ' NMVOC is VOC minus the CH4 share.
-                    add_emission(modeId, POLLUTANTS.NMVOC, tempSum - tempSum2)
+                    add_emission(modeId, POLLUTANTS.NMVOC, tempSum - tempSumCH4)
                 End If
 
             Next

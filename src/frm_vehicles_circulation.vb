@@ -53,7 +53,7 @@ Class frm_vehicles_circulation
             Dim vehicle_x_fk As Short
             Dim curr_b_veh_row, curr_b_slope_row, curr_p_slope_row As DataRow
             Dim tech_x_fk As Short
-            Dim category_x_fk As Short
+            Dim pollutant_x_fk As Short
             Dim mode_x_fk As Short
             Dim slope_x_fk As Short
             Dim load_x_fk As Short
@@ -78,7 +78,7 @@ Class frm_vehicles_circulation
             tech_x_fk = -1
             If Not curr_b_veh_row("1_TECH_ID") Is DBNull.Value Then tech_x_fk = curr_b_veh_row("1_TECH_ID")
 
-            category_x_fk = 5
+            pollutant_x_fk = POLLUTANTS.EC
 
             mode_x_fk = -1
             ' Mode enters the key only when the vehicle has no slope/load row.
@@ -104,7 +104,7 @@ Class frm_vehicles_circulation
             End If
 
 
-            Dim param_hot_base_row As DataRow = BASE.tC_PARAMS_HOT.Rows.Find({vehicle_x_fk, tech_x_fk, category_x_fk, mode_x_fk, slope_x_fk, load_x_fk})
+            Dim param_hot_base_row As DataRow = BASE.tC_PARAMS_HOT.Rows.Find({vehicle_x_fk, tech_x_fk, pollutant_x_fk, mode_x_fk, slope_x_fk, load_x_fk})
             'cerco altri parametri
 
             If param_hot_base_row Is Nothing Then
@@ -113,12 +113,12 @@ Class frm_vehicles_circulation
                 mode_x_fk = -1
                 slope_x_fk = -1
                 load_x_fk = -1
-                param_hot_base_row = BASE.tC_PARAMS_HOT.Rows.Find({vehicle_x_fk, tech_x_fk, category_x_fk, mode_x_fk, slope_x_fk, load_x_fk})
+                param_hot_base_row = BASE.tC_PARAMS_HOT.Rows.Find({vehicle_x_fk, tech_x_fk, pollutant_x_fk, mode_x_fk, slope_x_fk, load_x_fk})
 
                 If param_hot_base_row Is Nothing Then
 
                     mode_x_fk = MODE
-                    param_hot_base_row = BASE.tC_PARAMS_HOT.Rows.Find({vehicle_x_fk, tech_x_fk, category_x_fk, mode_x_fk, slope_x_fk, load_x_fk})
+                    param_hot_base_row = BASE.tC_PARAMS_HOT.Rows.Find({vehicle_x_fk, tech_x_fk, pollutant_x_fk, mode_x_fk, slope_x_fk, load_x_fk})
 
                 End If
             End If
