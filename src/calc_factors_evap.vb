@@ -36,15 +36,15 @@ Class calc_factors_evap : Inherits kernel_base_veh
         Else
             CANISTER_SIZE = -1
         End If
-        Dim e_params_leak As EVAPS
-        Dim e_params_park As EVAPS
+        Dim first_evap As EVAPS
+        Dim last_evap As EVAPS
         Dim isLstats As Boolean = vehicle.category_id = VEH_CATS.L_CATEGORY
         If isLstats Then
-            e_params_leak = 1007
-            e_params_park = 1011
+            first_evap = EVAPS_2W.diurnal
+            last_evap = EVAPS_2W.hot_soak_fi
         Else
-            e_params_leak = EVAPS.diurnal
-            e_params_park = EVAPS.hot_running_losses_fi
+            first_evap = EVAPS.diurnal
+            last_evap = EVAPS.hot_running_losses_fi
         End If
 
 
@@ -105,7 +105,7 @@ Class calc_factors_evap : Inherits kernel_base_veh
 
             ' Visits every integer between the two values, so the order of EVAPS members decides
             ' which emission kinds are computed.
-            For item_evap = e_params_leak To e_params_park
+            For item_evap = first_evap To last_evap
                 If vehicle.category_id = VEH_CATS.HD Then
                     Dim fuel_consumption, lek_factor, tot_factor_ev_1 As Double
                     fuel_consumption = 0
@@ -176,19 +176,19 @@ Class calc_factors_evap : Inherits kernel_base_veh
                             Case EVAPS.warm_soak_carb
                                 long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
                                 dbl_T_parking = long_temp + 4.5
-                            Case 1007
+                            Case EVAPS_2W.diurnal
                                 long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
                                 dbl_T_parking = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
-                            Case 1008
+                            Case EVAPS_2W.hot_running_losses_carb
                                 long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
                                 dbl_T_parking = long_temp + 2.5
-                            Case 1009
+                            Case EVAPS_2W.hot_running_losses_fi
                                 long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
                                 dbl_T_parking = long_temp + 1
-                            Case 1010
+                            Case EVAPS_2W.hot_soak_carb
                                 long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
                                 dbl_T_parking = long_temp + 3.5
-                            Case 1011
+                            Case EVAPS_2W.hot_soak_fi
                                 long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
                                 dbl_T_parking = long_temp + 1.5
                         End Select
@@ -216,10 +216,10 @@ Class calc_factors_evap : Inherits kernel_base_veh
                         ' These kinds always use a single-day temperature swing, whatever the
                         ' duration. The multi-day formula below applies only to the other kinds
                         ' when they are parked for 24 h or more.
-                        If duration < 24 Or (item_evap = EVAPS.hot_running_losses_carb Or item_evap = EVAPS.hot_soak_carb Or item_evap = EVAPS.warm_running_losses_carb Or item_evap = EVAPS.warm_soak_carb Or item_evap = 1008 Or item_evap = 1009 Or item_evap = 1010 Or item_evap = 1011) Then
+                        If duration < 24 Or (item_evap = EVAPS.hot_running_losses_carb Or item_evap = EVAPS.hot_soak_carb Or item_evap = EVAPS.warm_running_losses_carb Or item_evap = EVAPS.warm_soak_carb Or item_evap = EVAPS_2W.hot_running_losses_carb Or item_evap = EVAPS_2W.hot_running_losses_fi Or item_evap = EVAPS_2W.hot_soak_carb Or item_evap = EVAPS_2W.hot_soak_fi) Then
                             vap_rate_used_tot = tank_size * (1 - percentage_tank_filled / 100) * relation_S_D * Math.Exp(relation_S_F * rvp) * (Math.Exp(relation_S_G * dbl_T_parking) - Math.Exp(relation_S_G * long_temp))
                         Else
-                            If item_evap = EVAPS.diurnal Or item_evap = EVAPS.hot_running_losses_fi Or item_evap = EVAPS.hot_soak_fi Or item_evap = 1007 Then
+                            If item_evap = EVAPS.diurnal Or item_evap = EVAPS.hot_running_losses_fi Or item_evap = EVAPS.hot_soak_fi Or item_evap = EVAPS_2W.diurnal Then
                                 ' Whole days of full diurnal swing plus the remaining part-day
                                 ' swing. For example 50 h counts 2 full days.
                                 vap_rate_used_tot = CDbl(Fix(duration / 24)) * (tank_size * (1 - percentage_tank_filled / 100)) * relation_S_D * Math.Exp(relation_S_F * rvp) * (Math.Exp(relation_S_G * AMBIENT_TEMP_MAX) - Math.Exp(relation_S_G * AMBIENT_TEMP_MIN)) + tank_size * (1 - percentage_tank_filled / 100) * relation_S_D * Math.Exp(relation_S_F * rvp) * (Math.Exp(relation_S_G * dbl_T_parking) - Math.Exp(relation_S_G * long_temp))
@@ -252,7 +252,7 @@ Class calc_factors_evap : Inherits kernel_base_veh
                         'Ο discharge array είναι ο τελικός υπολογισμός σε σχέση με την ισορροπία της ρύπανσης
                         'Νέος τύπος Preload
 
-                        If item_evap = 1007 Then
+                        If item_evap = EVAPS_2W.diurnal Then
                             ' lek_factor is set only for 1007 and read only on 1007 paths.
                             If Temp_park < 0 Then
                                 lek_factor = Math.Exp(0.004 * rvp) * (0.0206)
@@ -268,7 +268,7 @@ Class calc_factors_evap : Inherits kernel_base_veh
                         D = -0.002579
                         Dim TripPurge_contribution_tot As Double = 0
                         If (CANISTER_SIZE <> -1) Then
-                            If item_evap = EVAPS.diurnal Or item_evap = EVAPS.warm_soak_carb Or item_evap = EVAPS.hot_soak_carb Or item_evap = 1007 Or item_evap = 1008 Or item_evap = 1009 Or item_evap = 1010 Or item_evap = 1011 Then
+                            If item_evap = EVAPS.diurnal Or item_evap = EVAPS.warm_soak_carb Or item_evap = EVAPS.hot_soak_carb Or item_evap = EVAPS_2W.diurnal Or item_evap = EVAPS_2W.hot_running_losses_carb Or item_evap = EVAPS_2W.hot_running_losses_fi Or item_evap = EVAPS_2W.hot_soak_carb Or item_evap = EVAPS_2W.hot_soak_fi Then
                                 For Each row_trip As DataRow In tB_PARAMS_EVAP_TRIP.Rows
                                     Dim offset_4 As Double = SLOPE_PURGE * row_trip("TRIP_DISTR")
                                     Dim mean_distance_4 As Double = CORNELIUS + offset_4
@@ -312,9 +312,9 @@ Class calc_factors_evap : Inherits kernel_base_veh
                                         ' Per-hour loss times 24 gives a daily value, weighted by
                                         ' the share of this trip length.
                                         TripPurge_contribution_tot += (pos_discharge / duration + ROGGENKAMP * m_perm_fluor + multi_share * m_perm_multi) * 24 * row_trip("PERC")
-                                    ElseIf item_evap = 1007 Then
+                                    ElseIf item_evap = EVAPS_2W.diurnal Then
                                         TripPurge_contribution_tot += (pos_discharge / duration + lek_factor) * 24 * row_trip("PERC")
-                                    ElseIf item_evap = EVAPS.warm_soak_carb Or item_evap = EVAPS.hot_soak_carb Or item_evap = 1008 Or item_evap = 1009 Or item_evap = 1010 Or item_evap = 1011 Then
+                                    ElseIf item_evap = EVAPS.warm_soak_carb Or item_evap = EVAPS.hot_soak_carb Or item_evap = EVAPS_2W.hot_running_losses_carb Or item_evap = EVAPS_2W.hot_running_losses_fi Or item_evap = EVAPS_2W.hot_soak_carb Or item_evap = EVAPS_2W.hot_soak_fi Then
                                         TripPurge_contribution_tot += (pos_discharge) * row_trip("PERC")
                                     End If
                                 Next
@@ -350,19 +350,19 @@ Class calc_factors_evap : Inherits kernel_base_veh
                                 evap_loss = Math.Exp(0.004 * rvp) * ((0.0000061656 * ((long_temp + 11) ^ 2.5)) + 0.0206)
                                 fuel_consumption = TripPurge_contribution_tot + evap_loss
                                 tot_factor_ev_1 = vap_rate_used_tot + evap_loss
-                            Case 1007
+                            Case EVAPS_2W.diurnal
                                 fuel_consumption = TripPurge_contribution_tot
                                 tot_factor_ev_1 = (vap_rate_used_tot / duration + lek_factor) * 24
-                            Case 1008
+                            Case EVAPS_2W.hot_running_losses_carb
                                 fuel_consumption = TripPurge_contribution_tot
                                 tot_factor_ev_1 = vap_rate_used_tot
-                            Case 1009
+                            Case EVAPS_2W.hot_running_losses_fi
                                 fuel_consumption = TripPurge_contribution_tot
                                 tot_factor_ev_1 = vap_rate_used_tot
-                            Case 1010
+                            Case EVAPS_2W.hot_soak_carb
                                 fuel_consumption = TripPurge_contribution_tot
                                 tot_factor_ev_1 = vap_rate_used_tot
-                            Case 1011
+                            Case EVAPS_2W.hot_soak_fi
                                 fuel_consumption = TripPurge_contribution_tot
                                 tot_factor_ev_1 = vap_rate_used_tot
                         End Select
@@ -379,15 +379,15 @@ Class calc_factors_evap : Inherits kernel_base_veh
                         If isLstats Then
                             Dim new_operation As EVAPS
                             Select Case item_evap
-                                Case 1007
+                                Case EVAPS_2W.diurnal
                                     new_operation = EVAPS.diurnal
-                                Case 1008
+                                Case EVAPS_2W.hot_running_losses_carb
                                     new_operation = EVAPS.hot_running_losses_carb
-                                Case 1009
+                                Case EVAPS_2W.hot_running_losses_fi
                                     new_operation = EVAPS.hot_running_losses_fi
-                                Case 1010
+                                Case EVAPS_2W.hot_soak_carb
                                     new_operation = EVAPS.hot_soak_carb
-                                Case 1011
+                                Case EVAPS_2W.hot_soak_fi
                                     new_operation = EVAPS.hot_soak_fi
                             End Select
 

@@ -426,7 +426,7 @@ Friend Class frm_emissions
             loading = False
             If Not IS_NMVOC Then
                 ' By default the filter is set to pollutant id 5.
-                set_filter(fld_pollutant, {Convert.ToInt16(CShort(5))})
+                set_filter(fld_pollutant, {CShort(POLLUTANTS.EC)})
             Else
                 ' Uses the first NMVOC row, so tA_NMVOC must hold at least one row.
                 set_filter(fld_pollutant, {Convert.ToInt16(BASE.tA_NMVOC.Rows(0)("NMVOC_ID"))})
@@ -720,7 +720,7 @@ NEXT_FLD:
             If Me.fld_pollutant.Area = PivotArea.FilterArea Then
                 Me.fld_pollutant.Options.IsFilterRadioMode = DefaultBoolean.True
                 If (CType(Me.fld_pollutant.FilterValues.ValuesIncluded, Object()).Length() > 1) Then
-                    set_filter(Me.fld_pollutant, {Convert.ToInt16(CShort(5))})
+                    set_filter(Me.fld_pollutant, {CShort(POLLUTANTS.EC)})
                 End If
             Else
                 Me.fld_pollutant.Options.IsFilterRadioMode = DefaultBoolean.Default

@@ -321,7 +321,7 @@ Partial Friend Class frm_implied_emissions_factors
         If loading Then
             loading = False
             ' Passed as Short, the type POLLUTANT_ID is read as elsewhere in this form.
-            Call SetFilter(New Object() {Convert.ToInt16(CShort(5))})
+            Call SetFilter(New Object() {CShort(POLLUTANTS.EC)})
             Call pivot_control.BestFit()
         End If
 
