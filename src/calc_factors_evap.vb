@@ -156,40 +156,40 @@ Class calc_factors_evap : Inherits kernel_base_veh
                                 ' maximum temperature and falls towards the minimum. With 10 to 25
                                 ' °C, hour 12 gives 25 and hour 0 gives 10 + 15*e^(-3.557) =
                                 ' 10.43.
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
-                                dbl_T_parking = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (park_time_non_trip - 12) ^ 2)
+                                dbl_T_parking = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (hour_id_double - 12) ^ 2)
                             Case EVAPS.hot_running_losses_carb
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (hour_id_double - 12) ^ 2)
                                 dbl_T_parking = long_temp + 5
                             Case EVAPS.hot_running_losses_fi
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (hour_id_double - 12) ^ 2)
                                 dbl_T_parking = long_temp + 5
                             Case EVAPS.hot_soak_carb
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (park_time_non_trip - 12) ^ 2)
                                 dbl_T_parking = long_temp + 6
                             Case EVAPS.hot_soak_fi
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (park_time_non_trip - 12) ^ 2)
                                 dbl_T_parking = long_temp + 6
                             Case EVAPS.warm_running_losses_carb
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (hour_id_double - 12) ^ 2)
                                 dbl_T_parking = long_temp + 1
                             Case EVAPS.warm_soak_carb
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (park_time_non_trip - 12) ^ 2)
                                 dbl_T_parking = long_temp + 4.5
                             Case EVAPS_2W.diurnal
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
-                                dbl_T_parking = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (park_time_non_trip - 12) ^ 2)
+                                dbl_T_parking = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (hour_id_double - 12) ^ 2)
                             Case EVAPS_2W.hot_running_losses_carb
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (hour_id_double - 12) ^ 2)
                                 dbl_T_parking = long_temp + 2.5
                             Case EVAPS_2W.hot_running_losses_fi
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(hour_id_double) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (hour_id_double - 12) ^ 2)
                                 dbl_T_parking = long_temp + 1
                             Case EVAPS_2W.hot_soak_carb
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (park_time_non_trip - 12) ^ 2)
                                 dbl_T_parking = long_temp + 3.5
                             Case EVAPS_2W.hot_soak_fi
-                                long_temp = CDbl(AMBIENT_TEMP_MIN) + (AMBIENT_TEMP_MAX - CDbl(AMBIENT_TEMP_MIN)) * Math.Exp(-0.0247 * (CDbl(park_time_non_trip) - 12) ^ 2)
+                                long_temp = AMBIENT_TEMP_MIN + (AMBIENT_TEMP_MAX - AMBIENT_TEMP_MIN) * Math.Exp(-0.0247 * (park_time_non_trip - 12) ^ 2)
                                 dbl_T_parking = long_temp + 1.5
                         End Select
 

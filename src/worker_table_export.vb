@@ -265,19 +265,19 @@ Public Class worker_table_export
                         Select Case PROJECT.row_funcs.get_column_filter("POLLUTANT_ID", filter_string)
                             ' Energy consumption (id 5) is in MJ/km, and the other listed
                             ' pollutants are in g/km. Any other id leaves the caption unchanged.
-                            Case 5  'EC
+                            Case POLLUTANTS.EC
                                 col_h.Caption = c.get_caption_full_unit("[MJ/km]")
-                            Case 1
+                            Case POLLUTANTS.CO
                                 col_h.Caption = c.get_caption_full_unit("[g/km]")
-                            Case 2
+                            Case POLLUTANTS.NOx
                                 col_h.Caption = c.get_caption_full_unit("[g/km]")
-                            Case 3
+                            Case POLLUTANTS.VOC
                                 col_h.Caption = c.get_caption_full_unit("[g/km]")
-                            Case 4
+                            Case POLLUTANTS.PM
                                 col_h.Caption = c.get_caption_full_unit("[g/km]")
-                            Case 6
+                            Case POLLUTANTS.CH4
                                 col_h.Caption = c.get_caption_full_unit("[g/km]")
-                            Case 8
+                            Case POLLUTANTS.N2O
                                 col_h.Caption = c.get_caption_full_unit("[g/km]")
 
                         End Select
