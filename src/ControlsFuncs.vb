@@ -31,7 +31,7 @@ Public Class ControlsFuncs
                     CType(ctrl, DevExpress.XtraPivotGrid.PivotGridControl).BeginUpdate()
 
                     'anti-freeze
-                    CType(ctrl, Control).SuspendLayout()
+                    ctrl.SuspendLayout()
                     ' Assumes every pivot grid is bound through a BindingSource. Any other data
                     ' source fails the cast.
                     CType(CType(ctrl, DevExpress.XtraPivotGrid.PivotGridControl).DataSource, BindingSource).SuspendBinding()
@@ -129,7 +129,7 @@ Public Class ControlsFuncs
                     CType(ctrl, DevExpress.XtraPivotGrid.PivotGridControl).BeginUpdate()
 
                     'anti-freeze
-                    CType(ctrl, Control).SuspendLayout()
+                    ctrl.SuspendLayout()
                     CType(CType(ctrl, DevExpress.XtraPivotGrid.PivotGridControl).DataSource, BindingSource).SuspendBinding()
 
 
