@@ -8,13 +8,16 @@ Public Class ArgsInputs
     ''' <summary>
     ''' The .cop file sits beside the factors output, or beside the breakdown output when there is
     ''' no factors path. For example, C:\out\r.xlsx gives C:\out\r.cop, and r.xlsx the r.cop of the current folder.
+    ''' A convert-only run has neither path and no .cop file, so the path is empty.
     ''' </summary>
     Public ReadOnly Property CopOutputFile As String
         Get
             If Not String.IsNullOrEmpty(OutputFileFactors) Then
                 Return Path.ChangeExtension(Path.GetFullPath(OutputFileFactors), ".cop")
-            Else
+            ElseIf Not String.IsNullOrEmpty(OutputFileBreakdown) Then
                 Return Path.ChangeExtension(Path.GetFullPath(OutputFileBreakdown), ".cop")
+            Else
+                Return String.Empty
             End If
         End Get
     End Property
@@ -89,7 +92,7 @@ Public Class ArgsInputs
         If Not String.IsNullOrEmpty(arginput.Value) Then
             _ConvertFile = arginput.Value
             If Not My.Computer.FileSystem.FileExists(_InputFile) Then Return "Cannot find input filepath."
-            If GetPathType(_InputFile) = EXPIMP_TYPE.NONE Then Return "Unsupported input file format."
+            If GetPathType(_ConvertFile) = EXPIMP_TYPE.NONE Then Return "Unsupported convert file format."
             ' Conversion only goes between XLSX and JSON, so the two types must differ.
             If GetPathType(_InputFile) = GetPathType(_ConvertFile) Then Return "Input and Convert file file must not be the same type with convert file. Only avaliable for [XLSX => JSON] or [JSON => XLSX]. Please check your file paths."
         End If

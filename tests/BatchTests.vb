@@ -65,7 +65,8 @@ Public Class BatchTests
         Assert.Equal("165000", model.SHEETS.First(Function(s) s.NAME = "STOCK").YEARS.First(Function(y) y.YEAR = "2021").DATA(1).VAL)
         ' The user vehicle's factors keep their road-type columns.
         Assert.Equal({"2020_OP", "2020_PK", "2020_R", "2020_H", "2021_OP", "2021_PK", "2021_R", "2021_H"}, model.SHEETS.First(Function(s) s.NAME = "NEW_CO_EF").YEARS.Select(Function(y) y.YEAR))
-        Batch("-i", "input.json", "-oC", "back.xlsx")
+        ' -keep has no .cop to keep without a calculation, and is no reason to stop.
+        Batch("-i", "input.json", "-oC", "back.xlsx", "-keep")
         ' Every data sheet comes back cell for cell; the list of sheets is no data.
         Assert.Equal(Cells(example).Where(Function(c) Not c.StartsWith("SHEETS!")), Cells(Path.Combine(dir, "back.xlsx")))
     End Sub
@@ -132,6 +133,7 @@ Public Class BatchTests
                        ({"-i", "notes.txt", "-oEF", "x.xlsx"}, "Unsupported input file format."),
                        ({"-i", example, "-oEF", "taken.xlsx"}, "Output file already exists."),
                        ({"-i", example, "-oC", "x.xlsm"}, "Input and Convert file file must not be the same type"),
+                       ({"-i", example, "-oC", "x.txt"}, "Unsupported convert file format."),
                        ({"-i", example, "-keep"}, "Cannot find any output or convert filepath in command parameters.")}
             Dim out = Batch(c.Item1)
             Assert.True(out.Contains("    ERROR    ") AndAlso out.Contains("*!" & Environment.NewLine & c.Item2), out)
