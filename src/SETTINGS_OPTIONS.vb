@@ -6,4 +6,5 @@ Public Enum SETTINGS_OPTIONS As Integer
     LAST_UPDATE_DATE = 2
     PANEL_SIZE = 3
     CHECK_AUTO = 4
+    MAIL_PASSWORD = 5
 End Enum

@@ -41,7 +41,7 @@ Friend Class frm_error
         e.Result = False
 
         oSmtpClient.UseDefaultCredentials = False
-        oSmtpClient.Credentials = New NetworkCredential("support@errorreports.example", "SMTP_PASSWORD_PLACEHOLDER")
+        oSmtpClient.Credentials = New NetworkCredential("support@errorreports.example", SETTINGS.read(SETTINGS_OPTIONS.MAIL_PASSWORD))
 
         oSmtpClient.Port = 25
         oSmtpClient.Host = "mail.errorreports.example"
