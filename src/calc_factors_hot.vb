@@ -152,7 +152,9 @@ Friend Class calc_factors_hot
                                     End If
                                 End If
 
-                                tmp_factor_nc_tmp = equation_result(speed, dr_params_hot_base_nc)
+                                ' Without a row for that vehicle, the base value is the vehicle's own, as
+                                ' when no base vehicle is named.
+                                tmp_factor_nc_tmp = If(dr_params_hot_base_nc Is Nothing, tmp_factor_tmp, equation_result(speed, dr_params_hot_base_nc))
                             Else
                                 tmp_factor_nc_tmp = tmp_factor_tmp
                             End If
