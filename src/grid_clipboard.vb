@@ -190,8 +190,9 @@ Class grid_clipboard
                                     If Type.GetTypeCode(BasCol.DataType) <> TypeCode.Boolean Then
                                         ' Boolean columns are excluded because True converts to -1
                                         ' in Visual Basic and would match this check. Other cells
-                                        ' that already hold -1 are left unchanged.
-                                        If row(Column.FieldName) IsNot DBNull.Value AndAlso row(Column.FieldName) = -1 Then Continue For ' do not paste if the current value is -1
+                                        ' that already hold -1 are left unchanged; text that is no
+                                        ' number cannot be -1.
+                                        If row(Column.FieldName) IsNot DBNull.Value AndAlso IsNumeric(row(Column.FieldName)) AndAlso row(Column.FieldName) = -1 Then Continue For ' do not paste if the current value is -1
                                     End If
 
                                     If Column.UnboundType = DevExpress.Data.UnboundColumnType.Bound Then
