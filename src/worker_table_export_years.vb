@@ -222,9 +222,11 @@ Public Class worker_table_export_years
                     If curCol.IS_BOOL Then
                         FUNCS.array_insert(selectCols, "CONVERT(BIT,[" & y & "]) AS [" & coder.codeYear(yr) & "]")
                     ElseIf curCol.IS_SMALLINT Then
-                        FUNCS.array_insert(selectCols, "CONVERT(SMALLINT,[" & y & "]) AS [" & coder.codeYear(yr) & "]")
+                        ' Whole numbers are read as FLOAT too, so that a year without the vehicle
+                        ' can hold the Double.MinValue marker set below.
+                        FUNCS.array_insert(selectCols, "CONVERT(FLOAT,[" & y & "]) AS [" & coder.codeYear(yr) & "]")
                     ElseIf curCol.IS_INT Then
-                        FUNCS.array_insert(selectCols, "CONVERT(INT,[" & y & "]) AS [" & coder.codeYear(yr) & "]")
+                        FUNCS.array_insert(selectCols, "CONVERT(FLOAT,[" & y & "]) AS [" & coder.codeYear(yr) & "]")
                     Else
                         FUNCS.array_insert(selectCols, "CONVERT(FLOAT,[" & y & "]) AS [" & coder.codeYear(yr) & "]")
                     End If

@@ -127,9 +127,12 @@ Public Class ExchangeTests
     <InlineData("input.xls", EXPORT_TABLE_TYPE.EXCEL_2003)>
     Public Sub Input_workbook_imports_back_with_the_edited_value(name As String, type As EXPORT_TABLE_TYPE)
         Dim f = Path.Combine(dir, name), f2 = Path.Combine(dir, "again_" & name)
+        ' Vehicle 6, a truck with road slopes (an id column), is in the 2020 fleet only: its 2021 cells have no information.
+        PROJECT.vehicle_funcs.select_vehicles({6S}) : Workers.Wait()
         Export(f, type)
         Dim exported = Cells(f)
         Assert.Contains("STOCK!F1=2021", exported)
+        Assert.Contains("HIGHWAY_SLOPE!F2=#N/I!", exported)
         SetCell(f, "STOCK", "Diesel", "2021", 123456)
         Import(f, type)
         Export(f2, type)
