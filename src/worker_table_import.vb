@@ -61,6 +61,8 @@ Public Class worker_table_import
         If Me.proj_table Is Nothing Then
             Throw New worker_warning_error("No project table has been set.")
         End If
+        ' After Year > Close the data forms stay open, but imported values have no year to go to.
+        If PROJECT.active_year Is Nothing Then Throw New worker_warning_error("Please select a valid year.")
 
         ' The importer only reads this copy, never the selected file.
         Me.file_path_used = FILE_FOLD.get_rand_filename(Path.GetExtension(Me.file_path))

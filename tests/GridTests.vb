@@ -255,7 +255,7 @@ Public Class GridTests
 
     <Fact>
     Public Sub Export_to_each_format_imports_back_and_a_bad_file_is_refused()
-        Dim f = Open(Of frm_vehicles_activity)()
+        Dim f As Windows.Forms.Form = Open(Of frm_vehicles_activity)()
         Dim g = Grid(f)
         Dim r = Row(g, "VEH_ID", CShort(3))
         Dim run = Sub(w As worker_base_imp_exp)
@@ -279,6 +279,16 @@ Public Class GridTests
         IO.File.WriteAllText(csv, IO.File.ReadAllText(csv).Replace("123456", "lots"))
         run(New worker_table_import With {.file_path = csv, .file_type_table = EXPORT_TABLE_TYPE.CSV})
         Assert.Contains(Workers.Messages, Function(m) m.StartsWith("Error while importing."))
+        ' Year > Close leaves the forms open; an edited file imported then has no year to go to.
+        f = Open(Of frm_properties_env)() : g = Grid(f)
+        Assert.Empty(TypeIn(g, 2, "MAX_TEMP", "17.5"))
+        run(New worker_table_export With {.file_path = csv, .file_type_table = EXPORT_TABLE_TYPE.CSV, .export_cols = g.grid_view.VisibleColumns.Select(Function(c) c.FieldName).ToArray()})
+        g.cancel_changes(False)
+        PROJECT.year_funcs.Close() : Workers.Wait()
+        Workers.Messages.Clear()
+        run(New worker_table_import With {.file_path = csv, .file_type_table = EXPORT_TABLE_TYPE.CSV})
+        Assert.Contains(Workers.Messages, Function(m) m.Contains("Please select a valid year."))
+        Assert.Equal("11", Shown(g, 2, "MAX_TEMP"))
     End Sub
 
     <Fact>
